@@ -1,0 +1,5 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class EnhancedListView
+    Inherits System.Windows.Forms.ListView
+
+End Class

@@ -1,0 +1,20 @@
+''' <summary>
+''' Class to support reports that use both a horizontalBar chart and listview.
+''' </summary>
+Public Class HorizontalBarsReport
+    Inherits ReportBaseClass
+
+    ' listview linked to the chart
+    Protected listView As EnhancedListView = New EnhancedListView()
+
+    ' The main chart
+    Protected horizontalBars As HorizontalBars = New HorizontalBars()
+
+    ' Rows read from the database
+    Protected rowsRead As Integer
+    ' Confgigure the X and Y values of the chart and set 3d
+    Protected Sub configureChart(xMember As String, yMember As String,
+                        Optional b3dEnabled As Boolean = True)
+    End Sub
+
+End Class

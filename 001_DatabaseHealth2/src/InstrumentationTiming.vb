@@ -1,0 +1,24 @@
+Public Class InstrumentationTiming
+    Public eventLog As String = ""
+    Public sectionName As String = ""
+    Dim swatch As Stopwatch
+
+    Sub StartTiming(sectionName As String)
+        Me.sectionName = sectionName
+        swatch = Stopwatch.StartNew()
+        eventLog = ""
+    End Sub
+
+    Sub logEvent(str As String)
+        eventLog = eventLog & vbCrLf & swatch.ElapsedMilliseconds.ToString & "  " & str
+    End Sub
+
+    Sub endTiming()
+        swatch.Stop()
+        If swatch.ElapsedMilliseconds > 20000 Then
+            DebugMessages.Send("Long Running " & sectionName & vbCrLf & eventLog, 9, "", Nothing)
+        End If
+    End Sub
+
+
+End Class

@@ -1,0 +1,17 @@
+Public Class PageLifeExpectancy
+
+    Public Event GoMaximized(ByRef sender As Object)
+    Public Event GoRestored(ByRef sender As Object)
+
+    Private Sub MaxRestoreButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MaxRestoreButton.Click
+        ' The button text holds the state: "+" means restored and "-" means maximized. Each click
+        ' flips it and raises the matching event.
+        If MaxRestoreButton.Text = "+" Then
+            MaxRestoreButton.Text = "-"
+            RaiseEvent GoMaximized(Me)
+        Else
+            MaxRestoreButton.Text = "+"
+            RaiseEvent GoRestored(Me)
+        End If
+    End Sub
+End Class

@@ -1,0 +1,68 @@
+Imports System.Windows.Forms
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class SsrsReportSpeed
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.ErrorBox1 = New System.Windows.Forms.TextBox()
+        Me.NumbersWithLabels1 = New DatabaseHealth2.NumbersWithLabels()
+        Me.SuspendLayout()
+        '
+        'ErrorBox1
+        '
+        Me.ErrorBox1.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(192, Byte), Integer), CType(CType(192, Byte), Integer))
+        Me.ErrorBox1.Enabled = False
+        Me.ErrorBox1.Font = New System.Drawing.Font("Microsoft Sans Serif", 11.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ErrorBox1.Location = New System.Drawing.Point(15, 30)
+        Me.ErrorBox1.Multiline = True
+        Me.ErrorBox1.Name = "ErrorBox1"
+        Me.ErrorBox1.Size = New System.Drawing.Size(121, 91)
+        Me.ErrorBox1.TabIndex = 8
+        Me.ErrorBox1.Text = "Error"
+        Me.ErrorBox1.Visible = False
+        '
+        'NumbersWithLabels1
+        '
+        Me.NumbersWithLabels1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.NumbersWithLabels1.Location = New System.Drawing.Point(0, 0)
+        Me.NumbersWithLabels1.Margin = New System.Windows.Forms.Padding(0)
+        Me.NumbersWithLabels1.Name = "NumbersWithLabels1"
+        Me.NumbersWithLabels1.Size = New System.Drawing.Size(150, 150)
+        Me.NumbersWithLabels1.TabIndex = 9
+        '
+        'SsrsOverviewNumbers
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.Controls.Add(Me.ErrorBox1)
+        Me.Controls.Add(Me.NumbersWithLabels1)
+        Me.Name = "SsrsOverviewNumbers"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents ErrorBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents NumbersWithLabels1 As DatabaseHealth2.NumbersWithLabels
+
+End Class
