@@ -4,6 +4,7 @@ Imports System.Security.Cryptography
 
 Public Class ConnectToDatabase
     Public m_returnVal As String = ""
+    Public m_edition As String = ""
     Private m_type As String = ""
     Private m_instanceName As String = ""
     ''' <summary>
@@ -68,6 +69,7 @@ Public Class ConnectToDatabase
                 ' read, sqlVersion stays 0 and fails the check below.
                 versionString = versionString.Substring(0, versionString.IndexOf("."))
                 sqlVersion = versionString
+                m_edition = myReader.Item(1).ToString()
             End If
             myReader.Close()
             DBSQLConn.Close()
@@ -119,6 +121,7 @@ Public Class ConnectToDatabase
 
         Dim wrtr As New MyXmlSettingsFile
         Dim str32 As String
+        m_returnVal = strDBLoginString
         If m_type = "Normal" Then
 
             ' Appends to the existing "|"-separated list and re-encrypts the whole list. The same

@@ -7,7 +7,7 @@ Imports System.Data.SqlClient
 Public Class Database
     Protected dataSource As String = ""
     Protected databaseName As String = ""
-    Public Sub New(ByVal dataSourceIn As String, ByVal databaseNameIn As String)
+    Public Sub New(ByVal dataSourceIn As String, Optional ByVal databaseNameIn As String = "")
         ' An empty database name falls back to master, so the database segment of the built
         ' connection string is never blank.
         If databaseNameIn = "" Then

@@ -96,4 +96,7 @@ Module DebugMessages
         Return reconnect
     End Function
 
+    Enum MessageTypes
+        MSG_ERROR = 9
+    End Enum
 End Module

@@ -34,7 +34,7 @@ Public Class HistoricWaitsByDayForInstance_BackgroundWorker
                 Dim numDisplayDays As Integer = 7
                 Dim i As Integer = 0
                 Dim beforeIdx As Boolean = True
-                Dim myQuery As Database.Query = New Database.Query 'don't have an instance here, for perf
+                Dim myQuery As Query = New Query 'don't have an instance here, for perf
                 myQuery.setQueryParamVarchar(m_sharedCommand, "@instanceName", Me.instanceName)
                 ' @dbName is sent as NULL, so only the instance name narrows the query.
                 m_sharedCommand.Parameters.Add("@dbName", SqlDbType.VarChar)

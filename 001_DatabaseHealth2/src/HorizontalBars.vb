@@ -4,6 +4,9 @@ Imports System.Drawing.Text
 Public Class HorizontalBars
 	Inherits UserControl
 
+	Enum BarChartCodes
+		CopyToClipboard = 1
+	End Enum
 	Public Event ChartClicked(ByRef sender As Object, ByVal X As Integer, ByVal tooltip As String, ByVal name As String)
 
 	Private maxPoints As Integer = 30

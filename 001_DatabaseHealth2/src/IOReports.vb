@@ -125,7 +125,7 @@ order by total_logical_reads desc; -- DatabaseHealth
 
                     ' The list and the chart both carry the trimmed statement text, so a click on
                     ' either opens the same query.
-                    pieChart.setChartPoint(CDouble(reader.Item(1)), reader(0).ToString.Trim, reader(1))
+                    pieChart.setChartPoint(CDbl(reader.Item(1)), reader(0).ToString.Trim, reader(1))
                 End If
             End While
 
@@ -237,7 +237,7 @@ Public Class PageWritesByDatabase
                     listView.AddRow(3, rowsRead.ToString, reader(1), reader(2).ToString, "", "", "", "", "", "", "", "", "", "")
                     ' The slice label is only "Row n". The database name goes in the last
                     ' argument, which ChartClicked receives as name.
-                    pieChart.setChartPoint(CDouble(reader.Item(2)), "Row " & rowsRead.ToString, reader(1))
+                    pieChart.setChartPoint(CDbl(reader.Item(2)), "Row " & rowsRead.ToString, reader(1))
                 End If
 
             End While
@@ -377,7 +377,7 @@ order by total_logical_writes desc; -- DatabaseHealth
                     rowsRead += 1
                     listView.AddRow(3, rowsRead.ToString, reader(1).ToString, reader(0).ToString.Trim, "", "", "", "", "", "", "", "", "", "")
 
-                    pieChart.setChartPoint(CDouble(reader.Item(1)), reader(0).ToString.Trim, reader(1))
+                    pieChart.setChartPoint(CDbl(reader.Item(1)), reader(0).ToString.Trim, reader(1))
                 End If
 
             End While

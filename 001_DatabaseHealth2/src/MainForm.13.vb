@@ -143,18 +143,18 @@ Partial Public Class MainForm
                 Tree.SelectedNode = Nothing
                 ' The report object is created only for what its constructor does, and the local
                 ' variable is never read afterwards. The same holds for every report case below.
-                Dim newReport As New WaitsByDatabase(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                Dim newReport As New WaitsByDatabase(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "OneTimeByDatabase"
-                Dim onetimeReport As New OneTimeUseCount(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                Dim onetimeReport As New OneTimeUseCount(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "PageWritesByDatabase"
                 Tree.SelectedNode = Nothing
-                Dim pageWritesReport As New PageWritesByDatabase(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                Dim pageWritesReport As New PageWritesByDatabase(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "PageReadsByDatabase"
                 Tree.SelectedNode = Nothing
-                Dim pageReadsReport As New PageReadsByDatabase(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                Dim pageReadsReport As New PageReadsByDatabase(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "ConnectionsByDatabase"
                 showServerConnectionsByDatabasePanel()
@@ -162,41 +162,41 @@ Partial Public Class MainForm
             Case "CPUByDatabase"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "CPU by Database") Then
                     Tree.SelectedNode = Nothing
-                    Dim cpuReport As New CPUByDatabase(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim cpuReport As New CPUByDatabase(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "LargeTables"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Large Tables") Then
                     Tree.SelectedNode = Nothing
-                    Dim largeTables As New LargeTables(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim largeTables As New LargeTables(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "DatabaseBySize"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Databases by Size") Then
                     Tree.SelectedNode = Nothing
-                    Dim bySizeReport As New DatabaseBySize(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim bySizeReport As New DatabaseBySize(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "OrphanUsers"
                 Tree.SelectedNode = Nothing
-                Dim orphanUsers As New OrphanUsersReport(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                Dim orphanUsers As New OrphanUsersReport(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "LastDBCCKnownGood"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "DBCC CheckDB") Then
                     Tree.SelectedNode = Nothing
-                    Dim lastdbccReport As New LastKnownDbccGood(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim lastdbccReport As New LastKnownDbccGood(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "ErrorLogReport"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Error Log") Then
                     Tree.SelectedNode = Nothing
-                    Dim errorlogReport As New ErrorLog(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim errorlogReport As New ErrorLog(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "SuspectPages"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Suspect Pages") Then
                     Tree.SelectedNode = Nothing
-                    Dim suspectPages As New SuspectPagesReport(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim suspectPages As New SuspectPagesReport(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "IOByDatabaseHistoric"
@@ -294,7 +294,7 @@ Partial Public Class MainForm
                 End If
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Quick Scan Report") Then
                     Tree.SelectedNode = Nothing
-                    Dim qsr As New QuickScanReport(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim qsr As New QuickScanReport(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
             Case "LoginsForInstance"
@@ -302,19 +302,19 @@ Partial Public Class MainForm
                     Tree.SelectedNode = Nothing
                     ' Logins are read from "master" whatever database is selected.
                     ' m_timerExtraParam is passed through and holds a value only for this tick.
-                    Dim qsr As New LoginsForInstance(Me, New DatabaseHealthComponents.Database(m_datasourceString, "master"), m_timerExtraParam)
+                    Dim qsr As New LoginsForInstance(Me, New Database(m_datasourceString, "master"), m_timerExtraParam)
                 End If
 
             Case "SsrsSpeed"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Logins For Instance") Then
                     Tree.SelectedNode = Nothing
-                    Dim qsr As New SsrsSpeed(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName), m_timerExtraParam)
+                    Dim qsr As New SsrsSpeed(Me, New Database(m_datasourceString, m_databaseName), m_timerExtraParam)
                 End If
 
             Case "LinkedServersReport"
                 If isDatabaseOnlineForInstanceReport(m_datasourceString, "Linked Servers") Then
                     Tree.SelectedNode = Nothing
-                    Dim qsr As New LinkedServersReport(Me, New DatabaseHealthComponents.Database(m_datasourceString, m_databaseName))
+                    Dim qsr As New LinkedServersReport(Me, New Database(m_datasourceString, m_databaseName))
                 End If
 
 

@@ -320,10 +320,10 @@ Partial Public Class MainForm
 
     Public Sub setMainWindowColors()
         ' These keys are read again on every reload, so a theme change shows on F5.
-        BackColor = getColors("windowBackground")
-        Tree.BackColor = getColors("treeviewBackground")
-        Tree.ForeColor = getColors("treeviewforeground")
-        SizerPanel.BackColor = getColors("serverpanelbackground")
+        BackColor = ColorHelper.getColors("windowBackground")
+        Tree.BackColor = ColorHelper.getColors("treeviewBackground")
+        Tree.ForeColor = ColorHelper.getColors("treeviewforeground")
+        SizerPanel.BackColor = ColorHelper.getColors("serverpanelbackground")
 
     End Sub
 
@@ -366,9 +366,9 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub setHelpWindowText(Optional strHelpText As String = "")
-        If HelpText.BackColor <> getColors("helpwindowbackground") Then
-            HelpText.ForeColor = getColors("helpwindowbackground")
-            HelpText.BackColor = getColors("helpwindowbackground")
+        If HelpText.BackColor <> ColorHelper.getColors("helpwindowbackground") Then
+            HelpText.ForeColor = ColorHelper.getColors("helpwindowbackground")
+            HelpText.BackColor = ColorHelper.getColors("helpwindowbackground")
         End If
 
         ' Explicit text always wins. Otherwise the text follows the current mode, and unknown

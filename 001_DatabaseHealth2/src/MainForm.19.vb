@@ -57,12 +57,9 @@ Partial Public Class MainForm
   End Sub
 
   Private Sub ShowPremiumOnlyMessage()
-    Msgbox.messageText =
-      "This is a Database Health Monitor premium feature. Would you like more information on upgrading to a premium level license?"
-    Msgbox.titleText = "Premium feature"
-    Msgbox.ShowDialog()
     ' The upgrade path opens only when the dialog returns Ok.
-    If Msgbox.result = MsgBoxResult.Ok Then
+    If MsgBox("This is a Database Health Monitor premium feature. Would you like more information on upgrading to a premium level license?",
+      MsgBoxStyle.OkCancel, "Premium feature") = MsgBoxResult.Ok Then
       UpgradeExistingLicense()
     End If
   End Sub
@@ -83,9 +80,7 @@ Partial Public Class MainForm
       DBCount = arr.Count
       UpgradeLicense.ShowDialog(Me, DBCount)
     Else
-      Msgbox.messageText = "Please contact sales@vendor.example by email for information on upgrading your license."
-      Msgbox.titleText = "Upgrade License"
-      Msgbox.ShowDialog()
+      MsgBox("Please contact sales@vendor.example by email for information on upgrading your license.", MsgBoxStyle.OkOnly, "Upgrade License")
     End If
   End Sub
 

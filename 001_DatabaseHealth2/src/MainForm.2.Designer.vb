@@ -19,7 +19,7 @@ Partial Class MainForm
     Friend WithEvents SocialToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents TwitterToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents DatabaseHealthToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents SqlEmtLorvezaToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SolveDexLorvezaToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents LicenseAgreementToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents CommandLineParametersToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents ToolsToolStripMenuItem As ToolStripMenuItem

@@ -261,7 +261,7 @@ Partial Public Class MainForm
     End Sub
 
 
-    Public Sub ControlsAddChart(ByVal c As System.Windows.Forms.DataVisualization.Charting.Chart, ByVal title As String, Optional ByVal customChartHeight As Integer = 0)
+    Public Sub ControlsAddChart(ByVal c As System.Windows.Forms.DataVisualization.Charting.Chart, Optional ByVal title As String = "", Optional ByVal customChartHeight As Integer = 0)
         ' characteristics for the chart here. 
 
         If Not m_currentChart Is Nothing Then

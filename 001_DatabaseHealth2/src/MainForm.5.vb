@@ -419,7 +419,7 @@ SELECT ISNULL(DATABASEPROPERTYEX('tempdb', 'Collation'), '') as TempDBCollation,
                 WarningsAndErrorsListView.Width = 2048
                 WarningsAndErrorsListView.Height = 170
 
-                WarningsAndErrorsListView.ResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
+                WarningsAndErrorsListView.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
                 warningsAndErrorsPanel.Controls.Add(WarningsAndErrorsListView)
 
                 AddHandler WarningsAndErrorsListView.DoubleClick, AddressOf WarningsAndErrorsListView_DoubleClick
@@ -449,7 +449,7 @@ SELECT ISNULL(DATABASEPROPERTYEX('tempdb', 'Collation'), '') as TempDBCollation,
             Dim itemList As EnhancedListView = CType(Me.Controls("DatabaseOverview").Controls("warningsAndErrorsPanel").Controls("WarningsAndErrorsListView"), EnhancedListView)
             If Not itemList Is Nothing Then
                 itemList.AddRow(2, message, url, "", "", "", "", "", "", "", "", "", "", "")
-                itemList.ResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
+                itemList.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
             End If
         Else
             m_DatabaseOverviewWarnings += message + vbTab + url + vbCrLf

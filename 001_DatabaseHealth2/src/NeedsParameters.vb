@@ -221,8 +221,8 @@ ORDER BY num_dupes DESC; -- DatabaseHealth
                 ' full text goes in as the third argument.
                 If trimmedText.Length > 50 Then trimmedText = trimmedText.Substring(0, 47) & "..."
 
-                Me.pieChart.AddPoint(CLng(reader("num_dupes")), trimmedText, CStr(reader("cleanedText")), DatabaseHealthComponents.ColorHelper.getPaletteForCharts(Me.rowsRead - 1),
-                                  DatabaseHealthComponents.ColorHelper.getForegroundPaletteForCharts(Me.rowsRead - 1))
+                Me.pieChart.AddPoint(CLng(reader("num_dupes")), trimmedText, CStr(reader("cleanedText")), ColorHelper.getPaletteForCharts(Me.rowsRead - 1),
+                                  ColorHelper.getForegroundPaletteForCharts(Me.rowsRead - 1))
 
                 Me.rowsRead += 1
             End While

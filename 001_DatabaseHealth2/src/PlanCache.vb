@@ -108,7 +108,7 @@ ORDER BY [planCacheSize] DESC; --DatabseHealth
 
                 ' The label carries both the row number and the name. The last argument, the bare
                 ' database name, is what ChartClicked navigates with.
-                pieChart.setChartPoint(CDouble(reader("planCacheSize")), "Row " + rowsRead.ToString + " " + reader("DatabaseName"), reader("DatabaseName"))
+                pieChart.setChartPoint(CDbl(reader("planCacheSize")), "Row " + rowsRead.ToString + " " + reader("DatabaseName"), reader("DatabaseName"))
             End While
 
         Catch ex As Exception

@@ -31,7 +31,7 @@ Public Class RealtimeCacheHitRatioForDatabase_BackgroundWorker
                 Dim m_sharedCommand As SqlCommand
                 m_sharedCommand = New SqlCommand(My.Resources.tsqlDatabaseCacheHitRatio, m_sharedConnection)
                 If worker.CancellationPending Then Return
-                Dim myQuery As Database.Query = New Database.Query 'don't have an instance here, for perf
+                Dim myQuery As Query = New Query 'don't have an instance here, for perf
                 Dim rdr As SqlDataReader = myQuery.WrapExecuteReader(m_sharedCommand, 90)
 
                 ' Only the first row is used, giving one chart point per pass.

@@ -35,7 +35,7 @@ Public Class SsrsOverviewNumbers_BackgroundWorker
 
         Try
             Dim strEmpty As String = ""
-            Dim elementQuery As Xml.Linq.XElement = <code/>
+            Dim elementQuery As XElement = <code/>
             ' Each window counts distinct reports whose latest run falls inside it, not
             ' executions, so a report run daily counts once in every window. GETDATE() - 7 means
             ' seven days back from now.

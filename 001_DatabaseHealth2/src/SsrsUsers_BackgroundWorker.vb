@@ -33,7 +33,7 @@ Public Class SsrsUsers_BackgroundWorker
 
         Try
             Dim strEmpty As String = ""
-            Dim elementQuery As Xml.Linq.XElement = <code/>
+            Dim elementQuery As XElement = <code/>
             ' Top five users by run count of Type 2 items over the last seven days. Ties at fifth
             ' place are cut arbitrarily.
             elementQuery.Add(<![CDATA[

@@ -33,7 +33,7 @@ Public Class StackedBarChart
     End Sub
 
     Private Sub StackedBarChart_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-        Me.BackColor = getColors("horizontalpanelbackground")
+        Me.BackColor = ColorHelper.getColors("horizontalpanelbackground")
     End Sub
 
     Public Sub setSkipperAlwaysOne()
@@ -308,11 +308,11 @@ Public Class StackedBarChart
                         ' against 0.
                         If L2 = 0 And redGreenMode Then
                             If chartPoints(L1, L2) > totalTowerHeight Then
-                                solidBrush = New SolidBrush(getColors("chartpositive"))
+                                solidBrush = New SolidBrush(ColorHelper.getColors("chartpositive"))
                             ElseIf chartPoints(L1, L2) = totalTowerHeight Then
-                                solidBrush = New SolidBrush(getColors("chartneutral"))
+                                solidBrush = New SolidBrush(ColorHelper.getColors("chartneutral"))
                             Else
-                                solidBrush = New SolidBrush(getColors("chartnegative"))
+                                solidBrush = New SolidBrush(ColorHelper.getColors("chartnegative"))
                             End If
                             totalTowerHeight = chartPoints(L1, L2)
                         Else
@@ -356,7 +356,7 @@ Public Class StackedBarChart
             Dim bitmap As New Bitmap(PictureBox1.Width, PictureBox1.Height, PixelFormat.Format32bppPArgb)
             bitmap.SetResolution(300, 300)
             Dim chartGraphics As Graphics = Graphics.FromImage(bitmap)
-            chartGraphics.Clear(getColors("overviewchartbackground"))
+            chartGraphics.Clear(ColorHelper.getColors("overviewchartbackground"))
             chartGraphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             ' At least 7 column widths are assumed, so a few columns do not stretch across the
             ' whole chart. The spacer depends on the full width and is then taken out of it.
@@ -462,7 +462,7 @@ Public Class StackedBarChart
             Label1.Text = toolTip
         End If
 
-        Label1.ForeColor = getColors("mouseovertext")
+        Label1.ForeColor = ColorHelper.getColors("mouseovertext")
 
     End Sub
 

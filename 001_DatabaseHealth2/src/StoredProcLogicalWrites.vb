@@ -33,7 +33,7 @@ SELECT TOP 100  p.name AS [SP Name],
 
             setQuery(query)
 
-            showStackedBarPanelWithParamsForDatabase(7, 1, 1)
+            showStackedBarPanelWithParamsForDatabase(7, 1, 1, 0, "")
             ' Columns are only resized when at least one procedure came back.
             If (lv.Items.Count > 0) Then
                 lv.ResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize, 2, 3, -1, -1, -1)

@@ -33,7 +33,7 @@ Public Class SsrsByTime_BackgroundWorker
 
         Try
             Dim strEmpty As String = ""
-            Dim elementQuery As Xml.Linq.XElement = <code/>
+            Dim elementQuery As XElement = <code/>
             ' DATEADD(hour, DATEDIFF(hour, 0, x), 0) truncates to the hour. The dates CTE counts
             ' depth 0 to 24, giving 25 hourly rows: at 14:37, from 14:00 today back to 14:00
             ' yesterday. The LEFT JOIN makes hours with no runs 0. Style 100 ends in " 2:00PM",

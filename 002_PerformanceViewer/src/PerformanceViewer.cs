@@ -8,7 +8,7 @@ using System.Windows.Forms;
 using System.Threading;
 using System.Xml;
 using DatabaseHealthComponents;
-using PerformanceViewer.Dialogs;
+using AboutBox1 = DatabaseHealth2.AboutBox1;
 
 namespace PerformanceViewer
 {
@@ -85,9 +85,9 @@ namespace PerformanceViewer
         /// </summary>
         private void ConnectDatabase()
         {
-            DatabaseHealthComponents.XmlSettingsFile mysettings = new DatabaseHealthComponents.XmlSettingsFile();
-            this.serverName1 = mysettings.GetValue( "PerformanceViewerLastConnectedDatabase", "", false);
-            this.authType = mysettings.GetValueAsInt("PerformanceViewerLastConnectedAuthType", false);
+            DatabaseHealth2.MyXmlSettingsFile mysettings = new DatabaseHealth2.MyXmlSettingsFile();
+            this.serverName1 = mysettings.GetValue( "PerformanceViewerLastConnectedDatabase", "");
+            this.authType = mysettings.GetValueAsInt("PerformanceViewerLastConnectedAuthType");
 
             DatabaseHealthComponents.ConnectToSqlServer mySQLServer = new DatabaseHealthComponents.ConnectToSqlServer();
      
@@ -109,7 +109,7 @@ namespace PerformanceViewer
             // A user name is only kept for authType 1. The password is never written to settings.
             if (this.authType == 1)
             {
-                this.userName = mysettings.GetValue("PerformanceViewerLastConnectedUserName", "", false);
+                this.userName = mysettings.GetValue("PerformanceViewerLastConnectedUserName", "");
                 mySQLServer.SetUserName(this.userName);
             }
 			
@@ -127,13 +127,13 @@ namespace PerformanceViewer
             this.userName = mySQLServer.GetUserName();
             this.password1 = mySQLServer.GetPassword();
 
-            mysettings.SetValue("PerformanceViewerLastConnectedDatabase", this.serverName1, false);
-            mysettings.SetValue("PerformanceViewerLastConnectedAuthType", this.authType.ToString(), false);
+            mysettings.SetValue("PerformanceViewerLastConnectedDatabase", this.serverName1);
+            mysettings.SetValue("PerformanceViewerLastConnectedAuthType", this.authType.ToString());
             mySQLServer.previousDatabases.Add(this.serverName1);
             mySQLServer.SaveHistoryList(mysettings);
             if (this.authType == 1)
             {
-                mysettings.SetValue("PerformanceViewerLastConnectedUserName", this.userName, false);
+                mysettings.SetValue("PerformanceViewerLastConnectedUserName", this.userName);
             }                
            
             this.Text = "Performance Viewer - " + this.serverName1;

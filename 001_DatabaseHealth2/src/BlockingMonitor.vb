@@ -1,0 +1,3 @@
+Public Class BlockingMonitor
+    Inherits Form
+End Class

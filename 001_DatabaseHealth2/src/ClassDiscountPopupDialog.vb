@@ -1,0 +1,3 @@
+Public Class ClassDiscountPopupDialog
+    Inherits Form
+End Class

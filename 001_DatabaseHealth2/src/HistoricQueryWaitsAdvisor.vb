@@ -1,0 +1,7 @@
+Public Class HistoricQueryWaitsAdvisor
+    Inherits Form
+
+    Public Overloads Function ShowDialog(ByVal dataSource As String, ByVal databaseName As String, ByVal mainForm As MainForm, ByVal query As String, ByVal serverName As String) As DialogResult
+        Throw New NotImplementedException()
+    End Function
+End Class

@@ -1,0 +1,5 @@
+Public Class ImageCompressor
+    Inherits Form
+    Public table As String
+    Public database As Database
+End Class

@@ -1,0 +1,4 @@
+Public Class TempDBFilesAdvisor
+    Inherits Form
+    Public connectString As String
+End Class

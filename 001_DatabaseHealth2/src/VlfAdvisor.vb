@@ -1,0 +1,3 @@
+Public Class VlfAdvisor
+    Inherits Form
+End Class
