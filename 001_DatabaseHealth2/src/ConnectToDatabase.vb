@@ -127,12 +127,12 @@ Public Class ConnectToDatabase
             ' Appends to the existing "|"-separated list and re-encrypts the whole list. The same
             ' server entered twice is stored twice.
             str32 = wrtr.getDatabaseNames + "|" + strDBLoginString
-            Dim tmpEncrypt32 As New SimpleAES("SkiBananas")
+            Dim tmpEncrypt32 As New SimpleAES("ENCRYPTION_PASSPHRASE")
             wrtr.SetValue("DatabaseNames", tmpEncrypt32.EncryptData(str32))
 
         ElseIf m_type = "HistoryDB" Then
             'saving another way.
-            Dim tmpEncrypt33 As New SimpleAES("SkiBananas")
+            Dim tmpEncrypt33 As New SimpleAES("ENCRYPTION_PASSPHRASE")
             ' One entry per instance name, so saving again overwrites it.
             wrtr.SetValue("DBHealthHistory_" + m_instanceName, tmpEncrypt33.EncryptData(strDBLoginString))
 

@@ -175,7 +175,7 @@ End Sub
                         End If
                     End If
                 Next
-                Dim AES As New SimpleAES("YOUR_ENCRYPTION_KEY")
+                Dim AES As New SimpleAES("ENCRYPTION_PASSPHRASE")
                 ' If encryption throws, DatabaseNames is left as it was. Save still runs and
                 ' writes the other settings.
                 Try

@@ -401,7 +401,7 @@ Partial Public Class MainForm
 
                 ' The whole list is encrypted and saved as one value, so every add rewrites all
                 ' stored connections.
-                Dim crypt As New SimpleAES("ENCRYPTION_KEY_PLACEHOLDER")
+                Dim crypt As New SimpleAES("ENCRYPTION_PASSPHRASE")
                 objXML.SetValue("DatabaseNames", crypt.EncryptData(databaseNames))
                 objXML.Save()
 

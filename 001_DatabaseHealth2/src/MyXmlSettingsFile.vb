@@ -287,7 +287,7 @@ Public Class MyXmlSettingsFile
 
     Private Function cleanseXmlNodeName(ByVal settingName As String) As String
         settingName = settingName.Replace(" ", "_")
-        settingName = settingName.Replace(", ", "_")
+        settingName = settingName.Replace(",", "_")
         settingName = settingName.Replace("\", "____")
         Return settingName
     End Function

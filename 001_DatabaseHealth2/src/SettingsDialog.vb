@@ -243,7 +243,7 @@ Public Class SettingsDialog
 
         ' DatabaseNames is stored as the EncryptData output, not as the plain "|" list built
         ' above.
-        tmpDBs = New SimpleAES("ENCRYPTION_KEY_PLACEHOLDER").EncryptData(tmpDBs)
+        tmpDBs = New SimpleAES("ENCRYPTION_PASSPHRASE").EncryptData(tmpDBs)
         settings.SetValue("DatabaseNames", tmpDBs)
         settings.Save()
         ' The main window's tree is reloaded so removed servers disappear there too.
