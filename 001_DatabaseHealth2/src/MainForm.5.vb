@@ -306,6 +306,23 @@ DROP TABLE #VLFInfo ;
             Return
         End Try
 
+        Try
+            ' Connections line chart; its title name is the one Label_Click opens Connections for.
+            If m_realtimeConnectionsForDatabase IsNot Nothing Then m_realtimeConnectionsForDatabase.Dispose()
+            innerPanel = New Panel()
+            LayoutHorizontalPanel(m_currentPanel, innerPanel, m_panelOffset, 80)
+            m_panelOffset += 1
+            addTitleToPanel(innerPanel, "", "DatabaseConnections", 140)
+            m_realtimeConnectionsForDatabase = New RealtimeConnectionsForDatabase()
+            m_realtimeConnectionsForDatabase.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Right
+            innerPanel.Controls.Add(m_realtimeConnectionsForDatabase)
+            setPanelChartPosition(m_realtimeConnectionsForDatabase, innerPanel, 3)
+            AddHandler m_realtimeConnectionsForDatabase.ChartClicked, AddressOf realtimeConnectionsForDatabase_ChartClicked
+            m_realtimeConnectionsForDatabase.StartThreadBackgroundWorker(m_datasourceString + ";database=" + m_databaseName)
+        Catch ex As Exception
+            DebugMessages.Send("Section 3: " + ex.Message)
+        End Try
+
 
         Try
             ' tempdb is not compared with itself.
