@@ -1,0 +1,33 @@
+-- Waits of the instance since it started, by type: type, seconds, count and share in percent.
+-- Idle and background waits are left out.
+WITH Waits AS
+(
+    SELECT wait_type,
+           wait_time_ms / 1000.0 AS WaitSeconds,
+           waiting_tasks_count AS WaitCount,
+           100.0 * wait_time_ms / SUM(wait_time_ms) OVER () AS Percentage
+      FROM sys.dm_os_wait_stats WITH (NOLOCK)
+     WHERE waiting_tasks_count > 0
+       AND wait_type NOT IN (
+           N'BROKER_EVENTHANDLER', N'BROKER_RECEIVE_WAITFOR', N'BROKER_TASK_STOP', N'BROKER_TO_FLUSH',
+           N'BROKER_TRANSMITTER', N'CHECKPOINT_QUEUE', N'CHKPT', N'CLR_AUTO_EVENT', N'CLR_MANUAL_EVENT',
+           N'CLR_SEMAPHORE', N'DIRTY_PAGE_POLL', N'DISPATCHER_QUEUE_SEMAPHORE', N'FSAGENT',
+           N'FT_IFTS_SCHEDULER_IDLE_WAIT', N'FT_IFTSHC_MUTEX', N'HADR_FILESTREAM_IOMGR_IOCOMPLETION',
+           N'HADR_WORK_QUEUE', N'KSOURCE_WAKEUP', N'LAZYWRITER_SLEEP', N'LOGMGR_QUEUE',
+           N'ONDEMAND_TASK_QUEUE', N'QDS_PERSIST_TASK_MAIN_LOOP_SLEEP',
+           N'QDS_CLEANUP_STALE_QUERIES_TASK_MAIN_LOOP_SLEEP', N'REQUEST_FOR_DEADLOCK_SEARCH',
+           N'RESOURCE_QUEUE', N'SERVER_IDLE_CHECK', N'SLEEP_BPOOL_FLUSH', N'SLEEP_DBSTARTUP',
+           N'SLEEP_DCOMSTARTUP', N'SLEEP_MASTERDBREADY', N'SLEEP_MASTERMDREADY', N'SLEEP_MASTERUPGRADED',
+           N'SLEEP_MSDBSTARTUP', N'SLEEP_SYSTEMTASK', N'SLEEP_TASK', N'SLEEP_TEMPDBSTARTUP',
+           N'SNI_HTTP_ACCEPT', N'SP_SERVER_DIAGNOSTICS_SLEEP', N'SQLTRACE_BUFFER_FLUSH',
+           N'SQLTRACE_INCREMENTAL_FLUSH_SLEEP', N'SQLTRACE_WAIT_ENTRIES', N'WAITFOR',
+           N'WAITFOR_TASKSHUTDOWN', N'XE_DISPATCHER_JOIN', N'XE_DISPATCHER_WAIT', N'XE_TIMER_EVENT')
+)
+SELECT TOP 20
+       wait_type AS WaitType,
+       CAST(WaitSeconds AS DECIMAL(16, 2)) AS WaitSeconds,
+       WaitCount,
+       CAST(Percentage AS DECIMAL(5, 2)) AS Percentage
+  FROM Waits
+ ORDER BY WaitSeconds DESC
+OPTION (RECOMPILE); -- DatabaseHealth
