@@ -85,6 +85,8 @@ Public Class InstanceTests
             StartInNewProcess("InstanceTests.AllInstanceButtons", sql.Server)
             Assert.DoesNotContain("AS MemoryMB", sql.Log())
             Assert.DoesNotContain("AS FailedAt", sql.Log())
+            ' The colour thresholds of the Backup Status and CheckDB queries were filled in.
+            Assert.DoesNotContain("<<<", sql.Log())
         End Using
     End Sub
 
