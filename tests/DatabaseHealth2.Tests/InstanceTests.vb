@@ -156,7 +156,7 @@ Public Class InstanceTests
                               main.BeginInvoke(Sub() GetType(ListView).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lv, {e}))
                               Return True
                           End Function)
-                steps.Add(Function(main) queryShown = lv0Query(main))
+                steps.Add(Function(main) queryShown = FirstRowQuery(main))
             End If
         Next
         RunProgram(Sub(f)
@@ -174,7 +174,7 @@ Public Class InstanceTests
     ''' <summary>
     ''' The query text of the list's first row (the popup column is the last one filled).
     ''' </summary>
-    Private Shared Function lv0Query(ByVal main As MainForm) As String
+    Private Shared Function FirstRowQuery(ByVal main As MainForm) As String
         Dim row As ListViewItem = main.m_currentListView.Items(0)
         Return row.SubItems(row.SubItems.Count - 1).Text
     End Function
