@@ -45,7 +45,7 @@ Public Class ServerTests
         Return New SimpleAES("ENCRYPTION_PASSPHRASE").DecryptData(Setting("DatabaseNames"))
     End Function
 
-    Private Shared Sub ConnectFromTheMenu(ByVal server As String)
+    Friend Shared Sub ConnectFromTheMenu(ByVal server As String)
         Dim databases As New List(Of String)
         Dim nodeText As String = ""
         RunProgram(ConnectTo(server), AddressOf TreeShown, ClickMenu(Function(main) main.MenuStrip1, "Connect"),
