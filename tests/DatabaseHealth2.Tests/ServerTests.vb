@@ -20,19 +20,19 @@ Public Class ServerTests
                End Sub
     End Function
 
-    Private Shared Function ServerNode(ByVal main As MainForm) As TreeNode
+    Friend Shared Function ServerNode(ByVal main As MainForm) As TreeNode
         Dim servers As TreeNodeCollection = main.Tree.Nodes("ServerHealth").Nodes
         Return If(servers.Count = 0, Nothing, servers(0))
     End Function
 
-    Private Shared Function ServerMenu(ByVal main As MainForm) As ToolStrip
+    Friend Shared Function ServerMenu(ByVal main As MainForm) As ToolStrip
         Return ServerNode(main).ContextMenuStrip
     End Function
 
     ''' <summary>
     ''' A step waiting for the server's database nodes; their texts go to databases.
     ''' </summary>
-    Private Shared Function DatabasesShown(ByVal databases As List(Of String)) As Func(Of MainForm, Boolean)
+    Friend Shared Function DatabasesShown(ByVal databases As List(Of String)) As Func(Of MainForm, Boolean)
         Return Function(main)
                    If Not TreeShown(main) OrElse ServerNode(main) Is Nothing OrElse ServerNode(main).Nodes.Count < 2 Then Return False
                    databases.Clear()
