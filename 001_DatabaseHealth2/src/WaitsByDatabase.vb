@@ -70,7 +70,7 @@ Public Class WaitsByDatabase
         Try
             While reader.Read
                 rowsRead += 1
-                listView.AddRow(3, rowsRead.ToString, _
+                listView.AddRow(4, rowsRead.ToString, _
                                 reader(0), _
                                 reader(1).ToString, _
                                 Format(reader(3), "0.0"), "", "", "", "", "", "", "", "", "")
@@ -90,14 +90,14 @@ Public Class WaitsByDatabase
     End Sub
 
     ''' <summary>
-    ''' SubItems(1) is the Type column. It is passed twice so a double-click opens the advisor with
-    ''' the same arguments as a chart click.
+    ''' SubItems(1) is the Type column and SubItems(3) the Percent the advisor shows (a wait type
+    ''' there fails the advisor's numeric test); a chart click passes the slice's value, the percent.
     ''' </summary>
     Private Sub ListView_DoubleClick(sender As Object, e As EventArgs)
-        doClickAction(listView.SelectedItems(0).SubItems(1).Text, listView.SelectedItems(0).SubItems(1).Text)
+        doClickAction(listView.SelectedItems(0).SubItems(1).Text, listView.SelectedItems(0).SubItems(3).Text)
     End Sub
 
     Private Sub ChartClicked(ByRef sender As Object, offset As Integer, tooltip As String, name As String)
-        doClickAction(tooltip, name)
+        doClickAction(tooltip, offset.ToString)
     End Sub
 End Class

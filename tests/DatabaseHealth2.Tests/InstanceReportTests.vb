@@ -62,6 +62,9 @@ Public Class InstanceReportTests
                End Function
     End Function
 
+    ''' <summary>
+    ''' The server whose overview is shown, as selecting its tree node sets it.
+    ''' </summary>
     Private Shared Function ServerSelected(ByVal main As MainForm) As Boolean
         main.m_datasourceString = ServerTests.ServerNode(main).Name
         Return True
@@ -182,6 +185,57 @@ Public Class InstanceReportTests
             StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
             StartInNewProcess("InstanceReportTests.InventoryLoginsAndOrphanUsers")
             Assert.Contains("@parameter1 = 'SQL Logins'", sql.Log())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A click on a label of the server overview, which MainForm's Label_Click maps to a report.
+    ''' </summary>
+    Private Shared Function ClickOverview(ByVal labelName As String) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   GetType(MainForm).GetMethod("Label_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main, {New Label With {.Name = labelName}, EventArgs.Empty})
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Sub DrillDowns()
+        Dim r As New Dictionary(Of String, List(Of String))
+        For Each name In {"PlanCache", "Connections", "Reads", "ReadsByQuery", "Writes", "WritesByQuery", "Waits", "OneTime", "NeedsParams"}
+            r(name) = New List(Of String)
+        Next
+        Dim advisor As String = ""
+        RunProgram(Sub(f)
+                       AcceptAsAUser(f)
+                       If TypeOf f Is WaitsAdvisor Then
+                           advisor = CType(f, WaitsAdvisor).LabelWaitType.Text & " " & CType(f, WaitsAdvisor).RichTextBox1.Text
+                           ClickButton(f, "OK_Button")
+                       End If
+                   End Sub,
+                   ServerTests.DatabasesShown(New List(Of String)), AddressOf ServerSelected,
+                   ClickOverview("PlanCache"), Shown(r("PlanCache")), ClickOverview("ServerConnections"), Shown(r("Connections")),
+                   ClickOverview("PageReads"), Shown(r("Reads")), DoubleClickRow("Sales"), Shown(r("ReadsByQuery")),
+                   ClickOverview("PageWrites"), Shown(r("Writes")), DoubleClickRow("Sales"), Shown(r("WritesByQuery")),
+                   ClickOverview("Waits"), Shown(r("Waits")), DoubleClickRow("WRITELOG"), Function(main) advisor <> "",
+                   ClickOverview("OneTime"), Shown(r("OneTime")), ClickOverview("ServerNeedsParams"), Shown(r("NeedsParams")))
+        Assert.Equal({"Sales|3 MB|40|75.00%", "Archive|1 MB|10|25.00%"}, r("PlanCache"))
+        Assert.Equal({"Sales|12", "master|3"}, r("Connections"))
+        Assert.Equal({"Sales|90000"}, r("Reads"))
+        Assert.Equal({"88000|SELECT * FROM dbo.Orders WHERE CustomerId = 7"}, r("ReadsByQuery"))
+        Assert.Equal({"Sales|7000"}, r("Writes"))
+        Assert.Equal({"6500|UPDATE dbo.Orders SET Shipped = 1"}, r("WritesByQuery"))
+        Assert.Equal({"WRITELOG|900.5|60.0", "CXPACKET|600.2|40.0"}, r("Waits"))
+        Assert.StartsWith("60.0% Wait: WRITELOG", advisor)
+        Assert.Contains("Severity:Medium to High", advisor)
+        Assert.Equal({"Sales|250"}, r("OneTime"))
+        Assert.Equal({"Sales|17"}, r("NeedsParams"))
+    End Sub
+
+    <Fact>
+    Public Sub J37_ServerOverviewDrillDowns()
+        Using sql As New StandIn("instancereports.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            StartInNewProcess("InstanceReportTests.DrillDowns")
         End Using
     End Sub
 
