@@ -1,33 +1,35 @@
--- Waits of the instance since it started, by type: type, seconds, count and share in percent.
--- Idle and background waits are left out.
-WITH Waits AS
+-- Waits since the last restart (or clear) by type, idle and background waits left out:
+-- WaitType, WaitSeconds, WaitCount, Percentage (of the waits listed).
+;WITH waits AS
 (
     SELECT wait_type,
-           wait_time_ms / 1000.0 AS WaitSeconds,
-           waiting_tasks_count AS WaitCount,
-           100.0 * wait_time_ms / SUM(wait_time_ms) OVER () AS Percentage
-      FROM sys.dm_os_wait_stats WITH (NOLOCK)
-     WHERE waiting_tasks_count > 0
-       AND wait_type NOT IN (
-           N'BROKER_EVENTHANDLER', N'BROKER_RECEIVE_WAITFOR', N'BROKER_TASK_STOP', N'BROKER_TO_FLUSH',
-           N'BROKER_TRANSMITTER', N'CHECKPOINT_QUEUE', N'CHKPT', N'CLR_AUTO_EVENT', N'CLR_MANUAL_EVENT',
-           N'CLR_SEMAPHORE', N'DIRTY_PAGE_POLL', N'DISPATCHER_QUEUE_SEMAPHORE', N'FSAGENT',
-           N'FT_IFTS_SCHEDULER_IDLE_WAIT', N'FT_IFTSHC_MUTEX', N'HADR_FILESTREAM_IOMGR_IOCOMPLETION',
-           N'HADR_WORK_QUEUE', N'KSOURCE_WAKEUP', N'LAZYWRITER_SLEEP', N'LOGMGR_QUEUE',
-           N'ONDEMAND_TASK_QUEUE', N'QDS_PERSIST_TASK_MAIN_LOOP_SLEEP',
-           N'QDS_CLEANUP_STALE_QUERIES_TASK_MAIN_LOOP_SLEEP', N'REQUEST_FOR_DEADLOCK_SEARCH',
-           N'RESOURCE_QUEUE', N'SERVER_IDLE_CHECK', N'SLEEP_BPOOL_FLUSH', N'SLEEP_DBSTARTUP',
-           N'SLEEP_DCOMSTARTUP', N'SLEEP_MASTERDBREADY', N'SLEEP_MASTERMDREADY', N'SLEEP_MASTERUPGRADED',
-           N'SLEEP_MSDBSTARTUP', N'SLEEP_SYSTEMTASK', N'SLEEP_TASK', N'SLEEP_TEMPDBSTARTUP',
-           N'SNI_HTTP_ACCEPT', N'SP_SERVER_DIAGNOSTICS_SLEEP', N'SQLTRACE_BUFFER_FLUSH',
-           N'SQLTRACE_INCREMENTAL_FLUSH_SLEEP', N'SQLTRACE_WAIT_ENTRIES', N'WAITFOR',
-           N'WAITFOR_TASKSHUTDOWN', N'XE_DISPATCHER_JOIN', N'XE_DISPATCHER_WAIT', N'XE_TIMER_EVENT')
+           wait_time_ms,
+           waiting_tasks_count
+      FROM sys.dm_os_wait_stats
+     WHERE wait_time_ms > 0
+       AND wait_type NOT LIKE 'SLEEP%'
+       AND wait_type NOT LIKE 'BROKER%'
+       AND wait_type NOT LIKE 'XE%'
+       AND wait_type NOT LIKE 'HADR%'
+       AND wait_type NOT LIKE 'PREEMPTIVE_XE%'
+       AND wait_type NOT LIKE 'QDS%'
+       AND wait_type NOT IN ('CHECKPOINT_QUEUE', 'CLR_AUTO_EVENT', 'CLR_MANUAL_EVENT', 'CLR_SEMAPHORE',
+                             'DBMIRROR_DBM_EVENT', 'DBMIRROR_EVENTS_QUEUE', 'DBMIRROR_WORKER_QUEUE',
+                             'DBMIRRORING_CMD', 'DIRTY_PAGE_POLL', 'DISPATCHER_QUEUE_SEMAPHORE',
+                             'FT_IFTS_SCHEDULER_IDLE_WAIT', 'FT_IFTSHC_MUTEX', 'KSOURCE_WAKEUP',
+                             'LAZYWRITER_SLEEP', 'LOGMGR_QUEUE', 'ONDEMAND_TASK_QUEUE',
+                             'PWAIT_ALL_COMPONENTS_INITIALIZED', 'REQUEST_FOR_DEADLOCK_SEARCH',
+                             'RESOURCE_QUEUE', 'SERVER_IDLE_CHECK', 'SNI_HTTP_ACCEPT',
+                             'SP_SERVER_DIAGNOSTICS_SLEEP', 'SQLTRACE_BUFFER_FLUSH',
+                             'SQLTRACE_INCREMENTAL_FLUSH_SLEEP', 'SQLTRACE_WAIT_ENTRIES',
+                             'WAIT_FOR_RESULTS', 'WAITFOR', 'WAITFOR_TASKSHUTDOWN',
+                             'WAIT_XTP_HOST_WAIT', 'WAIT_XTP_OFFLINE_CKPT_NEW_LOG',
+                             'WAIT_XTP_CKPT_CLOSE', 'XE_DISPATCHER_JOIN', 'XE_DISPATCHER_WAIT',
+                             'XE_TIMER_EVENT')
 )
-SELECT TOP 20
-       wait_type AS WaitType,
-       CAST(WaitSeconds AS DECIMAL(16, 2)) AS WaitSeconds,
-       WaitCount,
-       CAST(Percentage AS DECIMAL(5, 2)) AS Percentage
-  FROM Waits
- ORDER BY WaitSeconds DESC
-OPTION (RECOMPILE); -- DatabaseHealth
+SELECT wait_type AS WaitType,
+       CAST(wait_time_ms / 1000.0 AS DECIMAL(18, 1)) AS WaitSeconds,
+       waiting_tasks_count AS WaitCount,
+       CAST(100.0 * wait_time_ms / SUM(wait_time_ms) OVER () AS DECIMAL(5, 2)) AS Percentage
+  FROM waits
+ ORDER BY wait_time_ms DESC; -- DatabaseHealth
