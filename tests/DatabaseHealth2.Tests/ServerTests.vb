@@ -25,14 +25,14 @@ Public Class ServerTests
         Return If(servers.Count = 0, Nothing, servers(0))
     End Function
 
-    Private Shared Function ServerMenu(ByVal main As MainForm) As ToolStrip
+    Friend Shared Function ServerMenu(ByVal main As MainForm) As ToolStrip
         Return ServerNode(main).ContextMenuStrip
     End Function
 
     ''' <summary>
     ''' A step waiting for the server's database nodes; their texts go to databases.
     ''' </summary>
-    Private Shared Function DatabasesShown(ByVal databases As List(Of String)) As Func(Of MainForm, Boolean)
+    Friend Shared Function DatabasesShown(ByVal databases As List(Of String)) As Func(Of MainForm, Boolean)
         Return Function(main)
                    If Not TreeShown(main) OrElse ServerNode(main) Is Nothing OrElse ServerNode(main).Nodes.Count < 2 Then Return False
                    databases.Clear()
@@ -45,7 +45,7 @@ Public Class ServerTests
         Return New SimpleAES("ENCRYPTION_PASSPHRASE").DecryptData(Setting("DatabaseNames"))
     End Function
 
-    Private Shared Sub ConnectFromTheMenu(ByVal server As String)
+    Friend Shared Sub ConnectFromTheMenu(ByVal server As String)
         Dim databases As New List(Of String)
         Dim nodeText As String = ""
         RunProgram(ConnectTo(server), AddressOf TreeShown, ClickMenu(Function(main) main.MenuStrip1, "Connect"),
