@@ -84,7 +84,8 @@ Public Class AppStartupBackground
             Dim update As New CurrentState
             update.LicenseCode = registrationCode
             update.action = "LicenseLevelCheck"
-            update.InstanceLimit = settings.GetCacheLicenseLimit
+            ' Val reads an empty cache (nothing cached yet) as 0, which the receiver turns into a trial.
+            update.InstanceLimit = Val(settings.GetCacheLicenseLimit)
             update.LicenseLevel = settings.GetCacheLicenseLevel()
             update.LicenseExpires = settings.GetCacheLicenseExpires()
             worker.ReportProgress(0, update)

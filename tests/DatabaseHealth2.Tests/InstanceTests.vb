@@ -30,6 +30,15 @@ Public Class InstanceTests
                End Function
     End Function
 
+    ''' <summary>
+    ''' The registration reminder at start leaves the user on the licence page (AcceptAsAUser);
+    ''' from there the user opens the server.
+    ''' </summary>
+    Private Shared Function FromTheLicencePageToTheServer() As Func(Of MainForm, Boolean)()
+        Return {Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+                SelectNode(AddressOf ServerTests.ServerNode)}
+    End Function
+
     Private Shared Sub Dashboard(ByVal server As String)
         Dim stats As New List(Of String)
         RunProgram(AddressOf AcceptAsAUser, ServerTests.DatabasesShown(New List(Of String)),
@@ -92,8 +101,8 @@ Public Class InstanceTests
 
     Private Shared Sub Overview()
         Dim historic As String = "", config As String = "", reports As New List(Of String)
-        RunProgram(AddressOf AcceptAsAUser,
-                   Function(main)
+        Dim steps As New List(Of Func(Of MainForm, Boolean))(FromTheLicencePageToTheServer())
+        steps.Add(Function(main)
                        If main.m_currentPanel Is Nothing OrElse main.m_currentPanel.Name <> "ServerOverview" Then Return False
                        Dim all = Descendants(main.m_currentPanel).ToList()
                        Dim bars = all.OfType(Of StackedBarChart).ToList()
@@ -107,6 +116,7 @@ Public Class InstanceTests
                        reports.AddRange(all.OfType(Of ComboBox).Single().Items.Cast(Of String))
                        Return True
                    End Function)
+        RunProgram(AddressOf AcceptAsAUser, steps.ToArray())
         Assert.Contains("Historic Reporting Not Yet Configured.", historic)
         Assert.Equal("Physical CPUs: 4", config)
         Assert.Contains("What is Active", reports)
@@ -117,7 +127,6 @@ Public Class InstanceTests
         Using sql As New StandIn("instance.data")
             ForgetSettings()
             StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
-            ' With one server the program opens its overview at start.
             StartInNewProcess("InstanceTests.Overview")
         End Using
     End Sub
@@ -125,10 +134,12 @@ Public Class InstanceTests
     Private Shared Sub EveryReport(ByVal server As String)
         Dim config As New ReportsXmlConfig()
         config.Load()
-        Dim refused As Boolean = False, queryShown As String = ""
-        Dim steps As New List(Of Func(Of MainForm, Boolean)) From {
+        Dim refused As Boolean = False, queryShown As String = "", pastStart As Boolean = False
+        Dim steps As New List(Of Func(Of MainForm, Boolean))(FromTheLicencePageToTheServer())
+        steps.AddRange({
             Function(main) main.m_currentPanel IsNot Nothing AndAlso Descendants(main.m_currentPanel).OfType(Of ComboBox).Any(),
             Function(main)
+                pastStart = True
                 Descendants(main.m_currentPanel).OfType(Of ComboBox).Single().SelectedItem = "Connections"
                 Return True
             End Function,
@@ -136,7 +147,7 @@ Public Class InstanceTests
             SelectNode(AddressOf ServerTests.ServerNode),
             Function(main) main.m_currentPanel IsNot Nothing AndAlso Descendants(main.m_currentPanel).OfType(Of Button).Any(Function(b) b.Text = "Backup Status") AndAlso
                            ClickLink(Descendants(main.m_currentPanel).OfType(Of Button).First(Function(b) b.Text = "Backup Status")),
-            ReportShown("Backup Status", server)}
+            ReportShown("Backup Status", server)})
         ' The server menu's "DBCC CheckDB" opens the built-in report; the XML one is the CheckDB
         ' Status button's (J27).
         For Each report As XmlElement In config.getXmlDoc().GetElementsByTagName("Report")
@@ -160,11 +171,14 @@ Public Class InstanceTests
             End If
         Next
         RunProgram(Sub(f)
-                       AcceptAsAUser(f)
-                       If TypeOf f Is ExpiringSoon Then
+                       If TypeOf f Is ExpiringSoon AndAlso pastStart Then
+                           ' A premium report's registration check.
                            refused = True
                            f.BeginInvoke(New Action(AddressOf f.Close))
-                       ElseIf TypeOf f Is genericShowQuery Then
+                       Else
+                           AcceptAsAUser(f)
+                       End If
+                       If TypeOf f Is genericShowQuery Then
                            queryShown = CType(f, genericShowQuery).QueryTextBox.Text
                            ClickButton(f, "Close_Button")
                        End If

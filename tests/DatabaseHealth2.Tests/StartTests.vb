@@ -10,7 +10,7 @@ Public Class StartTests
                                   title = main.Text
                                   Return True
                               End Function)
-        Assert.Equal({"ExpireMessage", "LicenseAgreement"}, seen.Where(Function(n) n <> "MainForm" AndAlso n <> "SplashScreen2"))
+        Assert.Equal({"ExpireMessage", "LicenseAgreement", "ExpiringSoon"}, seen.Where(Function(n) n <> "MainForm" AndAlso n <> "SplashScreen2"))
         Assert.Equal({"Server Health", "Software License"}, rootNodes)
         Assert.Contains("Trial license", title)
         ' My.Application.Info reads the version of the program that runs (here this test host).
@@ -21,7 +21,7 @@ Public Class StartTests
 
     Private Shared Sub SecondStart()
         Dim seen = RunProgram(AddressOf AcceptAsAUser, AddressOf TreeShown)
-        Assert.Equal({"ExpireMessage"}, seen.Where(Function(n) n <> "MainForm" AndAlso n <> "SplashScreen2"))
+        Assert.Equal({"ExpireMessage", "ExpiringSoon"}, seen.Where(Function(n) n <> "MainForm" AndAlso n <> "SplashScreen2"))
     End Sub
 
     <Fact>

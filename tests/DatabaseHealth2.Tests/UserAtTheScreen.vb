@@ -129,16 +129,15 @@ Public Module UserAtTheScreen
                     If Not seenNow.Contains(f.GetType().Name) Then seenNow.Add(f.GetType().Name)
                     If f IsNot main AndAlso f.Visible Then answer(f)
                 Next
-                If (DateTime.Now - started).TotalSeconds > 60 Then
+                If (DateTime.Now - started).TotalSeconds > 60 OrElse (stepIndex = steps.Length AndAlso Application.OpenForms.Count = 1) Then
+                    ' A tick after the last step, with no other window open: that step may have run
+                    ' in the modal loop of a dialog that was still closing, where closing the
+                    ' program hangs it.
                     timer.Stop()
                     main.Close()
-                ElseIf main.Visible AndAlso Application.OpenForms.Count = 1 AndAlso steps(stepIndex)(main) Then
+                ElseIf stepIndex < steps.Length AndAlso main.Visible AndAlso Application.OpenForms.Count = 1 AndAlso steps(stepIndex)(main) Then
                     stepIndex += 1
                     started = DateTime.Now
-                    If stepIndex = steps.Length Then
-                        timer.Stop()
-                        main.Close()
-                    End If
                 End If
             End Sub
         timer.Start()
@@ -160,7 +159,26 @@ Public Module UserAtTheScreen
         ElseIf TypeOf f Is LicenseAgreement Then
             CType(f, LicenseAgreement).LicenseCheckBox.Checked = True
             ClickButton(f, "OK_Button")
+        ElseIf TypeOf f Is ExpiringSoon Then
+            CloseTheRegistrationReminder(f)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' No registration code can be had here, so a second after the reminder closes the program
+    ''' checks again and shows it again. A user closes it and then opens the licence page in the
+    ''' tree, which drops that queued check (Tree_AfterSelect).
+    ''' </summary>
+    Public Sub CloseTheRegistrationReminder(ByVal f As Form)
+        f.BeginInvoke(New Action(AddressOf f.Close))
+        Dim tree As TreeView = Global.DatabaseHealth2.My.MyProject.Forms.MainForm.Tree
+        Dim later As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler later.Tick, Sub()
+                                   later.Dispose()
+                                   tree.SelectedNode = Nothing
+                                   tree.SelectedNode = tree.Nodes("SoftwareLicense")
+                               End Sub
+        later.Start()
     End Sub
 
     ''' <summary>
