@@ -228,7 +228,7 @@ sealed class Connection
     // Appends the answer for one statement; false when the client cancelled it (attention already answered).
     bool Answer(TokenWriter t, string kind, string logText, string matchText, string parameters, bool rpc, bool lastInRequest)
     {
-        var entry = data.Find(matchText);
+        var entry = data.Find(matchText, parameters);
         var sb = new StringBuilder(kind);
         foreach (var line in logText.Split('\n')) sb.Append("\n    ").Append(line.TrimEnd('\r'));
         if (parameters.Length > 0) sb.Append("\n    params: ").Append(parameters);

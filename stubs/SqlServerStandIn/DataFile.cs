@@ -22,7 +22,7 @@ sealed record ErrorReply(int Number, string Message);
 
 sealed class Entry
 {
-    public string Match, Folded;
+    public string Match, Folded, Params;
     public int Line, DelayMs;
     public List<object> Items = new(); // ResultSet, RowsAffected or ErrorReply, answered in order
 }
@@ -50,11 +50,12 @@ sealed class DataFile
 
     public static string Fold(string s) => Regex.Replace(s, @"\s+", " ").Trim().ToLowerInvariant();
 
-    public Entry Find(string text)
+    public Entry Find(string text, string parameters = "")
     {
         Reload();
-        string folded = Fold(text);
-        return entries.FirstOrDefault(e => folded.Contains(e.Folded, StringComparison.Ordinal));
+        string folded = Fold(text), foldedParams = Fold(parameters);
+        return entries.FirstOrDefault(e => folded.Contains(e.Folded, StringComparison.Ordinal)
+                                           && (e.Params == null || foldedParams.Contains(e.Params, StringComparison.Ordinal)));
     }
 
     void Reload()
@@ -109,6 +110,9 @@ sealed class DataFile
                         break;
                     case "delay":
                         cur.DelayMs = int.Parse(rest.Trim(), Inv);
+                        break;
+                    case "params":
+                        cur.Params = Fold(rest);
                         break;
                     default:
                         throw new FormatException($"unknown keyword '{key}'");
