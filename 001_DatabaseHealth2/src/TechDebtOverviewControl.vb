@@ -54,7 +54,8 @@ Public Class TechDebtOverviewControl
         ' The page background is written as #RRGGBB so it matches the panel. For example, R=255,
         ' G=128, B=0 gives "#FF8000".
         Dim htmlContent As String = "<html><head><style>body { background-color: " & hexValue & "; }</style></head><body>" & m_strLanguages.Load("htmlWelcomeToTechnicalDebt") & "</body></html>"
-        WebBrowser1.Document.Write(htmlContent)
+        ' A WebBrowser with no engine (Mono) has no Document: the welcome page then stays empty.
+        If WebBrowser1.Document IsNot Nothing Then WebBrowser1.Document.Write(htmlContent)
     End Sub
     ''' <summary>
     ''' Subitem order must match the ListView1 columns: Score, Debt, Name, Message, Link, then the
