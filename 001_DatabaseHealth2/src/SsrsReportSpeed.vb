@@ -122,8 +122,9 @@ Public Class SsrsReportSpeed
 
     'this is the pass through event
     Private Sub NumbersWithLabels1_ChartClicked(ByRef sender As Object, ByVal X As Int32, ByVal tooltip As String, ByVal name As String) Handles NumbersWithLabels1.ChartClicked
-        ' Re-raised with this control as sender. The series name from the chart is dropped.
-        RaiseEvent ChartClicked(Me, X, tooltip)
+        ' Re-raised with this control as sender. MainForm passes the third argument to SsrsSpeed as
+        ' its filter, which is the bucket name ("1 to 10 sec"), not the tooltip (the count).
+        RaiseEvent ChartClicked(Me, X, name)
     End Sub
 
 

@@ -147,4 +147,110 @@ Public Class QueriesTests
         End Using
     End Sub
 
+    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
+        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
+    End Function
+
+    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
+    End Function
+
+    ''' <summary>
+    ''' The name and value of each point of a chart drawn by NumbersWithLabels or HorizontalBars.
+    ''' </summary>
+    Private Shared Function Points(ByVal chart As Control) As String()
+        Dim count As Integer = CInt(Field(chart, "numColumns"))
+        Dim names() As String = Field(chart, "names"), values() As Double = Field(chart, "chartPoints")
+        Return Enumerable.Range(0, count).Select(Function(i) names(i) & "=" & values(i)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' A step that clicks the picture of the dashboard's chart of type T at x (the fraction of its
+    ''' width), as the mouse delivers it.
+    ''' </summary>
+    Private Shared Function ClickDashboard(Of T As Control)(ByVal x As Double) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim picture As Control = Descendants(main).OfType(Of T)().First().Controls.Find("PictureBox1", True)(0)
+                   Dim onClick As MethodInfo = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+                   main.BeginInvoke(New Action(Sub() onClick.Invoke(picture, {New MouseEventArgs(MouseButtons.Left, 1, CInt(picture.Width * x), 5, 0)})))
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function OpenSales(ByVal main As MainForm) As Boolean
+        main.Tree.SelectedNode = Nothing
+        main.Tree.SelectedNode = ServerTests.ServerNode(main).Nodes("Sales")
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A step waiting for the four SSRS dashboards of the overview to be drawn; what they show
+    ''' goes to shown (overview numbers, report speeds, users, hours of the last 24).
+    ''' </summary>
+    Private Shared Function DashboardsShown(ByVal shown As List(Of String())) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim all As List(Of Control) = Descendants(main).ToList()
+                   If all.OfType(Of SsrsOverviewNumbers).Count = 0 OrElse all.OfType(Of SsrsReportSpeed).Count = 0 OrElse
+                      all.OfType(Of ssrsUsers).Count = 0 OrElse all.OfType(Of SsrsByTime).Count = 0 Then Return False
+                   Dim byTime As StackedBarChart = all.OfType(Of SsrsByTime).First().StackedBarChart1
+                   Dim now As String()() = {Points(all.OfType(Of SsrsOverviewNumbers).First().NumbersWithLabels1),
+                                            Points(all.OfType(Of SsrsReportSpeed).First().NumbersWithLabels1),
+                                            Points(all.OfType(Of ssrsUsers).First().HorizontalBars1),
+                                            CType(Field(byTime, "xAxisText"), String()).Take(CInt(Field(byTime, "numColumns"))).ToArray()}
+                   If now(0).Length < 5 OrElse now(1).Length < 5 OrElse now(2).Length < 2 OrElse now(3).Length < 2 Then Return False
+                   shown.Clear()
+                   shown.AddRange(now)
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A row without its date cell: dates show in the culture of the machine.
+    ''' </summary>
+    Private Shared Function WithoutDate(ByVal row As String, ByVal dateCell As Integer) As String
+        Dim cells As List(Of String) = row.Split("|"c).ToList()
+        cells.RemoveAt(dateCell)
+        Return String.Join("|", cells)
+    End Function
+
+    Private Shared Sub SsrsDashboards()
+        Dim dashboards As New List(Of String()), again As New List(Of String()), r As New Dictionary(Of String, List(Of String))
+        For Each name In {"Recent", "Users", "Speed"}
+            r(name) = New List(Of String)
+        Next
+        Dim speedTitle As String = ""
+        RunProgram(AddressOf AcceptAsAUser, ServerTests.DatabasesShown(New List(Of String)),
+                   AddressOf OpenSales, DashboardsShown(dashboards),
+                   ClickDashboard(Of SsrsByTime)(0.5), Shown("SSRS Reports Run (last 24 hours) for Sales", r("Recent")),
+                   AddressOf OpenSales, DashboardsShown(again),
+                   ClickDashboard(Of ssrsUsers)(0.5), Shown("SSRS Report Users for Sales", r("Users")),
+                   AddressOf OpenSales, DashboardsShown(again),
+                   ClickDashboard(Of SsrsReportSpeed)(0.7),
+                   Function(main)
+                       speedTitle = main.GenericPageTitle.Text
+                       Return Shown(speedTitle, r("Speed"))(main) AndAlso speedTitle.StartsWith("SSRS Report Speed for ")
+                   End Function)
+        Assert.Equal({"All Reports=20", "Run Last 90 Days=12", "Run Last 30 Days=9", "Run Last 7 Days=5", "Run Last 24 Hours=2"}, dashboards(0))
+        ' Report counts by their average run time.
+        Assert.Equal({"> 10 min=0", "1 to 10 min=0", "10 to 60 sec=0", "1 to 10 sec=1", "< 1 sec=1"}, dashboards(1))
+        Assert.Equal({"CORP\ann=4", "CORP\bob=1"}, dashboards(2))
+        Assert.Equal({"8AM", "9AM"}, dashboards(3))
+        Assert.Equal({"Sales by Region|/Sales/Sales by Region|CORP\ann|1200|300|500|rsSuccess|20480|150", "Stock|/Stock|CORP\bob|100|50|50|rsSuccess|4096|12"},
+                     r("Recent").Select(Function(row) WithoutDate(row, 3)))
+        Assert.Equal({"CORP\ann|4", "CORP\bob|1"}, r("Users").Select(Function(row) WithoutDate(row, 2)))
+        Assert.Equal({"Sales by Region|/Sales/Sales by Region|0:02.00|0:03.50|0:08.00|4"}, r("Speed"))
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J42_SsrsDashboardsOfAReportServerDatabaseAndTheirDrillDowns()
+        Using sql As New StandIn("queries.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            StartInNewProcess("QueriesTests.SsrsDashboards")
+            ' The clicked bar of the report speeds is the filter of the list it opens.
+            Assert.Contains("HAVING AVG(l.TimeDataRetrieval + l.TimeProcessing + l.TimeRendering) / 1000.0 BETWEEN 1 AND 9.99999", sql.Log())
+        End Using
+    End Sub
+
 End Class
