@@ -530,8 +530,8 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
 
     End Sub
     Private Sub StatisticsListView_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' Passes database, table, row mod count and row count from the selected row.
-        StatisticsAdvisor.ShowDialog(New Database(m_datasourceString, m_databaseName), m_currentListView.SelectedItems(0).Text, m_currentListView.SelectedItems(0).SubItems(1).Text, m_currentListView.SelectedItems(0).SubItems(6).Text, m_currentListView.SelectedItems(0).SubItems(4).Text)
+        ' Passes table, index, statistic state and row count from the selected row.
+        StatisticsAdvisor.ShowDialog(New Database(m_datasourceString, m_databaseName), m_currentListView.SelectedItems(0).SubItems(1).Text, m_currentListView.SelectedItems(0).SubItems(2).Text, m_currentListView.SelectedItems(0).SubItems(7).Text, m_currentListView.SelectedItems(0).SubItems(4).Text)
         ' The panel is reloaded after the dialog closes so changes made there show.
         showStatisticsPanel()
     End Sub
