@@ -86,8 +86,8 @@ Public Class ImageCompressor
                         picture.Save(output, jpeg, quality)
                         smaller = output.ToArray()
                     End Using
-                Catch ex As ArgumentException
-                    ' Not a picture.
+                Catch ex As Exception
+                    ' Not a picture (GDI+ throws ArgumentException, Mono's may throw others).
                     Continue While
                 End Try
                 images += 1
