@@ -194,4 +194,147 @@ Public Class TablesAndBackupsTests
         End Using
     End Sub
 
+    Private Shared Sub TempDBFiles()
+        Dim files As New List(Of String), advisorFiles As New List(Of String)
+        Dim advice As String = ""
+        Dim chart As HorizontalBars = Nothing
+        RunProgram(Sub(f)
+                       AcceptAsAUser(f)
+                       Dim advisor = TryCast(f, TempDBFilesAdvisor)
+                       If advisor IsNot Nothing Then
+                           advisorFiles.AddRange(advisor.FilesListView.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
+                           advice = advisor.RecommendationTextBox.Text
+                           ClickButton(f, "OK_Button")
+                       End If
+                   End Sub,
+                   OpenPage("tempdb", "RealTime", "Files").Concat({
+                   Shown("Files for tempdb", files),
+                   Function(main) Assign(chart, main.Controls.OfType(Of HorizontalBars)().FirstOrDefault()) IsNot Nothing,
+                   RightClickRow("D:\Data\tempdb.mdf", "Manage TempDB Files"),
+                   Function(main) advice <> ""}).ToArray())
+        Assert.Equal({"1|Database|8 MB|500ms|99|5.0ms|100ms|9|10.0ms|600ms|108|5.5ms|D:\Data\tempdb.mdf",
+                      "2|Txn Log|2 MB|10ms|9|1.0ms|200ms|19|10.0ms|210ms|28|7.2ms|D:\Log\templog.ldf"}, files)
+        Assert.Equal({"tempdev|ROWS|8 MB|64 MB|D:\Data\tempdb.mdf", "templog|LOG|2 MB|10%|D:\Log\templog.ldf"}, advisorFiles)
+        Assert.Equal("TempDB has 1 data file(s) for 4 logical processor(s). Add 3 data file(s), so there are 4.", advice)
+        ' The menu item still tells the user it is not finished before it opens the advisor.
+        Assert.Equal({"Not Yet Implemented."}, Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J50_FilesForTheDatabaseAndTheTempDBFilesAdvisor()
+        Using sql As New StandIn("tables.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            StartInNewProcess("TablesAndBackupsTests.TempDBFiles")
+        End Using
+    End Sub
+
+    Private Shared Sub TablePages()
+        Dim triggers As New List(Of String), identity As New List(Of String), bigClustered As New List(Of String)
+        Dim unclustered As New List(Of String), partitioned As New List(Of String), partitions As New List(Of String)
+        Dim partitionLabels As String = ""
+        Dim open As Func(Of String, Func(Of MainForm, Boolean)) =
+            Function(name) Function(main)
+                               main.Tree.SelectedNode = ServerTests.ServerNode(main).Nodes("Sales").Nodes("RealTime").Nodes(name)
+                               Return True
+                           End Function
+        RunProgram(Sub(f)
+                       AcceptAsAUser(f)
+                       Dim advisor = TryCast(f, PartitionedTableAdvisor)
+                       If advisor IsNot Nothing Then
+                           partitions.AddRange(advisor.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
+                           partitionLabels = advisor.Label1.Text & " / " & advisor.Label2.Text
+                           ClickButton(f, "OK_Button")
+                       End If
+                   End Sub,
+                   OpenPage("Sales", "RealTime", "TablesWithTriggers").Concat({
+                   Shown("Tables With Triggers for Sales", triggers),
+                   open("IdentityColumnUsage"), Shown("Identity Column Usage for Sales", identity),
+                   Function(main)
+                       main.Tree.SelectedNode = ServerTests.ServerNode(main).Nodes("Sales").Nodes("RealTime").Nodes("Indexing").Nodes("BigClustered")
+                       Return True
+                   End Function,
+                   Shown("Big Clustered Indexes (filtered greater than 1000 rows) for Sales", bigClustered),
+                   Function(main)
+                       main.Tree.SelectedNode = ServerTests.ServerNode(main).Nodes("Sales").Nodes("RealTime").Nodes("Indexing").Nodes("UnclusteredTables")
+                       Return True
+                   End Function,
+                   Shown("Unclustered Tables for Sales", unclustered),
+                   open("PartitionedTables"), Shown("Partitioned Tables for Sales", partitioned),
+                   DoubleClickRow("[dbo].[Sales2026]"),
+                   Function(main) partitions.Count > 0}).ToArray())
+        Assert.Equal({"1|dbo|Orders|2|[dbo].[Orders]"}, triggers)
+        Assert.Equal({"1|75.00|dbo|Log|LogId|24575", "2|0.00|dbo|Orders|OrderId|1000"}, identity)
+        Assert.Equal({"1|36|[dbo].[Orders]|CIX_Orders|5000|OrderGuid, OrderDate"}, bigClustered)
+        Assert.Equal({"1|dbo|Staging|300|[dbo].[Staging]"}, unclustered)
+        Assert.Equal({"1|1001|[dbo].[Sales2026]|3|SaleDate"}, partitioned)
+        Assert.Equal({"1|100|25%||" & New DateTime(2026, 1, 1).ToString() & "|PRIMARY",
+                      "2|300|75%|" & New DateTime(2026, 1, 1).ToString() & "||PRIMARY"}, partitions)
+        Assert.Equal("Partition details for [dbo].[Sales2026]                               Partition key: SaleDate / Partition Function: pfSaleDate", partitionLabels)
+    End Sub
+
+    <Fact>
+    Public Sub J51_TriggersIdentityColumnsBigClusteredUnclusteredAndPartitionedTables()
+        Using sql As New StandIn("tables.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            Dim settings As New MyXmlSettingsFile()
+            settings.Reload()
+            settings.SetValue("MinRowsClusteredIndexes", "1000")
+            settings.Save()
+            StartInNewProcess("TablesAndBackupsTests.TablePages")
+            ' The setting reaches the big clustered indexes query as its parameter.
+            Assert.Matches("HAVING SUM\(c.max_length\) > 8[^=]*params: @parameter1='1000'", sql.Log())
+        End Using
+    End Sub
+
+    Private Shared Sub Backups()
+        Dim all As New List(Of String)
+        Dim advice As String = "", verified As String = ""
+        ' The backup chart (System.Windows.Forms.DataVisualization), read late bound.
+        Dim chart As Object = Nothing
+        RunProgram(Sub(f)
+                       AcceptAsAUser(f)
+                       Dim advisor = TryCast(f, BackupAdvisor)
+                       If advisor IsNot Nothing Then
+                           If advisor.ResultLabel.Text = "" Then
+                               advice = advisor.FileNameLabel.Text & " " & advisor.BackupTypeLabel.Text & vbCrLf & advisor.RecommendationTextBox.Text
+                               ClickButton(f, "VerifyButton")
+                           ElseIf advisor.ResultLabel.Text <> "Verifying ..." Then
+                               verified = advisor.ResultLabel.Text
+                               ClickButton(f, "OK_Button")
+                           End If
+                       End If
+                   End Sub,
+                   OpenPage("Sales", "RealTime", "Backups").Concat({
+                   Shown("Backups for Sales", all),
+                   Function(main) Assign(Of Object)(chart, main.Controls("Chart1")) IsNot Nothing,
+                   Function(main)
+                       main.FilterComboBox.SelectedItem = "Log"
+                       Return True
+                   End Function,
+                   Function(main) CStr(chart.Titles(0).Text).StartsWith("Log "),
+                   DoubleClickRow("D:\Backup\Sales_full.bak"),
+                   Function(main) verified <> ""}).ToArray())
+        Assert.Equal({"2026-12-15 09:45:00|2026-12-15 09:45:05|5s|5 MB|2 MB|40.0%|Log||D:\Backup\Sales_log.trn",
+                      "2026-12-15 02:00:00|2026-12-15 02:01:40|1m 40s|100 MB|50 MB|50.0%|Full|nightly|D:\Backup\Sales_full.bak"}, all)
+        Assert.Equal("Log Backups Over Time in MB", CStr(chart.Titles(0).Text))
+        Assert.Equal("D:\Backup\Sales_full.bak Full" & vbCrLf & "A full backup", advice.Substring(0, 40))
+        Assert.Contains("RESTORE DATABASE [Sales] FROM DISK = N'D:\Backup\Sales_full.bak' WITH NORECOVERY;", advice)
+        Assert.Equal("The backup set is valid.", verified)
+    End Sub
+
+    <Fact>
+    Public Sub J55_BackupsTheirFilterAndTheBackupAdvisor()
+        Using sql As New StandIn("tables.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            StartInNewProcess("TablesAndBackupsTests.Backups")
+            Dim log As String = sql.Log()
+            Assert.Matches("backupmediafamily[^=]*params: @dbName='Sales', @type='All'", log)
+            Assert.Matches("backupmediafamily[^=]*params: @dbName='Sales', @type='L'", log)
+            Assert.Matches("RESTORE VERIFYONLY FROM DISK = @fileName[^=]*params: @fileName=N'D:\\Backup\\Sales_full\.bak'", log)
+        End Using
+    End Sub
+
 End Class
