@@ -121,6 +121,7 @@ Public Class TablesAndBackupsTests
         Assert.EndsWith("|5000|Looking Fine|10|99", all(0))
         Assert.Equal("use [Sales];" & vbCrLf & "UPDATE STATISTICS [dbo].[Customers];" & vbLf & "UPDATE STATISTICS [dbo].[Orders];" & vbLf, scripts(0))
         Assert.Equal("USE [Archive];" & vbLf & "EXEC sp_updatestats;" & vbLf & "USE [Sales];" & vbLf & "EXEC sp_updatestats;" & vbLf, scripts(1))
+        Assert.Empty(Messages)
     End Sub
 
     <Fact>
@@ -174,6 +175,7 @@ Public Class TablesAndBackupsTests
         Assert.Equal({"Id|1000 bytes|25.00", "Picture|2.93 KB|75.00"}, columnSizes)
         Assert.Equal({"1|[dbo].[Photos]|2|150.5 MB|0.0%|0.0%|50.0%|50.0%"}, images)
         Assert.Matches("^\[dbo\]\.\[Photos\] Picture: 1 of 1 images compressed, .* saved\.$", compressed)
+        Assert.Empty(Messages)
     End Sub
 
     Private Shared Function Assign(Of T)(ByRef target As T, ByVal value As T) As T
@@ -197,7 +199,6 @@ Public Class TablesAndBackupsTests
     Private Shared Sub TempDBFiles()
         Dim files As New List(Of String), advisorFiles As New List(Of String)
         Dim advice As String = ""
-        Dim chart As HorizontalBars = Nothing
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
                        Dim advisor = TryCast(f, TempDBFilesAdvisor)
@@ -209,7 +210,7 @@ Public Class TablesAndBackupsTests
                    End Sub,
                    OpenPage("tempdb", "RealTime", "Files").Concat({
                    Shown("Files for tempdb", files),
-                   Function(main) Assign(chart, main.Controls.OfType(Of HorizontalBars)().FirstOrDefault()) IsNot Nothing,
+                   Function(main) main.Controls.OfType(Of HorizontalBars)().Any(),
                    RightClickRow("D:\Data\tempdb.mdf", "Manage TempDB Files"),
                    Function(main) advice <> ""}).ToArray())
         Assert.Equal({"1|Database|8 MB|500ms|99|5.0ms|100ms|9|10.0ms|600ms|108|5.5ms|D:\Data\tempdb.mdf",
@@ -271,6 +272,7 @@ Public Class TablesAndBackupsTests
         Assert.Equal({"1|100|25%||" & New DateTime(2026, 1, 1).ToString() & "|PRIMARY",
                       "2|300|75%|" & New DateTime(2026, 1, 1).ToString() & "||PRIMARY"}, partitions)
         Assert.Equal("Partition details for [dbo].[Sales2026]                               Partition key: SaleDate / Partition Function: pfSaleDate", partitionLabels)
+        Assert.Empty(Messages)
     End Sub
 
     <Fact>
@@ -322,6 +324,7 @@ Public Class TablesAndBackupsTests
         Assert.Equal("D:\Backup\Sales_full.bak Full" & vbCrLf & "A full backup", advice.Substring(0, 40))
         Assert.Contains("RESTORE DATABASE [Sales] FROM DISK = N'D:\Backup\Sales_full.bak' WITH NORECOVERY;", advice)
         Assert.Equal("The backup set is valid.", verified)
+        Assert.Empty(Messages)
     End Sub
 
     ''' <summary>

@@ -6,7 +6,7 @@ SELECT bs.backup_start_date AS StartTime,
        DATEDIFF(SECOND, bs.backup_start_date, bs.backup_finish_date) AS DurationSeconds,
        CAST(bs.backup_size AS BIGINT) AS BackupSize,
        CAST(ISNULL(bs.compressed_backup_size, bs.backup_size) AS BIGINT) AS CompressedSize,
-       CAST(ISNULL(bs.compressed_backup_size, bs.backup_size) * 100.0 / NULLIF(bs.backup_size, 0) AS DECIMAL(5, 1)) AS Ratio,
+       CAST(ISNULL(ISNULL(bs.compressed_backup_size, bs.backup_size) * 100.0 / NULLIF(bs.backup_size, 0), 100) AS DECIMAL(5, 1)) AS Ratio,
        CASE bs.[type] WHEN 'D' THEN 'Full'
                       WHEN 'I' THEN 'Differential'
                       WHEN 'L' THEN 'Log'
