@@ -1,0 +1,50 @@
+-- Errors are written to ErrorLog with the procedure name (ErrorLog.ProcName).
+CREATE PROCEDURE [dbo].[dbHealthWaitsForOneInstance]
+  @LinkedServer [nvarchar] (4000),
+  @iMonitorID as INT
+AS
+BEGIN
+	SET NOCOUNT ON;
+	BEGIN TRY
+	DECLARE @thisServerName AS VARCHAR(1024);
+		SELECT @thisServerName = CONVERT(VARCHAR(1024), SERVERPROPERTY('servername'));
+		IF UPPER(@thisServerName) = UPPER(@LinkedServer)
+		BEGIN
+			INSERT INTO [dbo].[waits] ([iMonitorID], [query], [loginname], [dbname], [hostname], [programname],
+			       [the_spid], [wait_type], [last_wait_type], [waittime], [blocked], [start_time], [query_plan_hash])
+			SELECT @iMonitorID, x.*
+			  FROM (
+			SELECT CAST(t.text AS NVARCHAR(MAX)) AS query, RTRIM(p.loginame) AS loginname, DB_NAME(p.dbid) AS dbname,
+			       RTRIM(p.hostname) AS hostname, RTRIM(p.program_name) AS programname, p.spid AS the_spid,
+			       CAST(p.waittype AS smallint) AS wait_type, RTRIM(p.lastwaittype) AS last_wait_type,
+			       p.waittime, p.blocked,
+			       r.start_time, r.query_plan_hash
+			  FROM master.sys.sysprocesses p
+			  LEFT JOIN sys.dm_exec_requests r ON r.session_id = p.spid
+			 CROSS APPLY sys.dm_exec_sql_text(p.sql_handle) t
+			 WHERE p.spid > 50 AND p.spid <> @@SPID AND p.waittime > 0
+			) x;
+		END
+		ELSE
+		BEGIN
+			DECLARE @sql AS NVARCHAR(MAX);
+			SET @sql = N'INSERT INTO [dbo].[waits] ([iMonitorID], [query], [loginname], [dbname], [hostname], [programname],
+			       [the_spid], [wait_type], [last_wait_type], [waittime], [blocked], [start_time], [query_plan_hash])
+			SELECT @iMonitorID, x.* FROM OPENQUERY(' + QUOTENAME(@LinkedServer) + N', ''SELECT CAST(t.text AS NVARCHAR(MAX)) AS query, RTRIM(p.loginame) AS loginname, DB_NAME(p.dbid) AS dbname,
+			       RTRIM(p.hostname) AS hostname, RTRIM(p.program_name) AS programname, p.spid AS the_spid,
+			       CAST(p.waittype AS smallint) AS wait_type, RTRIM(p.lastwaittype) AS last_wait_type,
+			       p.waittime, p.blocked,
+			       r.start_time, r.query_plan_hash
+			  FROM master.sys.sysprocesses p
+			  LEFT JOIN sys.dm_exec_requests r ON r.session_id = p.spid
+			 CROSS APPLY sys.dm_exec_sql_text(p.sql_handle) t
+			 WHERE p.spid > 50 AND p.spid <> @@SPID AND p.waittime > 0'') x;';
+			EXEC sp_executesql @sql, N'@iMonitorID INT', @iMonitorID = @iMonitorID;
+		END
+	END TRY
+	BEGIN CATCH
+		INSERT INTO [dbo].[ErrorLog] ([logTime], [iMonitorID], [ErrorNumber], [ErrorMessage], [ProcName])
+		VALUES (getdate(), @iMonitorID, ERROR_NUMBER(), ERROR_MESSAGE(), OBJECT_NAME(@@PROCID));
+	END CATCH
+END
+-- DatabaseHealth

@@ -1,0 +1,11 @@
+-- Keeps as many days as the HistoricRetentionDays setting.
+CREATE PROCEDURE [dbo].[dbHealthHistoryCleanupCacheHitRatio]
+AS
+BEGIN
+	SET NOCOUNT ON;
+	DECLARE @days AS INT;
+	SELECT @days = CAST([Value] AS INT) FROM [dbo].[Settings] WHERE [Name] = 'HistoricRetentionDays';
+	SET @days = ISNULL(@days, 365);
+	DELETE TOP (10000) FROM [dbo].[CacheHitRatio] WHERE [logTime] < DATEADD(day, 0 - @days, getdate());
+END
+-- DatabaseHealth

@@ -1,0 +1,3 @@
+CREATE NONCLUSTERED INDEX [waitsNormalizediMonitorIdLogTime] ON [dbo].[waitsNormalized]
+( [iMonitorID] ASC, [logTime] ASC ) INCLUDE ([waittime], [dbname]);
+-- DatabaseHealth
