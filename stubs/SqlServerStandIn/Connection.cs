@@ -172,7 +172,7 @@ sealed class Connection
         int start = SkipAllHeaders(body);
         string text = Encoding.Unicode.GetString(body, start, body.Length - start);
         var t = new TokenWriter();
-        if (Answer(t, "batch", text, text, "", false, true)) Send(TabularResult, t.ToArray());
+        if (Answer(t, "batch", text, text, "", false, true, Array.Empty<(string, object)>())) Send(TabularResult, t.ToArray());
     }
 
     void Rpc(byte[] body)
@@ -218,7 +218,7 @@ sealed class Connection
                 text = (name + " " + Join(parameters)).Trim();
                 logged = "";
             }
-            if (!Answer(t, kind, text, text, logged + problem, true, last)) return;
+            if (!Answer(t, kind, text, text, logged + problem, true, last, parameters)) return;
         }
         Send(TabularResult, t.ToArray());
     }
@@ -226,9 +226,11 @@ sealed class Connection
     static string ProcName(int procId) => procId < ProcNames.Length ? ProcNames[procId] : $"proc#{procId}";
 
     // Appends the answer for one statement; false when the client cancelled it (attention already answered).
-    bool Answer(TokenWriter t, string kind, string logText, string matchText, string parameters, bool rpc, bool lastInRequest)
+    bool Answer(TokenWriter t, string kind, string logText, string matchText, string parameters, bool rpc, bool lastInRequest,
+        IEnumerable<(string name, object value)> values)
     {
         var entry = data.Find(matchText);
+        data.Keep(entry, values);
         var sb = new StringBuilder(kind);
         foreach (var line in logText.Split('\n')) sb.Append("\n    ").Append(line.TrimEnd('\r'));
         if (parameters.Length > 0) sb.Append("\n    params: ").Append(parameters);
@@ -249,8 +251,9 @@ sealed class Connection
             {
                 case ResultSet rs:
                     t.ColMetadata(rs.Columns);
-                    foreach (var row in rs.Rows) t.Row(rs.Columns, row);
-                    t.Done(doneToken, DoneCount | more, 0xC1, rs.Rows.Count); // 0xC1: SELECT
+                    var rows = rs.Rows.Select(data.Fill).Where(row => row != null).ToList();
+                    foreach (var row in rows) t.Row(rs.Columns, row);
+                    t.Done(doneToken, DoneCount | more, 0xC1, rows.Count); // 0xC1: SELECT
                     break;
                 case RowsAffected ra:
                     t.Done(doneToken, DoneCount | more, 0, ra.Count);

@@ -24,6 +24,7 @@ sealed class Entry
 {
     public string Match, Folded;
     public int Line, DelayMs;
+    public string Remember; // a parameter name (remember: @name) whose value this entry stores
     public List<object> Items = new(); // ResultSet, RowsAffected or ErrorReply, answered in order
 }
 
@@ -40,6 +41,36 @@ sealed class DataFile
     readonly object gate = new();
     DateTime loadedStamp = DateTime.MinValue;
     List<Entry> entries = new();
+    readonly Dictionary<string, string> memory = new(StringComparer.OrdinalIgnoreCase);
+
+    // remember: keeps a parameter's value for the rest of the run; a row value {@name} is that value,
+    // and a row naming a value not yet kept is left out.
+    public void Keep(Entry entry, IEnumerable<(string name, object value)> parameters)
+    {
+        if (entry?.Remember == null) return;
+        foreach (var p in parameters)
+            if (string.Equals(p.name, entry.Remember, StringComparison.OrdinalIgnoreCase))
+                lock (memory) memory[p.name] = Convert.ToString(p.value, Inv);
+    }
+
+    public object[] Fill(object[] row)
+    {
+        var filled = (object[])row.Clone();
+        for (int i = 0; i < filled.Length; i++)
+        {
+            if (filled[i] is not string s || !s.Contains("{@")) continue;
+            bool missing = false;
+            lock (memory)
+                filled[i] = Regex.Replace(s, @"\{(@\w+)\}", m =>
+                {
+                    if (memory.TryGetValue(m.Groups[1].Value, out var v)) return v;
+                    missing = true;
+                    return "";
+                });
+            if (missing) return null;
+        }
+        return filled;
+    }
 
     public DataFile(string path, Log log)
     {
@@ -106,6 +137,9 @@ sealed class DataFile
                     case "error":
                         var parts = rest.Split('|', 2);
                         cur.Items.Add(new ErrorReply(int.Parse(parts[0].Trim(), Inv), parts.Length > 1 ? Unescape(parts[1].Trim()) : "error"));
+                        break;
+                    case "remember":
+                        cur.Remember = rest.Trim();
                         break;
                     case "delay":
                         cur.DelayMs = int.Parse(rest.Trim(), Inv);
