@@ -78,7 +78,7 @@ Public Class HistoricSetupTests
         Dim steps As New List(Of Func(Of MainForm, Boolean))(ToTheHistoricPanel())
         steps.Add(Function(main)
                       Dim label = Descendants(main.m_currentPanel).First(Function(c) c.Text = "Historic Reporting Not Yet Configured.")
-                      main.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(label, {EventArgs.Empty}))
+                      main.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(label, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)}))
                       Return True
                   End Function)
         steps.Add(Function(main) phase = 2)
@@ -149,6 +149,12 @@ Public Class HistoricSetupTests
             ' the last monitor procedure before 995.
             Assert.True(log.IndexOf("CREATE TABLE [dbo].[CPU]") < log.IndexOf("N'1.99.3.203'"))
             Assert.True(log.IndexOf("(dbHealthHistoryNormalizeData) and runs all cleanups through dbHealthHistoryCleanupAll.") < log.IndexOf("N'995'"))
+            ' Every script of the upgrade steps was sent (the set-up dialog's own ones are not steps).
+            For Each script In GetType(Global.DatabaseHealth2.My.Resources.Resources).GetProperties(BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public)
+                If Not Regex.IsMatch(script.Name, "^tsql(HistoricDB|History|dbHealth)") OrElse {"tsqlHistoricDBCreateTables", "tsqlHistoricDBCreateJob", "tsqlHistoricDBCreateSproc2", "tsqlHistoricDBCreateSproc3"}.Contains(script.Name) Then Continue For
+                Dim text As String = CStr(script.GetValue(Nothing))
+                If text IsNot Nothing Then Assert.Contains("    " & text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0), log)
+            Next
 
             ' A database left at 1040 by an older program gets only the steps above it.
             SaveTheHistoricConnection(sql.Server, older.Server)
@@ -199,20 +205,23 @@ Public Class HistoricSetupTests
         Dim phase As Integer = 0, listed As String = ""
         Dim steps As New List(Of Func(Of MainForm, Boolean))(ToTheHistoricPanel())
         steps.Add(ClickMenu(Function(main) main.MenuStrip1, "Application Settings"))
-        steps.Add(Function(main) phase = 3)
+        steps.Add(Function(main) phase = 4)
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
                        Dim dialog = TryCast(f, SettingsDialog)
                        If dialog Is Nothing OrElse dialog.lbHistoricDBs.Items.Count < 2 Then Return
                        Select Case phase
                            Case 0
+                               ' The dialog opens on Product Registration (no code); the user goes to the historic tab.
                                listed = String.Join(", ", dialog.lbHistoricDBs.Items.Cast(Of String))
+                               dialog.TabControl1.SelectedTab = CType(dialog.lbHistoricDBs.Parent, TabPage)
+                           Case 1
                                dialog.lbHistoricDBs.SelectedIndex = 0
                                ClickButton(f, "btnRemoveHistoricMonitor")
-                           Case 1
+                           Case 2
                                dialog.lbHistoricDBs.SelectedIndex = 1
                                ClickButton(f, "btnRemoveHistoricMonitor")
-                           Case 2
+                           Case 3
                                dialog.tbHistoricRetentionTime.Text = "90"
                                ClickButton(f, "OK_Button")
                        End Select

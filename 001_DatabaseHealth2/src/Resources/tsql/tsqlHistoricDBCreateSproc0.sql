@@ -1,5 +1,5 @@
-CREATE FUNCTION [dbo].[SplitConnectString] (@connectString VARCHAR(1024))
 -- Splits "key=value;key=value" into rows keyName, keyValue.
+CREATE FUNCTION [dbo].[SplitConnectString] (@connectString VARCHAR(1024))
 RETURNS TABLE
 AS
 RETURN
