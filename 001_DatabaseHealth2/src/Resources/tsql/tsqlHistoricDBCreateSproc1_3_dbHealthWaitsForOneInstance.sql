@@ -6,7 +6,7 @@ AS
 BEGIN
 	SET NOCOUNT ON;
 	BEGIN TRY
-	DECLARE @thisServerName AS VARCHAR(1024);
+		DECLARE @thisServerName AS VARCHAR(1024);
 		SELECT @thisServerName = CONVERT(VARCHAR(1024), SERVERPROPERTY('servername'));
 		IF UPPER(@thisServerName) = UPPER(@LinkedServer)
 		BEGIN
