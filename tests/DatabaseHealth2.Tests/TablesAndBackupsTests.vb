@@ -293,7 +293,7 @@ Public Class TablesAndBackupsTests
     Private Shared Sub Backups()
         Dim all As New List(Of String)
         Dim advice As String = "", verified As String = ""
-        ' The backup chart (System.Windows.Forms.DataVisualization), read late bound.
+        ' The backup chart (under Mono the chart library's stand-in), read late bound.
         Dim chart As Object = Nothing
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
@@ -318,21 +318,17 @@ Public Class TablesAndBackupsTests
                    Function(main) CStr(chart.Titles(0).Text).StartsWith("Log "),
                    DoubleClickRow("D:\Backup\Sales_full.bak"),
                    Function(main) verified <> ""}).ToArray())
-        Assert.Equal({"2026-12-15 09:45:00|2026-12-15 09:45:05|5s|5 MB|2 MB|40.0%|Log||D:\Backup\Sales_log.trn",
-                      "2026-12-15 02:00:00|2026-12-15 02:01:40|1m 40s|100 MB|50 MB|50.0%|Full|nightly|D:\Backup\Sales_full.bak"}, all)
+        ' The page writes the times as CStr of the datetime columns, in the culture the program runs in.
+        Assert.Equal({CStr(#12/15/2026 9:45:00 AM#) & "|" & CStr(#12/15/2026 9:45:05 AM#) & "|0:05|5 MB|2 MB|40.0%|Log||D:\Backup\Sales_log.trn",
+                      CStr(#12/15/2026 2:00:00 AM#) & "|" & CStr(#12/15/2026 2:01:40 AM#) & "|1:40|100 MB|50 MB|50.0%|Full|nightly|D:\Backup\Sales_full.bak"}, all)
         Assert.Equal("Log Backups Over Time in MB", CStr(chart.Titles(0).Text))
-        Assert.Equal("D:\Backup\Sales_full.bak Full" & vbCrLf & "A full backup", advice.Substring(0, 40))
+        Assert.StartsWith("D:\Backup\Sales_full.bak Full" & vbCrLf & "A full backup", advice)
         Assert.Contains("RESTORE DATABASE [Sales] FROM DISK = N'D:\Backup\Sales_full.bak' WITH NORECOVERY;", advice)
         Assert.Equal("The backup set is valid.", verified)
         Assert.Empty(Messages)
     End Sub
 
-    ''' <summary>
-    ''' The Backups page draws its chart with System.Windows.Forms.DataVisualization, which Mono only
-    ''' sketches: a new ChartArea has no Area3DStyle and a new Chart no Titles, so configureLineChart
-    ''' throws before the page's query runs. The test is for a machine with the .NET Framework.
-    ''' </summary>
-    <Fact(Skip:="Mono's System.Windows.Forms.DataVisualization leaves ChartArea.Area3DStyle and Chart.Titles null")>
+    <Fact>
     Public Sub J55_BackupsTheirFilterAndTheBackupAdvisor()
         Using sql As New StandIn("tables.data")
             ForgetSettings()
