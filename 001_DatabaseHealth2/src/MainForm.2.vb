@@ -275,7 +275,9 @@ Partial Public Class MainForm
 
             ' showBackupPanel later rewrites Titles(0) in place when the filter changes, so this
             ' title has to be the chart's first.
-            c.Titles.Add("Main Title")
+            ' The same title as Titles.Add("Main Title"), which Mono's charting library lacks: any call of
+            ' this method failed there before it ran.
+            c.Titles.Add(New System.Windows.Forms.DataVisualization.Charting.Title() With {.Name = "Main Title"})
             c.Titles(0).Text = title
             c.Titles(0).Font = New Drawing.Font("Microsoft Sans Serif", 14, Drawing.FontStyle.Bold)
 

@@ -1,0 +1,175 @@
+Imports System.Reflection
+
+''' <summary>
+''' The historic reports (J60-J63) against one stand-in that is both the monitored instance and the
+''' server of the historic database (tests/data/historicreports.data). The historic connection is
+''' put into the settings as the connect dialog saves it for an instance ("HistoryDB").
+''' </summary>
+Public Class HistoricReportsTests
+
+    ''' <summary>
+    ''' What ConnectToDatabase saves for SaveType "HistoryDB": the SQL login's connect string,
+    ''' encrypted, under DBHealthHistory_ and the instance's name (@@SERVERNAME).
+    ''' </summary>
+    Private Shared Sub ConfigureTheHistoricDatabase(ByVal server As String)
+        Dim settings As New MyXmlSettingsFile()
+        settings.Reload()
+        settings.SetValue("DBHealthHistory_SQLBOX", New SimpleAES("ENCRYPTION_PASSPHRASE").EncryptData("server=" & server & ";user id=sa;Password=secret"))
+        settings.Save()
+    End Sub
+
+    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
+    End Function
+
+    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
+        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
+    End Function
+
+    Private Shared Function CurrentChart(ByVal main As MainForm) As Object
+        Return Field(main, "m_currentChart")
+    End Function
+
+    Private Shared Function SelectNode(ByVal node As Func(Of MainForm, TreeNode)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   main.Tree.SelectedNode = node(main)
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function SalesNode(ByVal main As MainForm) As TreeNode
+        Return ServerTests.ServerNode(main).Nodes("Sales")
+    End Function
+
+    ''' <summary>
+    ''' The registration reminder at start leaves the user on the licence page (AcceptAsAUser).
+    ''' </summary>
+    Private Shared Function OnTheLicencePage(ByVal main As MainForm) As Boolean
+        Return main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense"
+    End Function
+
+    ''' <summary>
+    ''' A step waiting for the server overview's historic waits chart, filled by its worker.
+    ''' </summary>
+    Private Shared Function HistoricWaitsChartShown(ByVal main As MainForm) As Boolean
+        If main.m_currentPanel Is Nothing OrElse main.m_currentPanel.Name <> "ServerOverview" Then Return False
+        Dim chart = Descendants(main.m_currentPanel).OfType(Of HistoricWaitsByDayForInstance).FirstOrDefault()
+        Return chart IsNot Nothing AndAlso CLng(Field(chart, "pointCount")) = 2
+    End Function
+
+    ''' <summary>
+    ''' A click on a bar of the instance's historic waits chart (its ChartClicked).
+    ''' </summary>
+    Private Shared Function ClickTheHistoricWaitsChart(ByVal main As MainForm) As Boolean
+        GetType(MainForm).GetMethod("historicWaitsByDayForInstance_ChartClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main, {main, 10, 10, "12/14/2026"})
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A click on one of the waits report's toolbar buttons (labels named as the choice).
+    ''' </summary>
+    Private Shared Function ClickToolbar(ByVal name As String) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim button As Control = main.m_toolbarPanel.Controls(name)
+                   main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(button, {EventArgs.Empty})))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A step waiting for the waits report's list (no mode pending); its rows go to rows.
+    ''' </summary>
+    Private Shared Function WaitsListShown(ByVal rows As List(Of String)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim lv As ListView = main.m_currentListView
+                   If main.Timer1.Enabled OrElse lv Is Nothing OrElse lv.Name <> "HistoricWaitsListView" OrElse lv.Items.Count = 0 Then Return False
+                   rows.Clear()
+                   rows.AddRange(lv.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A step: the chart now shown is of the type named; what it shows goes to seen.
+    ''' </summary>
+    Private Shared Function ChartIs(ByVal typeName As String, ByVal seen As List(Of String), ByVal describe As Func(Of Object, String)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   If CurrentChart(main) Is Nothing OrElse CurrentChart(main).GetType().Name <> typeName Then Return False
+                   seen.Add(describe(CurrentChart(main)))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' The day and query views draw with the framework's charting library, which is a stub under
+    ''' Mono (its chart areas are missing, so the code's configuring fails and is caught): the chart
+    ''' is there, empty.
+    ''' </summary>
+    Private Shared Function TheLibrarysChart(ByVal c As Object) As String
+        Return c.GetType().Name
+    End Function
+
+    Private Shared Function Slices(ByVal p As Object) As String
+        Dim values() As Double = Field(p, "chartPoints")
+        Dim names() As String = Field(p, "names")
+        Return String.Join(" ", Enumerable.Range(0, CInt(Field(p, "numColumns"))).Select(Function(i) names(i) & "=" & values(i)))
+    End Function
+
+    Private Shared Sub WaitsReport()
+        Dim byDay As New List(Of String), afterScroll As New List(Of String), charts As New List(Of String)
+        Dim ignored As New List(Of String), advisor As String = ""
+        RunProgram(Sub(f)
+                       AcceptAsAUser(f)
+                       If TypeOf f Is IgnoreWaits Then
+                           ignored.AddRange(CType(f, IgnoreWaits).ListBox1.Items.Cast(Of String))
+                           ClickButton(f, "OK_Button")
+                       ElseIf TypeOf f Is HistoricQueryWaitsAdvisor Then
+                           Dim a = CType(f, HistoricQueryWaitsAdvisor)
+                           advisor = a.DatabaseLabel.Text & " " & String.Join(" ", a.WaitsListView.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "=" & i.SubItems(1).Text)) & " " & a.TotalLabel.Text
+                           ClickButton(f, "OK_Button")
+                       End If
+                   End Sub,
+                   AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
+                   AddressOf ClickTheHistoricWaitsChart, WaitsListShown(byDay), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
+                   ClickToolbar("ViewByDatabase"), ChartIs("PieChart", charts, AddressOf Slices),
+                   ClickToolbar("ViewByLogin"), ChartIs("PieChart", charts, AddressOf Slices),
+                   ClickToolbar("ViewByHost"), ChartIs("PieChart", charts, AddressOf Slices),
+                   ClickToolbar("ViewByQuery"), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
+                   ClickToolbar("ViewByDay"), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
+                   ClickToolbar("GranularityHour"), Function(main) main.m_toolbarHistoricGranularity = "GranularityHour",
+                   ClickToolbar("Zoom2Weeks"), Function(main) main.m_toolbarHistoricRange = "Zoom2Weeks",
+                   ClickToolbar("HideCXPACKET"), ClickToolbar("HideTRACEWRITE"),
+                   Function(main)
+                       Dim bar As HScrollBar = Field(main, "m_scrollBar")
+                       bar.Value = bar.Minimum
+                       Return True
+                   End Function,
+                   WaitsListShown(afterScroll),
+                   ClickToolbar("HideOthers"), Function(main) ignored.Count > 0,
+                   Function(main)
+                       main.m_currentListView.Items(0).Selected = True
+                       main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main.m_currentListView, {EventArgs.Empty})))
+                       Return True
+                   End Function,
+                   Function(main) advisor <> "")
+        Assert.Equal({"400000|Sales|SELECT * FROM dbo.Orders WHERE Shipped = 0", "100000|Archive|UPDATE dbo.Customers SET Active = 1"}, byDay)
+        Assert.Equal(byDay, afterScroll)
+        Assert.Equal({"Chart", "Sales=400000 Archive=100000", "webapp=450000 sa=50000", "WEB01=500000", "Chart", "Chart"}, charts)
+        Assert.Equal({"SLEEP_TASK"}, ignored)
+        Assert.Equal("Database: Sales PAGEIOLATCH_SH=300,000 LCK_M_S=100,000 Total wait time in the last 30 days: 400,000 ms", advisor)
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J60_HistoricWaitsReportItsViewsToolbarIgnoredWaitsAndQueryAdvisor()
+        Using sql As New StandIn("historicreports.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            ConfigureTheHistoricDatabase(sql.Server)
+            StartInNewProcess("HistoricReportsTests.WaitsReport")
+            ' Both hidden wait types were left out of the queries that followed.
+            Assert.Contains("NOT IN ('CXPACKET', 'TRACEWRITE')", sql.Log())
+        End Using
+    End Sub
+
+End Class
