@@ -42,6 +42,15 @@ Public Class HistoricReportsTests
     End Function
 
     ''' <summary>
+    ''' A step: the user expands Sales in the tree, which fills in its reports.
+    ''' </summary>
+    Private Shared Function ExpandSales(ByVal main As MainForm) As Boolean
+        If SalesNode(main) Is Nothing Then Return False
+        SalesNode(main).Expand()
+        Return SalesNode(main).Nodes.ContainsKey("Historic")
+    End Function
+
+    ''' <summary>
     ''' The registration reminder at start leaves the user on the licence page (AcceptAsAUser).
     ''' </summary>
     Private Shared Function OnTheLicencePage(ByVal main As MainForm) As Boolean
@@ -169,6 +178,146 @@ Public Class HistoricReportsTests
             StartInNewProcess("HistoricReportsTests.WaitsReport")
             ' Both hidden wait types were left out of the queries that followed.
             Assert.Contains("NOT IN ('CXPACKET', 'TRACEWRITE')", sql.Log())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Holds the Ctrl key down, or lets it go, in Mono's keyboard state (what Control.ModifierKeys
+    ''' reads), as a user's Ctrl+click holds it.
+    ''' </summary>
+    Private Shared Sub HoldCtrl(ByVal down As Boolean)
+        Dim keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim keys() As Byte = Field(keyboard, "key_state_table")
+        keys(Windows.Forms.Keys.ControlKey) = If(down, CByte(&H80), CByte(0))
+    End Sub
+
+    Private Shared Sub HistoricViewer()
+        Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed
+        RunProgram(AddressOf AcceptAsAUser,
+                   AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
+                   Function(main)
+                       HoldCtrl(True)
+                       Assert.Equal(Windows.Forms.Keys.Control, Control.ModifierKeys)
+                       ClickTheHistoricWaitsChart(main)
+                       HoldCtrl(False)
+                       Return True
+                   End Function,
+                   Function(main)
+                       If main.Timer1.Enabled OrElse main.m_currentPanel Is Nothing OrElse main.m_currentPanel.Name <> "HistoricViewerPanel" Then Return False
+                       Dim viewer As HistoricViewer = main.m_currentPanel.Controls.OfType(Of HistoricViewer).Single()
+                       If Not viewer.Controls.OfType(Of DateSliderLineGraph).Any() Then Return False
+                       title = main.GenericPageTitle.Text
+                       connection = CType(Field(viewer, "m_sharedHistoryConnection"), Data.SqlClient.SqlConnection).State
+                       Return True
+                   End Function)
+        Assert.Equal("Database Health Monitor - Historic Viewer", title)
+        Assert.Equal(Data.ConnectionState.Open, connection)
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J61_CtrlClickOnTheInstancesHistoricWaitsOpensTheHistoricViewer()
+        Using sql As New StandIn("historicreports.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            ConfigureTheHistoricDatabase(sql.Server)
+            StartInNewProcess("HistoricReportsTests.HistoricViewer")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The columns of a chart tile of the overviews: its StackedBarChart's points.
+    ''' </summary>
+    Private Shared Function Columns(ByVal tile As Control) As Integer
+        Return CInt(Field(tile.Controls.Find("StackedBarChart1", True)(0), "numColumns"))
+    End Function
+
+    Private Shared Sub DatabaseOverview()
+        Dim title As String = "", columnsShown As New List(Of Integer)
+        RunProgram(AddressOf AcceptAsAUser,
+                   AddressOf OnTheLicencePage, AddressOf ExpandSales, SelectNode(Function(main) SalesNode(main).Nodes("Historic")),
+                   Function(main)
+                       If main.Timer1.Enabled OrElse main.m_currentPanel Is Nothing OrElse main.m_currentPanel.Name <> "HistoricOverview" Then Return False
+                       Dim all = Descendants(main.m_currentPanel).ToList()
+                       Dim tiles As Control() = {all.OfType(Of HistoricWaitsByDayForDatabase).FirstOrDefault(), all.OfType(Of HistoricPlanCacheHitRatioForDatabase).FirstOrDefault(),
+                                                 all.OfType(Of HistoricPageLifeExpectancyForDatabase).FirstOrDefault(), all.OfType(Of HistoricCPUForDatabase).FirstOrDefault()}
+                       If tiles.Any(Function(t) t Is Nothing) OrElse tiles.Any(Function(t) Columns(t) < 2) Then Return False
+                       columnsShown.AddRange(tiles.Select(AddressOf Columns))
+                       title = main.GenericPageTitle.Text
+                       Return True
+                   End Function)
+        Assert.Equal("Historic Overview: Sales", title)
+        ' Two days of waits, two hours of plan cache hit ratio, page life expectancy and CPU.
+        Assert.Equal({2, 2, 2, 2}, columnsShown)
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J62_TheHistoricDatabaseOverviewShowsWaitsPlanCachePageLifeAndCpu()
+        Using sql As New StandIn("historicreports.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            ConfigureTheHistoricDatabase(sql.Server)
+            StartInNewProcess("HistoricReportsTests.DatabaseOverview")
+            ' The database's own waits and plan cache.
+            Assert.Contains("@dbName=N'Sales'", sql.Log())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A step waiting for a newly shown heat map titled title; a user's click on its bottom right
+    ''' cell (the last day's last hour) follows, and the cell's tooltip goes to tooltips.
+    ''' </summary>
+    Private Shared Function HeatMapClicked(ByVal title As String, ByVal tooltips As List(Of String)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim map = TryCast(CurrentChart(main), WeeklyHeatMap)
+                   If main.Timer1.Enabled OrElse map Is Nothing OrElse main.GenericPageTitle.Text <> title OrElse map.Tag IsNot Nothing Then Return False
+                   map.Tag = "seen"
+                   AddHandler map.ChartClicked, Sub(ByRef sender As Object, x As Integer, y As Integer, tooltip As String) tooltips.Add(tooltip)
+                   Dim onMouseClick As MethodInfo = GetType(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+                   main.BeginInvoke(New Action(Sub() onMouseClick.Invoke(map, {New MouseEventArgs(MouseButtons.Left, 1, map.Width - 3, map.Height - 3, 0)})))
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function HighUsageShown(ByVal rows As List(Of String)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim lv As ListView = main.m_currentListView
+                   If main.Timer1.Enabled OrElse lv Is Nothing OrElse lv.Name <> "TempDBHighUseListView" OrElse lv.Tag IsNot Nothing Then Return False
+                   lv.Tag = "seen"
+                   rows.AddRange(lv.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Skip(1).Select(Function(c) c.Text))))
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Sub HeatMaps(ByVal server As String)
+        Dim tooltips As New List(Of String), fromTheMap As New List(Of String), fromTheTree As New List(Of String)
+        RunProgram(AddressOf AcceptAsAUser,
+                   AddressOf OnTheLicencePage, AddressOf ExpandSales, SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("IOByHourHistoric")),
+                   HeatMapClicked("IO By Hour for " & server, tooltips),
+                   SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBByHourHistoric")),
+                   HeatMapClicked("TempDB use by Hour by Day (historic) for " & server, tooltips), HighUsageShown(fromTheMap),
+                   SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBHighUsageHistoric")), HighUsageShown(fromTheTree),
+                   ClickMenu(AddressOf ServerTests.ServerMenu, "CPU Load by Hour"), HeatMapClicked("CPU by Hour by Day (historic) for " & server, tooltips),
+                   ClickMenu(AddressOf ServerTests.ServerMenu, "Blocking by Hour"), HeatMapClicked("Blocking by Hour by Day (historic) for " & server, tooltips),
+                   Function(main) tooltips.Count = 4)
+        Assert.Equal({"Dec 14 2026 10:00AM IO For Database: 900mb", "2026-12-14 10:00:00 TempDB: 3 GB",
+                      "Dec 14 2026 10:00AM CPU Load: 40%", "Dec 14 2026 10:00AM Blocked: 12"}, tooltips)
+        Assert.Equal(1, fromTheMap.Count)
+        Assert.StartsWith("61|3.10|WEB01|webapp|SELECT * INTO #big FROM dbo.Orders", fromTheMap(0))
+        Assert.Equal(fromTheMap, fromTheTree)
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub J63_HistoricIoTempDbCpuAndBlockingHeatMapsAndTempDbHighUsage()
+        Using sql As New StandIn("historicreports.data")
+            ForgetSettings()
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+            ConfigureTheHistoricDatabase(sql.Server)
+            StartInNewProcess("HistoricReportsTests.HeatMaps", sql.Server)
+            ' The TempDB map's clicked hour is listed, one hour long.
+            Assert.Contains("@DaysToShowValue=1", sql.Log())
         End Using
     End Sub
 
