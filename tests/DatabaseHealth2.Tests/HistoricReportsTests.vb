@@ -294,14 +294,14 @@ Public Class HistoricReportsTests
         Dim tooltips As New List(Of String), fromTheMap As New List(Of String), fromTheTree As New List(Of String)
         RunProgram(AddressOf AcceptAsAUser,
                    AddressOf OnTheLicencePage, AddressOf ExpandSales, SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("IOByHourHistoric")),
-                   HeatMapClicked("IO By Hour for " & server, tooltips),
+                   HeatMapClicked("IO by Hour by Day for database " & server & " Sales", tooltips),
                    SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBByHourHistoric")),
                    HeatMapClicked("TempDB use by Hour by Day (historic) for " & server, tooltips), HighUsageShown(fromTheMap),
                    SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBHighUsageHistoric")), HighUsageShown(fromTheTree),
-                   ClickMenu(AddressOf ServerTests.ServerMenu, "CPU Load by Hour"), HeatMapClicked("CPU by Hour by Day (historic) for " & server, tooltips),
-                   ClickMenu(AddressOf ServerTests.ServerMenu, "Blocking by Hour"), HeatMapClicked("Blocking by Hour by Day (historic) for " & server, tooltips),
+                   ClickMenu(AddressOf ServerTests.ServerMenu, "CPU Load by Hour"), HeatMapClicked("CPU by Hour by Day (historic) for SQLBOX", tooltips),
+                   ClickMenu(AddressOf ServerTests.ServerMenu, "Blocking by Hour"), HeatMapClicked("Blocking by Hour by Day (historic) for SQLBOX", tooltips),
                    Function(main) tooltips.Count = 4)
-        Assert.Equal({"Dec 14 2026 10:00AM IO For Database: 900mb", "2026-12-14 10:00:00 TempDB: 3 GB",
+        Assert.Equal({"Dec 14 2026 10:00AM IO For Database: 900mb", "Dec 14 2026 10:00AM TempDB Used: 3.00",
                       "Dec 14 2026 10:00AM CPU Load: 40%", "Dec 14 2026 10:00AM Blocked: 12"}, tooltips)
         Assert.Equal(1, fromTheMap.Count)
         Assert.StartsWith("61|3.10|WEB01|webapp|SELECT * INTO #big FROM dbo.Orders", fromTheMap(0))
