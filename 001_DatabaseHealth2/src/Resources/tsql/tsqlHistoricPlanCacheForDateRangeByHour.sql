@@ -1,5 +1,6 @@
 -- Hourly plan cache hit ratio (percent) of one database on one monitored instance, from
--- @strStartDate to the end of @strEndDate (mm/dd/yyyy), oldest first.
+-- @strStartDate to the end of @strEndDate (mm/dd/yyyy), oldest first. CacheHitRatio keeps the
+-- database by its database_id, found here by name.
 DECLARE @startDate AS DATETIME;
 DECLARE @endDate AS DATETIME;
 SET @startDate = CONVERT(DATETIME, @strStartDate, 101);
@@ -9,9 +10,8 @@ SELECT DATEADD(HOUR, DATEDIFF(HOUR, 0, c.logTime), 0) AS logTime,
        AVG(CAST(c.HitRatio AS FLOAT)) AS HitRatio
   FROM [dbo].[CacheHitRatio] c WITH (NOLOCK)
  INNER JOIN [dbo].[instanceMonitor] i ON i.iMonitorID = c.iMonitorID
- INNER JOIN [dbo].[waitsDBName] n ON n.dbnID = c.dbname
  WHERE LOWER(i.InstanceName) = LOWER(@instanceName)
-   AND n.dbname = @dbName
+   AND c.dbname = DB_ID(@dbName)
    AND c.logTime >= @startDate
    AND c.logTime < @endDate
  GROUP BY DATEADD(HOUR, DATEDIFF(HOUR, 0, c.logTime), 0)
