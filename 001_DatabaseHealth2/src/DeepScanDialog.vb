@@ -54,8 +54,8 @@ Public Class DeepScanDialog
         ProcessingProgressBar.Value = 1
         For Each issue As System.Xml.XmlElement In issues
             Application.DoEvents()
-            Dim name As String = issue.Attributes.Item("Name").InnerText
-            Dim id As String = issue.Attributes.Item("IssueID").InnerText
+            Dim name As String = issue.Attributes("Name").InnerText
+            Dim id As String = issue.Attributes("IssueID").InnerText
             Dim query As String = issue.InnerText
 
             'strip out the "issue" prefix from the 'issue#' in the XML data

@@ -923,8 +923,8 @@ BEGIN TRY
 
                         Try
                             If (xn.Item("Query").Attributes.GetNamedItem("minVersion") IsNot Nothing) Then
-                                If (xn.Item("Query").Attributes.Item("minVersion").Value IsNot Nothing) Then
-                                    minVersionSql = "IF @thisMajorVersion >= " & xn.Item("Query").Attributes.Item("minVersion").Value & "  "
+                                If (xn.Item("Query").Attributes("minVersion").Value IsNot Nothing) Then
+                                    minVersionSql = "IF @thisMajorVersion >= " & xn.Item("Query").Attributes("minVersion").Value & "  "
                                 End If
                             End If
                         Catch ex As Exception
@@ -939,7 +939,7 @@ BEGIN TRY
                     END TRY
                     BEGIN CATCH
                         INSERT INTO @scanReport ( [severity], [warningMessage], [url], [IssueID] )				   
-                        VALUES ('ERRORERRORERRORERROR', '" + xn.Attributes.Item("IssueID").InnerText + "', '', 0);
+                        VALUES ('ERRORERRORERRORERROR', '" + xn.Attributes("IssueID").InnerText + "', '', 0);
                     END CATCH
 "
 
