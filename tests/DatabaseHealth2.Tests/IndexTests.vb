@@ -192,7 +192,12 @@ Public Class IndexTests
                        main.BeginInvoke(New Action(Sub() Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.ShowDialog(datasource, "Sales", "[dbo].[Orders]", "PK_Orders", "45.5%", "78.1 MB")))
                        Return True
                    End Function,
-                   Function(main) done)
+                   Function(main)
+                       ' Disposed here, before the program closes: under Mono a form left to its
+                       ' finalizer detaches from its (closed) owner and lays that out, which fails.
+                       If done Then Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.Dispose()
+                       Return done
+                   End Function)
         Assert.StartsWith("With fragmentation > 30 using Developer Edition (64-bit) [15.0.2000.5].  It is recommended to REBUILD this index in ONLINE Mode.", advice)
     End Sub
 
