@@ -148,7 +148,13 @@ Public Class IndexTests
                         main.BeginInvoke(New Action(AddressOf CType(button, Button).PerformClick))
                         Return True
                     End Function,
-                    Function(main) script IsNot Nothing})
+                    Function(main)
+                        If script Is Nothing Then Return False
+                        ' Disposed here, before the program closes: under Mono a form left to its
+                        ' finalizer detaches from its (closed) owner and lays that out, which fails.
+                        Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.Dispose()
+                        Return True
+                    End Function})
         ' Above 100 pages only: the 5-page index of Customers is left out.
         Assert.Equal(2, fragRows.Count)
         Assert.All(fragRows, Sub(r) Assert.Contains("|45.5%|", r))
@@ -158,7 +164,7 @@ Public Class IndexTests
         Assert.Contains("ALTER INDEX [IX_Orders_Date] ON [dbo].[Orders] REBUILD WITH (ONLINE = ON);", script)
     End Sub
 
-    <Fact(Skip:="Mono's System.Windows.Forms.DataVisualization has no chart engine (ChartArea.AxisX is Nothing, ChartAreas.Add throws NotImplementedException), so the page stops in configureStackedBarChart before its list is shown")>
+    <Fact>
     Public Sub J44_FragmentationAboveTheMinimumPagesTheAdvisorRebuildsAndAllAreScripted()
         Using sql As New StandIn("indexes.data")
             ForgetSettings()
@@ -166,66 +172,6 @@ Public Class IndexTests
             StartInNewProcess("IndexTests.Fragmentation")
             Assert.Equal("100", Setting("MinPagesOnIndexFrag"))
             ' The advisor's rebuild ran on the server, in database Sales.
-            Assert.Contains("ALTER INDEX [PK_Orders]  ON [dbo].[Orders] REBUILD WITH (ONLINE = ON);", sql.Log())
-        End Using
-    End Sub
-
-    ''' <summary>
-    ''' The advisor as a double-click on a row of the fragmentation page opens it.
-    ''' </summary>
-    Private Shared Sub FragmentedIndexAdvisor(ByVal datasource As String)
-        Dim advice As String = Nothing, done As Boolean = False
-        RunProgram(Sub(f)
-                       AcceptAsAUser(f)
-                       Dim advisor = TryCast(f, FragmentedIndexAdvisor)
-                       If advisor Is Nothing OrElse done Then Return
-                       If advice Is Nothing Then
-                           advice = advisor.AdviceBox.Text
-                           ClickButton(f, "OnlineRebuildNow")
-                       ElseIf advisor.Label15.Text.EndsWith("Complete...") Then
-                           done = True
-                           ClickButton(f, "OK_Button")
-                       End If
-                   End Sub,
-                   Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
-                   Function(main)
-                       main.BeginInvoke(New Action(Sub() Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.ShowDialog(datasource, "Sales", "[dbo].[Orders]", "PK_Orders", "45.5%", "78.1 MB")))
-                       Return True
-                   End Function,
-                   Function(main)
-                       ' Disposed here, before the program closes: under Mono a form left to its
-                       ' finalizer detaches from its (closed) owner and lays that out, which fails.
-                       If done Then Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.Dispose()
-                       Return done
-                   End Function)
-        Assert.StartsWith("With fragmentation > 30 using Developer Edition (64-bit) [15.0.2000.5].  It is recommended to REBUILD this index in ONLINE Mode.", advice)
-    End Sub
-
-    ''' <summary>
-    ''' What the fragmentation page runs when its chart can't be made (under Mono): its worker, and
-    ''' the advisor of a row.
-    ''' </summary>
-    <Fact>
-    Public Sub J44_TheFragmentationWorkerHonoursMinPagesOnIndexFragAndTheAdvisorRebuildsOnTheServer()
-        Using sql As New StandIn("indexes.data")
-            ForgetSettings()
-            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
-            Dim datasource As String = "server=" & sql.Server & ";user id=sa;Password=secret"
-            Dim settings As New MyXmlSettingsFile()
-            settings.Reload()
-            settings.SetValue("MinPagesOnIndexFrag", "100")
-            settings.Save()
-
-            Dim worker As New ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
-            Dim reports As New List(Of IndexFragBackground.CurrentState)
-            AddHandler worker.ProgressChanged, Sub(sender, e) reports.Add(e.UserState)
-            Dim work As New IndexFragBackground With {.m_connectString = datasource & ";App=Database Health Monitor;database=Sales", .m_databaseName = "Sales"}
-            work.DoIndexes(worker, New ComponentModel.DoWorkEventArgs(Nothing))
-            ' Only the two indexes of Orders are above 100 pages (rows 0 and 1 of the size list).
-            Assert.Equal({"0|101|1|45.5|10000", "1|101|2|45.5|10000"}, reports.Select(Function(r) r.offset & "|" & r.tableid & "|" & r.indexid & "|" & r.percent & "|" & r.pageCount))
-            Assert.DoesNotContain("@tableId=102", sql.Log())
-
-            StartInNewProcess("IndexTests.FragmentedIndexAdvisor", datasource)
             Assert.Contains("ALTER INDEX [PK_Orders]  ON [dbo].[Orders] REBUILD WITH (ONLINE = ON);", sql.Log())
         End Using
     End Sub
