@@ -110,9 +110,8 @@ Public Class HistoricReportsTests
     End Function
 
     ''' <summary>
-    ''' The day and query views draw with the framework's charting library, which is a stub under
-    ''' Mono (its chart areas are missing, so the code's configuring fails and is caught): the chart
-    ''' is there, empty.
+    ''' The day and query views draw with the chart library's Chart; the list below it holds the
+    ''' same rows.
     ''' </summary>
     Private Shared Function TheLibrarysChart(ByVal c As Object) As String
         Return c.GetType().Name
