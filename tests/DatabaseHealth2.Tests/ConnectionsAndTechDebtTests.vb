@@ -6,10 +6,6 @@ Imports System.Reflection
 ''' </summary>
 Public Class ConnectionsAndTechDebtTests
 
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
     Private Shared Function Cells(ByVal item As ListViewItem) As String
         Return String.Join("|", item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))
     End Function

@@ -8,13 +8,6 @@ Imports DatabaseHealthComponents.ChartsAndGraphs
 Public Class DatabaseTests
 
     ''' <summary>
-    ''' A private field of a chart: what it was given to draw.
-    ''' </summary>
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
-    ''' <summary>
     ''' A step that posts a user's left click on the chart at the point given, as the mouse
     ''' delivers it.
     ''' </summary>

@@ -18,23 +18,8 @@ Public Class HistoricReportsTests
         settings.Save()
     End Sub
 
-    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
-    End Function
-
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
     Private Shared Function CurrentChart(ByVal main As MainForm) As Object
         Return Field(main, "m_currentChart")
-    End Function
-
-    Private Shared Function SelectNode(ByVal node As Func(Of MainForm, TreeNode)) As Func(Of MainForm, Boolean)
-        Return Function(main)
-                   main.Tree.SelectedNode = node(main)
-                   Return True
-               End Function
     End Function
 
     Private Shared Function SalesNode(ByVal main As MainForm) As TreeNode
@@ -48,13 +33,6 @@ Public Class HistoricReportsTests
         If SalesNode(main) Is Nothing Then Return False
         SalesNode(main).Expand()
         Return SalesNode(main).Nodes.ContainsKey("Historic")
-    End Function
-
-    ''' <summary>
-    ''' The registration reminder at start leaves the user on the licence page (AcceptAsAUser).
-    ''' </summary>
-    Private Shared Function OnTheLicencePage(ByVal main As MainForm) As Boolean
-        Return main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense"
     End Function
 
     ''' <summary>

@@ -21,23 +21,12 @@ Public Class HistoricSetupTests
         "1035 1036 1037 1038 1039 1040 1041 1042 1043 1044 1045 1046 1047 1048 1049 1050 1051 1052 1053 1054 " &
         "1055 1056 1057 1058 1059 1060 1061 1062 1063 1064 1065 1066 1067 1068").Split(" "c)
 
-    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
-    End Function
-
-    Private Shared Function SelectNode(ByVal node As Func(Of MainForm, TreeNode)) As Func(Of MainForm, Boolean)
-        Return Function(main)
-                   main.Tree.SelectedNode = node(main)
-                   Return True
-               End Function
-    End Function
-
     ''' <summary>
     ''' From the licence page (where the start leaves the user) to the server's overview, and a wait
     ''' for its historic panel.
     ''' </summary>
     Private Shared Function ToTheHistoricPanel() As Func(Of MainForm, Boolean)()
-        Return {Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+        Return {AddressOf OnTheLicencePage,
                 SelectNode(AddressOf ServerTests.ServerNode),
                 Function(main) main.m_currentPanel IsNot Nothing AndAlso main.m_currentPanel.Name = "ServerOverview" AndAlso
                                Descendants(main.m_currentPanel).Any(Function(c) c.Parent.Name = "Panel-HistoricWaits" AndAlso c.Text.Length > 0)}

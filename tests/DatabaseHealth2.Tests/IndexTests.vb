@@ -7,10 +7,6 @@ Imports System.Reflection
 ''' </summary>
 Public Class IndexTests
 
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
     Private Shared Sub Invoke(ByVal main As MainForm, ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
         main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})))
     End Sub
@@ -20,7 +16,7 @@ Public Class IndexTests
     ''' there the user opens a page of database Sales (the path below its node) in the tree.
     ''' </summary>
     Private Shared Function FromTheLicencePageTo(ByVal ParamArray path() As String) As Func(Of MainForm, Boolean)()
-        Return {Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+        Return {AddressOf OnTheLicencePage,
                 OpenPage(path)}
     End Function
 
@@ -137,7 +133,7 @@ Public Class IndexTests
                            ClickButton(f, "Close_Button")
                        End If
                    End Sub,
-                   {Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+                   {AddressOf OnTheLicencePage,
                     ClickMenu(Function(main) main.MenuStrip1, "Application Settings"),
                     OpenPage("RealTime", "Indexing", "IndexFragmentation"),
                     ListShown("Index Fragmentation For Sales", 2, fragRows),

@@ -7,14 +7,6 @@ Imports System.Xml
 ''' </summary>
 Public Class InstanceTests
 
-    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
-    End Function
-
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
     ''' <summary>
     ''' A step: the report list titled "report for server" shows the stand-in's two rows.
     ''' </summary>
@@ -23,19 +15,12 @@ Public Class InstanceTests
                               main.m_currentListView IsNot Nothing AndAlso main.m_currentListView.Items.Count = 2
     End Function
 
-    Private Shared Function SelectNode(ByVal node As Func(Of MainForm, TreeNode)) As Func(Of MainForm, Boolean)
-        Return Function(main)
-                   main.Tree.SelectedNode = node(main)
-                   Return True
-               End Function
-    End Function
-
     ''' <summary>
     ''' The registration reminder at start leaves the user on the licence page (AcceptAsAUser);
     ''' from there the user opens the server.
     ''' </summary>
     Private Shared Function FromTheLicencePageToTheServer() As Func(Of MainForm, Boolean)()
-        Return {Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+        Return {AddressOf OnTheLicencePage,
                 SelectNode(AddressOf ServerTests.ServerNode)}
     End Function
 

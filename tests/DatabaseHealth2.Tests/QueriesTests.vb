@@ -147,14 +147,6 @@ Public Class QueriesTests
         End Using
     End Sub
 
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
-    Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
-    End Function
-
     ''' <summary>
     ''' The name and value of each point of a chart drawn by NumbersWithLabels or HorizontalBars.
     ''' </summary>

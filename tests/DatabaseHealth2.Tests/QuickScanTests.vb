@@ -133,7 +133,7 @@ Public Class QuickScanTests
     ''' </summary>
     Private Shared Function OpenBehindTheCheck() As List(Of Func(Of MainForm, Boolean))
         Return New List(Of Func(Of MainForm, Boolean)) From {
-            Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense",
+            AddressOf OnTheLicencePage,
             Function(main)
                 m_pastStart = True
                 Return ClickMenu(AddressOf ServerTests.ServerMenu, "Quick Scan Report")(main)

@@ -8,10 +8,6 @@ Imports DatabaseHealthComponents.ChartsAndGraphs
 ''' </summary>
 Public Class TablesAndBackupsTests
 
-    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
     ''' <summary>
     ''' Steps: once the start has left the user on the licence page, the user expands the
     ''' database and selects the page's node, found by the node names below the database.

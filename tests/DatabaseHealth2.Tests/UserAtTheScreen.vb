@@ -52,10 +52,6 @@ Public Module UserAtTheScreen
     End Function
 
     ''' <summary>
-    ''' Each 200 ms every open window but MainForm goes to answer; once ready(MainForm) holds the
-    ''' program is closed. Returns the type names of the windows seen, in order.
-    ''' </summary>
-    ''' <summary>
     ''' Runs a scenario (a Shared Sub "Class.Method" of this assembly that starts the program once)
     ''' in a new process, as a user starts the program; fails with what the scenario threw.
     ''' </summary>
@@ -106,16 +102,16 @@ Public Module UserAtTheScreen
     End Sub
 
     ''' <summary>
+    ''' The texts of the message boxes shown in this process, in order.
+    ''' </summary>
+    Public ReadOnly Messages As New List(Of String)
+
+    ''' <summary>
     ''' One start of the program on the UI thread. Each 200 ms every open window but MainForm goes
     ''' to answer; while no other window is open the current step runs, and moves on once it
     ''' returns True. After the last step the program is closed. Returns the type names of the
     ''' windows seen, in order; a step not done in time fails the run.
     ''' </summary>
-    ''' <summary>
-    ''' The texts of the message boxes shown in this process, in order.
-    ''' </summary>
-    Public ReadOnly Messages As New List(Of String)
-
     Public Function RunProgram(ByVal answer As Action(Of Form), ByVal ParamArray steps() As Func(Of MainForm, Boolean)) As List(Of String)
         Dim seenNow As New List(Of String)
         Dim main As MainForm = Global.DatabaseHealth2.My.MyProject.Forms.MainForm
@@ -192,6 +188,32 @@ Public Module UserAtTheScreen
         Dim doc As New Xml.XmlDocument()
         doc.Load(SettingsPath)
         Return doc.DocumentElement(name)?.InnerText
+    End Function
+
+    ''' <summary>
+    ''' A step: the registration reminder at start has left the user on the licence page
+    ''' (AcceptAsAUser).
+    ''' </summary>
+    Public Function OnTheLicencePage(ByVal main As MainForm) As Boolean
+        Return main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "SoftwareLicense"
+    End Function
+
+    Public Function SelectNode(ByVal node As Func(Of MainForm, TreeNode)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   main.Tree.SelectedNode = node(main)
+                   Return True
+               End Function
+    End Function
+
+    Public Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(child) {child}.Concat(Descendants(child)))
+    End Function
+
+    ''' <summary>
+    ''' A field of the program's object, read as the program keeps it.
+    ''' </summary>
+    Public Function Field(ByVal o As Object, ByVal name As String) As Object
+        Return o.GetType().GetField(name, Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
     End Function
 
 End Module
