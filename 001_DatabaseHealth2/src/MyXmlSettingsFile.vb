@@ -67,7 +67,7 @@ Public Class MyXmlSettingsFile
                 Dim aes As New SimpleAES("ENCRYPTION_PASSPHRASE" & sKeyStartingPortion)
                 retval = aes.DecryptData(retval)
             Catch
-                retval = (retval = "")
+                retval = ""
             End Try
         End If
         Return retval

@@ -227,7 +227,7 @@ Public Class ApplicationMenuTests
     End Sub
 
     Private Shared Sub ReadTheSettings()
-        Dim shown As String = ""
+        Dim shown As String = "", title As String = ""
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
                        Dim dialog = TryCast(f, SettingsDialog)
@@ -238,8 +238,10 @@ Public Class ApplicationMenuTests
                                            dialog.AverageHourlyCostTextBox.Text, dialog.RegistrationTextBox.Text)
                        ClickButton(f, "Cancel_Button")
                    End Sub,
-                   AddressOf TreeShown, ClickMenu(AddressOf MainMenu, "Application Settings"), Function(main) True)
+                   Function(main) TreeShown(main) AndAlso Assign(title, main.Text), ClickMenu(AddressOf MainMenu, "Application Settings"), Function(main) True)
         Assert.Equal("7 8 90 500 2000 2 90 3 30 50 3_12345678900", shown)
+        ' The licence cached under no code can't be read under the refused one: it counts as none.
+        Assert.EndsWith("Trial license for 1 instances valid until unknown.", title)
     End Sub
 
     <Fact>
@@ -247,6 +249,10 @@ Public Class ApplicationMenuTests
         ForgetSettings()
         StartInNewProcess("ApplicationMenuTests.ChangeTheSettings")
         StartInNewProcess("ApplicationMenuTests.ReadTheSettings")
+        ' The trial still connects its one server.
+        Using sql As New StandIn("server.data")
+            StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
+        End Using
     End Sub
 
     Private Shared Sub UpgradeAndPremium()
