@@ -34,7 +34,34 @@ Public Class HistoricViewer
     Public Sub initializeWaits()
         Try
             Dim queryHelper As Query = New Query
+            ' The instance selected in the main window, by the name the history database knows it.
+            Dim server As New Database(MainForm.m_datasourceString, "")
+            Dim instanceName As String = MainForm.FixupHistoricInstanceNameSelfMonitor(server.getServerNameFromConnectStringWithoutPortNumber())
 
+            ' Its waits from the first sample to the last, one point a day.
+            Dim rangeCommand As New SqlCommand(My.Resources.tsqlHistoricWaitsFirstAndLastTimeForInstance, m_sharedHistoryConnection)
+            queryHelper.setQueryParamVarchar(rangeCommand, "@instanceName", instanceName)
+            Dim rdr As SqlDataReader = queryHelper.WrapExecuteReader(rangeCommand, 90)
+            If Not rdr.Read() Then
+                rdr.Close()
+                Exit Sub
+            End If
+            Dim lastTime As Date = rdr(0)
+            Dim firstTime As Date = rdr(1)
+            rdr.Close()
+
+            Dim waitsCommand As New SqlCommand(My.Resources.tsqlHistoricWaitsByDay, m_sharedHistoryConnection)
+            queryHelper.setQueryParamVarchar(waitsCommand, "@instanceName", instanceName)
+            waitsCommand.Parameters.Add("@dbName", SqlDbType.VarChar).Value = DBNull.Value
+            queryHelper.setQueryParamVarchar(waitsCommand, "@strStartDate", Format(firstTime, "MM/dd/yyyy"))
+            queryHelper.setQueryParamVarchar(waitsCommand, "@strEndDate", Format(lastTime, "MM/dd/yyyy"))
+            rdr = queryHelper.WrapExecuteReader(waitsCommand, 90)
+            While rdr.Read()
+                m_dslg.setPoint(Date.ParseExact(rdr("TheDay"), "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture), rdr("TotalWaitTime"), rdr("TheDay"))
+            End While
+            rdr.Close()
+            m_dslg.sortPoints()
+            m_dslg.condensePoints()
         Catch ex As Exception
             DebugMessages.Send(ex.Message, 9, "", Nothing)
             Exit Sub

@@ -149,7 +149,7 @@ Partial Public Class MainForm
     End Sub
 
 
-    Private Sub ServerOverviewPanel_1_Click_MonitoringDB(sender As Object, e As MouseEventArgs)
+    Private Sub ServerOverviewPanel_1_Click_MonitoringDB(sender As Object, e As EventArgs)
         Dim db As New Database(m_datasourceString, m_databaseName)
         Dim serverName = db.getServerName
 

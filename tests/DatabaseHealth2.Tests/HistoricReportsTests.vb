@@ -169,7 +169,7 @@ Public Class HistoricReportsTests
     End Sub
 
     Private Shared Sub HistoricViewer()
-        Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed
+        Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed, points() As String = {}, days As Integer
         RunProgram(AddressOf AcceptAsAUser,
                    AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
                    Function(main)
@@ -185,10 +185,16 @@ Public Class HistoricReportsTests
                        If Not viewer.Controls.OfType(Of DateSliderLineGraph).Any() Then Return False
                        title = main.GenericPageTitle.Text
                        connection = CType(Field(viewer, "m_sharedHistoryConnection"), Data.SqlClient.SqlConnection).State
+                       Dim graph As LineGraph = CType(Field(viewer, "m_dslg"), DateSliderLineGraph).LineGraph1
+                       points = CType(Field(graph, "points"), LineGraphPoint()).Select(Function(p) p.getDateTime().ToString("MM/dd") & "=" & p.getPointValue()).ToArray()
+                       days = CInt(Field(graph, "numPointsDay"))
                        Return True
                    End Function)
         Assert.Equal("Database Health Monitor - Historic Viewer", title)
         Assert.Equal(Data.ConnectionState.Open, connection)
+        ' The instance's waits by day from its first sample to its last, in date order.
+        Assert.Equal({"12/04=100000", "12/05=0", "12/14=200000"}, points)
+        Assert.Equal(3, days)
         Assert.Empty(Messages)
     End Sub
 

@@ -155,10 +155,20 @@ Public Class HistoricSetupTests
         End Using
     End Sub
 
-    Private Shared Sub TestFromTheServerMenu(ByVal monitored As String)
+    Private Shared Sub TestFromTheServerMenuOrTheButton(ByVal monitored As String, ByVal fromTheButton As String)
         Dim output As String = ""
         Dim steps As New List(Of Func(Of MainForm, Boolean))(ToTheHistoricPanel())
-        steps.Add(ClickMenu(AddressOf ServerTests.ServerMenu, "Test Historic Monitoring for " & monitored))
+        If CBool(fromTheButton) Then
+            ' The "not enough wait data" panel's button, clicked as Mono's Button raises Click: with
+            ' a plain EventArgs.
+            steps.Add(Function(main)
+                          Dim button As Button = Descendants(main.m_currentPanel).OfType(Of Button).First(Function(b) b.Text = "Test Connection")
+                          main.BeginInvoke(New Action(AddressOf button.PerformClick))
+                          Return True
+                      End Function)
+        Else
+            steps.Add(ClickMenu(AddressOf ServerTests.ServerMenu, "Test Historic Monitoring for " & monitored))
+        End If
         steps.Add(Function(main) output <> "")
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
@@ -168,9 +178,10 @@ Public Class HistoricSetupTests
                            ClickButton(f, "OK_Button")
                        End If
                    End Sub, steps.ToArray())
+        ' The button names the instance as it reports itself (@@SERVERNAME), which instance.data leaves unanswered.
         Dim expected() As String = {"1. Testing HistoricDB connection", "  HistoricDB connection is good.",
                                     "2. Testing configuration", "  Success, database correctly configured for monitoring.",
-                                    "3. Testing connection from HistoricDB", "  Success, " & monitored & " is being monitored by",
+                                    "3. Testing connection from HistoricDB", "  Success, " & If(CBool(fromTheButton), "", monitored) & " is being monitored by",
                                     "4. Testing remote monitoring configuration", "  Success, linked server exists.",
                                     "5. Testing remote monitoring process", "  Success, able to run monitoring process.",
                                     "  All Tests Complete and passed."}
@@ -185,7 +196,8 @@ Public Class HistoricSetupTests
             StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
             SaveTheHistoricConnection(sql.Server, history.Server)
             HistoryDatabaseAt(history.Server, "1068", sql.Server)
-            StartInNewProcess("HistoricSetupTests.TestFromTheServerMenu", sql.Server)
+            StartInNewProcess("HistoricSetupTests.TestFromTheServerMenuOrTheButton", sql.Server, "False")
+            StartInNewProcess("HistoricSetupTests.TestFromTheServerMenuOrTheButton", sql.Server, "True")
             Assert.Contains("exec [dbHealthHistoryMonitorOneInstance] @instanceName, @iMonitorID;", history.Log())
         End Using
     End Sub
