@@ -1396,6 +1396,7 @@ SELECT (SELECT COUNT(*) as TotalConnections
 
                         for (int countdown = 2; countdown >= 0; countdown--)
 						{
+							worker.ReportProgress(countdown, "Countdown");
 							Thread.Sleep(1000);
 							if (worker.CancellationPending)
 							{

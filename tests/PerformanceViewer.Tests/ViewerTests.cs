@@ -124,11 +124,13 @@ namespace PerformanceViewer.Tests
 
         static void ConnectionsAndCpu(string server)
         {
-            string cpu = null;
+            string cpu = null, connections = null;
             Run(server, LogIn, Steps(v =>
                 Find<DatabaseHealthComponents.ChartsAndGraphs.dbhLineChart>(v, "dbhLineChart1").getCurrentPointCount() >= 2
-                && (cpu = Find<Label>(v, "CpuLabel").Text).EndsWith("%")));
+                && (cpu = Find<Label>(v, "CpuLabel").Text).EndsWith("%")
+                && (connections = Find<Label>(v, "ConnectionsLabel").Text) != "Connections"));
             Assert.Equal("Average CPU over last 60 seconds: 37%", cpu);
+            Assert.Equal("42 Connections", connections);
         }
 
         [Fact]
