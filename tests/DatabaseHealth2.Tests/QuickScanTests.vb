@@ -118,7 +118,7 @@ Public Class QuickScanTests
     End Function
 
     ''' <summary>
-    ''' MainForm's "QuickScanReport" mode past its registration check (MainForm.13): the report
+    ''' MainForm's "QuickScanReport" mode past its registration check (MainForm.ReportTimer.vb): the report
     ''' for the server the menu set.
     ''' </summary>
     Private Shared Function CreateTheReport(ByVal main As MainForm) As Boolean
