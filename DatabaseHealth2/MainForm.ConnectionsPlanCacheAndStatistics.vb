@@ -290,7 +290,7 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
             Dim reader As SqlDataReader
             GenericProgressBar.Value = 20
             reader = query.WrapExecuteReader(Cmd, 90)
-            GenericProgressBar.Value = TOP_OFFSET
+            GenericProgressBar.Value = 50
             Do While reader.Read
 
                 itemCount += 1

@@ -145,7 +145,7 @@ DROP TABLE #VLFInfo ;
                 Return
             End If
             dbQuery = New Query
-            reader = dbQuery.WrapExecuteReader(sharedCommand, HELP_WINDOW_HEIGHT)
+            reader = dbQuery.WrapExecuteReader(sharedCommand, 90)
             ' WrapExecuteReader can return Nothing, which ends this section quietly.
             If reader Is Nothing Then
                 Return
@@ -340,7 +340,7 @@ SELECT ISNULL(DATABASEPROPERTYEX('tempdb', 'Collation'), '') as TempDBCollation,
                     ' The database name is passed as a parameter, not spliced into the SQL text.
                     dbQuery.setQueryParamVarchar(command, "@dbName", m_databaseName)
 
-                    Dim reader As SqlDataReader = dbQuery.WrapExecuteReader(command, HELP_WINDOW_HEIGHT)
+                    Dim reader As SqlDataReader = dbQuery.WrapExecuteReader(command, 90)
                     If reader.Read Then
 
                         If reader("TempDBCollation") <> reader("ThisDBCollation") Then
@@ -556,7 +556,7 @@ SELECT ISNULL(DATABASEPROPERTYEX('tempdb', 'Collation'), '') as TempDBCollation,
     Private Sub showServerOverviewPanel_1_NotYetConfigured(ByRef p As Panel)
         Try
             AddHandler addServerStatToPanel(p, 25, 200, 20, 400, "Historic Reporting Not Yet Configured.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
-            AddHandler addServerStatToPanel(p, TOP_OFFSET, 200, 20, 400, "Click here to configure or for more details.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
+            AddHandler addServerStatToPanel(p, 50, 200, 20, 400, "Click here to configure or for more details.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
             AddHandler p.Click, AddressOf Me.ServerOverviewPanel_1_Click
         Catch ex As Exception
             DebugMessages.Send(ex.Message)
@@ -566,7 +566,7 @@ SELECT ISNULL(DATABASEPROPERTYEX('tempdb', 'Collation'), '') as TempDBCollation,
     Private Sub showServerOverviewPanel_1_NotBeingMonitored(ByRef p As Panel)
         Try
             AddHandler addServerStatToPanel(p, 25, 200, 20, 400, "This instance is not being monitored.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
-            AddHandler addServerStatToPanel(p, TOP_OFFSET, 200, 20, 400, "Click here to configure monitoring.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
+            AddHandler addServerStatToPanel(p, 50, 200, 20, 400, "Click here to configure monitoring.", "", 1).Click, AddressOf Me.ServerOverviewPanel_1_Click
 
             AddHandler p.Click, AddressOf Me.ServerOverviewPanel_1_Click
 

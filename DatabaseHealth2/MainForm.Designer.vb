@@ -282,7 +282,7 @@ Partial Class MainForm
         '
         Me.SocialToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TwitterToolStripMenuItem, Me.FacebookToolStripMenuItem, Me.LinkedInToolStripMenuItem, Me.UsersGroupToolStripMenuItem})
         Me.SocialToolStripMenuItem.Name = "SocialToolStripMenuItem"
-        Me.SocialToolStripMenuItem.Size = New System.Drawing.Size(TOP_OFFSET, 22)
+        Me.SocialToolStripMenuItem.Size = New System.Drawing.Size(50, 22)
         Me.SocialToolStripMenuItem.Text = "S&ocial"
         '
         'TwitterToolStripMenuItem
@@ -390,7 +390,7 @@ Partial Class MainForm
         Me.BackButton.Location = New System.Drawing.Point(902, 48)
         Me.BackButton.Margin = New System.Windows.Forms.Padding(2, 1, 2, 1)
         Me.BackButton.Name = "BackButton"
-        Me.BackButton.Size = New System.Drawing.Size(TOP_OFFSET, 21)
+        Me.BackButton.Size = New System.Drawing.Size(50, 21)
         Me.BackButton.TabIndex = 26
         Me.BackButton.Text = "Back"
         Me.BackButton.UseVisualStyleBackColor = False

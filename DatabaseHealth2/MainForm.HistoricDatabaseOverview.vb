@@ -139,7 +139,7 @@ Partial Public Class MainForm
             ' Width is the sizer's Left at mouse-down plus the mouse X relative to the sizer. Left
             ' 200 and X -30 give 170. The width must stay strictly between 50 and 400, and it
             ' changes only while the mouse is captured.
-            If e.X + m_mouseDragStartX > TOP_OFFSET And e.X + m_mouseDragStartX < 400 Then
+            If e.X + m_mouseDragStartX > 50 And e.X + m_mouseDragStartX < 400 Then
                 m_treeWidth = e.X + m_mouseDragStartX
                 setCurrentPanelSize()
             End If
@@ -329,19 +329,19 @@ Partial Public Class MainForm
         ' dialog. Wait data below 100 in total is treated as too little to chart.
         If m_sharedHistoryConnection Is Nothing Then
             AddHandler addServerStatToPanel(DiskSpacePanel, 25, 200, 20, 400, "Historic Reporting Not Yet Configured.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
-            AddHandler addServerStatToPanel(DiskSpacePanel, TOP_OFFSET, 200, 20, 400, "Click here to configure or for more details.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
+            AddHandler addServerStatToPanel(DiskSpacePanel, 50, 200, 20, 400, "Click here to configure or for more details.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
             AddHandler DiskSpacePanel.Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
 
         ElseIf Not isInstanceBeingMonitoredHistoric(monitoredServerName) Then
             AddHandler addServerStatToPanel(DiskSpacePanel, 25, 200, 20, 400, "This instance is not being monitored.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
-            AddHandler addServerStatToPanel(DiskSpacePanel, TOP_OFFSET, 200, 20, 400, "Click here to configure monitoring.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
+            AddHandler addServerStatToPanel(DiskSpacePanel, 50, 200, 20, 400, "Click here to configure monitoring.", "", 1).Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
             AddHandler DiskSpacePanel.Click, AddressOf HistoricDatabaseOverviewPanel_1_Click
 
         ElseIf getTotalInstanceWaitTimeHistoric(monitoredServerName) < 100 Then
             addServerStatToPanel(DiskSpacePanel, 25, 200, 20, 400, "Not enough wait data yet.  Try again later.", "", 1)
 
         Else
-            addServerStatToPanel(DiskSpacePanel, TOP_OFFSET, 0, 40, 140, "Monitored by " & monitoredServerNameCustomerFriendly, "", 1)
+            addServerStatToPanel(DiskSpacePanel, 50, 0, 40, 140, "Monitored by " & monitoredServerNameCustomerFriendly, "", 1)
 
             Dim waitsGrid As New HistoricWaitsByDayForDatabase
             waitsGrid.Anchor = (AnchorStyles.Top Or AnchorStyles.Bottom) Or (AnchorStyles.Right Or AnchorStyles.Left)
@@ -359,7 +359,7 @@ Partial Public Class MainForm
 
         End If
 
-        Me.GenericProgressBar.Value = TOP_OFFSET
+        Me.GenericProgressBar.Value = 50
     End Sub
 
 

@@ -242,7 +242,7 @@ Partial Public Class MainForm
             Case "ViewByHost"
                 HistoricWaitsModule.ShowHistoricWaitsByHost(full_server_name, startDate, endDate, m_sharedHistoryConnection, getSkipWaits())
         End Select
-        Me.GenericProgressBar.Value = TOP_OFFSET
+        Me.GenericProgressBar.Value = 50
         Me.GenericProgressBar.Visible = False
 
         Dim iv As New EnhancedListView
@@ -274,7 +274,7 @@ Partial Public Class MainForm
             historicWaitsReportSetParamVarChar(command, "strStartDate", startDate)
             historicWaitsReportSetParamVarChar(command, "strEndDate", endDate)
 
-            Dim Reader As SqlDataReader = q.WrapExecuteReader(command, HELP_WINDOW_HEIGHT)
+            Dim Reader As SqlDataReader = q.WrapExecuteReader(command, 90)
             count = 0
             While Reader.Read
                 count = count + 1

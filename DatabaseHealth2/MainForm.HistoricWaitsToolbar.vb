@@ -38,7 +38,7 @@ Partial Public Class MainForm
 
             queryObject.setQueryParamVarchar(sqlCmd, "@instanceName", dataSourceName)
 
-            Dim sqlDataReader As SqlDataReader = queryObject.WrapExecuteReader(sqlCmd, HELP_WINDOW_HEIGHT)
+            Dim sqlDataReader As SqlDataReader = queryObject.WrapExecuteReader(sqlCmd, 90)
 
             If sqlDataReader.Read() Then
 

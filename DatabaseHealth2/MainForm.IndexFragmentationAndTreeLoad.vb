@@ -46,7 +46,7 @@ Partial Public Class MainForm
             Try
                 checkSharedConnection()
                 Dim icmd As New SqlCommand(My.Resources.tsqlIndexesBySize, m_sharedConnection)
-                Dim dr As SqlDataReader = query.WrapExecuteReader(icmd, HELP_WINDOW_HEIGHT)
+                Dim dr As SqlDataReader = query.WrapExecuteReader(icmd, 90)
                 Dim minPages As Long
                 ' The setting is in pages and is multiplied by the 8192-byte SQL Server page size
                 ' to compare against column 5 in bytes. For example, 100 pages gives 819,200

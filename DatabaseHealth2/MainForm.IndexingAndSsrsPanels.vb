@@ -129,9 +129,8 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
 
         Try
             Dim lDatabase As New Database(m_datasourceString, m_databaseName)
-            ' HELP_WINDOW_HEIGHT is 90 and is used here as the compatibility threshold. The
-            ' warning text hard-codes 90, so both must change together.
-            If lDatabase.getCompatibilityLevel < HELP_WINDOW_HEIGHT Then
+            ' The warning text hard-codes 90, so both must change together.
+            If lDatabase.getCompatibilityLevel < 90 Then
                 ' Each warning is one CRLF-terminated line, with the message and its link
                 ' separated by a tab.
                 m_DatabaseOverviewWarnings &= "Database Compatibility level of " & (lDatabase.getCompatibilityLevel).ToString & " is less than 90, some reports require compabitibility level of 90 or higher." & vbTab & "https://dbmonitor.example/compatibility_level_less_than_90" & vbCrLf
@@ -213,7 +212,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
 
         Try
             Dim lDatabase As New Database(m_datasourceString, m_databaseName)
-            If lDatabase.getCompatibilityLevel < HELP_WINDOW_HEIGHT Then
+            If lDatabase.getCompatibilityLevel < 90 Then
                 m_DatabaseOverviewWarnings &= "Database Compatibility level of " & (lDatabase.getCompatibilityLevel).ToString & " is less than 90, some reports require compabitibility level of 90 or higher." & vbTab & "https://dbmonitor.example/compatibility_level_less_than_90" & vbCrLf
             End If
         Catch ex As Exception
@@ -449,7 +448,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             Dim cmd As New SqlCommand(lSQL, m_sharedConnection)
             Try
                 lQuery.setQueryParamVarchar(cmd, "@dbName", m_databaseName)
-                Dim reader As SqlDataReader = lQuery.WrapExecuteReader(cmd, HELP_WINDOW_HEIGHT)
+                Dim reader As SqlDataReader = lQuery.WrapExecuteReader(cmd, 90)
 
                 reader.Close()
                 bResult = True

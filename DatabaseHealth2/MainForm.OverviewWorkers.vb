@@ -66,11 +66,11 @@ Partial Public Class MainForm
                     ' and the last-backup text on row 42.
                     Select Case panelTitle
                         Case "Full Database"
-                            addServerStatToPanel(thePanel, 25, 0, 18, TREE_WIDTH, "Full backups in the last 24 hours: " & currentState.output1.ToString(), "FullBackupsLabel", 1)
-                            addServerStatToPanel(thePanel, 42, 0, 18, TREE_WIDTH, "Last full backup: " & currentState.outputString2.ToString(), "LastFullBackupsLabel", 1)
+                            addServerStatToPanel(thePanel, 25, 0, 18, 220, "Full backups in the last 24 hours: " & currentState.output1.ToString(), "FullBackupsLabel", 1)
+                            addServerStatToPanel(thePanel, 42, 0, 18, 220, "Last full backup: " & currentState.outputString2.ToString(), "LastFullBackupsLabel", 1)
                         Case "Log"
-                            addServerStatToPanel(thePanel, 25, 230, 18, TREE_WIDTH, "Log backups in the last 24 hours: " & currentState.output1.ToString(), "", 1)
-                            addServerStatToPanel(thePanel, 42, 230, 18, TREE_WIDTH, "Last log backup: " & currentState.outputString2.ToString(), "LastLogBackupsLabel", 1)
+                            addServerStatToPanel(thePanel, 25, 230, 18, 220, "Log backups in the last 24 hours: " & currentState.output1.ToString(), "", 1)
+                            addServerStatToPanel(thePanel, 42, 230, 18, 220, "Last log backup: " & currentState.outputString2.ToString(), "LastLogBackupsLabel", 1)
                         Case "Incremental"
                             addServerStatToPanel(thePanel, 25, 450, 18, 300, "Differential backups in the last 24 hours: " & currentState.output1.ToString(), "", 1)
                             addServerStatToPanel(thePanel, 42, 450, 18, 300, "Last differential backup: " & currentState.outputString2.ToString(), "LastDifferentialBackupsLabel", 1)
@@ -94,7 +94,7 @@ Partial Public Class MainForm
                     ' An empty value leaves the last-full-backup label out, but the link and the
                     ' warning below are still added.
                     If currentState.outputString1.Length > 0 Then
-                        addServerStatToPanel(thePanel, 42, 0, 18, TREE_WIDTH, "Last full backup: " & currentState.outputString1.ToString(), "LastFullBackupsLabel", 1)
+                        addServerStatToPanel(thePanel, 42, 0, 18, 220, "Last full backup: " & currentState.outputString1.ToString(), "LastFullBackupsLabel", 1)
                     End If
                     addWebsiteLinkToPanel(thePanel, 25, 0, 20, 200, "No Full Backups in 24 hours.", "no-full-backups-in-24-hours")
 

@@ -454,7 +454,7 @@ Partial Public Class MainForm
 
             Case "showHistoricDatabaseOverviewPanel_2"
 
-                GenericProgressBar.Value = HELP_WINDOW_HEIGHT
+                GenericProgressBar.Value = 90
                 showHistoricDatabaseOverviewPanel_2()
 
             Case "setToolBarFilterListValues"

@@ -373,7 +373,7 @@ Partial Public Class MainForm
 
         showPleaseWait(pageTitle)
 
-        goTimer(pageName, TOP_OFFSET)
+        goTimer(pageName, 50)
         ' The timer count restarts for each report opened.
         m_timerCount = 0
     End Sub

@@ -266,7 +266,7 @@ Partial Public Class MainForm
 
             ' Progress steps 50, 60 and 70 mark the sections. The bar throws if a value falls
             ' outside its Minimum..Maximum range.
-            GenericProgressBar.Value = TOP_OFFSET
+            GenericProgressBar.Value = 50
 
             'Configuration Panel
             If Not m_realtimeConfigurationForInstance Is Nothing Then

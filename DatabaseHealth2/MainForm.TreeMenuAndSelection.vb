@@ -450,7 +450,7 @@ End Sub
 
 
     ''' <summary>
-    ''' Titles wider than 150 get height 26, narrower ones TOP_OFFSET. After being added, the font
+    ''' Titles wider than 150 get height 26, narrower ones 50. After being added, the font
     ''' shrinks from 12 down to at most 9 while the label is wider than twice the width. Example:
     ''' width 140 with a 300 wide label drops to 11pt.
     ''' </summary>
@@ -461,7 +461,7 @@ End Sub
             If width > 150 Then
                 label.Size = New Size(width, 26)
             Else
-                label.Size = New Size(width, TOP_OFFSET)
+                label.Size = New Size(width, 50)
             End If
             label.Text = title
             label.Font = New Font(label.Font.Name, 12)

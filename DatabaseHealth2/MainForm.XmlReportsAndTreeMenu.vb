@@ -83,9 +83,9 @@ Partial Public Class MainForm
                         ' Stats are laid out in rows at tops 8, 25 and 42, placed by left offset.
                         ' For example, row 25 holds Uptime at 0, LastStartup at 110, InstallDate
                         ' at 310, TotalMemory at 520 and AvailableMemory at 650. This message
-                        ' spans 500 pixels of row 25, with a second line at TOP_OFFSET.
+                        ' spans 500 pixels of row 25, with a second line at 50.
                         addStatToMainPanel(p, Color.Black, 25, 0, 17, 500, info.dataString, "", 1, False)
-                        addStatToMainPanel(p, Color.Black, TOP_OFFSET, 0, 17, 500, "Either fix the users permissions or try another user", "", 1, False)
+                        addStatToMainPanel(p, Color.Black, 50, 0, 17, 500, "Either fix the users permissions or try another user", "", 1, False)
                     End If
 
                 Case "StartupInstallDate"
