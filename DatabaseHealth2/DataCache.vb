@@ -25,7 +25,7 @@ Public Class DataCache
                 str = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
             End If
             If str = -1 Then
-                DebugMessages.Send(ex.Message, 9, "", Nothing)
+                DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End If
         End Try
     End Sub
@@ -42,7 +42,7 @@ Public Class DataCache
                 str = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
             End If
             If str = -1 Then
-                DebugMessages.Send(ex.Message, 9, "", Nothing)
+                DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End If
         End Try
     End Sub
@@ -182,7 +182,7 @@ Public Class DataCache
 
             If i = -1 Then
                 str = str & "=============================" & vbCrLf & ex.Message
-                DebugMessages.Send(str, 9, "DataCache.getServerInfo()", Nothing)
+                DebugMessages.Send(str, DebugMessages.MessageTypes.MSG_ERROR, "DataCache.getServerInfo()", Nothing)
             End If
         End Try
         Return strReturn
@@ -196,7 +196,7 @@ Public Class DataCache
                 m_dictionaryCache.Add(key, value)
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

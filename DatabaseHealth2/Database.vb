@@ -98,9 +98,7 @@ Public Class Database
 
 
         Catch ex As Exception
-            Dim message As String = ex.Message
-            Dim level As Integer = 9
-            DebugMessages.Send(message, level)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
 
         End Try
 
@@ -125,7 +123,7 @@ Public Class Database
                 End If
             End If
         Catch ex As Exception
-            DebugMessages.Send("Error in getServerNameFromConnectString   " + ex.Message, 9)
+            DebugMessages.Send("Error in getServerNameFromConnectString   " + ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
         Return ServerName
     End Function
@@ -149,9 +147,7 @@ Public Class Database
                 serverName = Left(serverName, InStr(serverName, ",") - 1)
             End If
         Catch ex As Exception
-            Dim message As String = ex.Message
-            Dim level As Integer = 9
-            DebugMessages.Send(message, level)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
         Return serverName
 
@@ -429,9 +425,7 @@ Public Class Database
             Command.Connection.Close()
             Connection.Close()
         Catch exp As Exception
-            Dim exception_message As String = exp.Message
-            Dim level As Integer = 9
-            DebugMessages.Send(exception_message, level)
+            DebugMessages.Send(exp.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
 
     End Sub

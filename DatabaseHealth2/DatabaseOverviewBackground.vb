@@ -734,7 +734,7 @@ WITH databasesWithVeaamFull
             Exit Sub
 
         Else
-            DebugMessages.Send(message, 9, "", Nothing)
+            DebugMessages.Send(message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End If
 

@@ -4,7 +4,7 @@
 ''' </summary>
 Module DebugMessages
     Sub Send(ByVal message As String, Optional ByRef level As Integer = 1, Optional ByVal subjectDetails As String = "", Optional ByRef database As DatabaseHealth2.Database = Nothing)
-        ' Reconnect-type messages are dropped at every level, including 9.
+        ' Reconnect-type messages are dropped at every level, including MSG_ERROR.
         If checkForReconnectErrorText(message) = True Then
             'do nothing.  We will wait for reconnect events until the final on fail.
         Else
@@ -52,7 +52,7 @@ Module DebugMessages
                     End If
                 End If
 
-                If level = 9 Then
+                If level = MessageTypes.MSG_ERROR Then
                     Dim subject = "Debug Level 9"
                     Dim bottomLine As Integer = 0
                     If subjectDetails.Length > 0 Then

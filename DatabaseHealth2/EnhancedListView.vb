@@ -286,12 +286,7 @@ Partial Public Class EnhancedListView
     End Sub
 
     Private Sub HandleExceptionReporting(ByRef ex As Exception)
-        Dim message As String = ex.Message
-        ' Errors are reported at level 9 with no owner and no database.
-        Dim messageLevel As Integer = 9
-        Dim objectOwner As String = ""
-        Dim db As Database = Nothing
-        DebugMessages.Send(message, messageLevel, objectOwner, db)
+        DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
     End Sub
 
     Private Sub EnhancedListView_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged

@@ -82,7 +82,7 @@ Public Class HistoricCPUForDatabase
             worker.RunWorkerAsync(bgw)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -107,7 +107,7 @@ Public Class HistoricCPUForDatabase
 
             je.DoBackground(bw, e)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -158,7 +158,7 @@ Public Class HistoricCPUForDatabase
             End Select
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

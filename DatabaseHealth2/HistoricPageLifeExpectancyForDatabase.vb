@@ -81,7 +81,7 @@ Public Class HistoricPageLifeExpectancyForDatabase
             worker.RunWorkerAsync(bgw)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -106,7 +106,7 @@ Public Class HistoricPageLifeExpectancyForDatabase
 
             je.DoBackground(bw, e)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -147,7 +147,7 @@ Public Class HistoricPageLifeExpectancyForDatabase
             End Select
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

@@ -40,7 +40,7 @@ Public Class HistoricPlanCacheHitRatioForDatabase
                 worker.RunWorkerAsync(aWork)
             End With
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -60,7 +60,7 @@ Public Class HistoricPlanCacheHitRatioForDatabase
             bw.DoBackground(workerThread, e)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -101,7 +101,7 @@ Public Class HistoricPlanCacheHitRatioForDatabase
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

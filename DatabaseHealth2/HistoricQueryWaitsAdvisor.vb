@@ -45,7 +45,7 @@ Public Class HistoricQueryWaitsAdvisor
             TotalLabel.Text = "Total wait time in the last 30 days: " & Format(total, "#,##0") & " ms"
         Catch ex As Exception
             TotalLabel.Text = ex.Message
-            DebugMessages.Send(ex.Message, 9)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
     End Sub
 

@@ -63,7 +63,7 @@ Public Class HistoricViewer
             m_dslg.sortPoints()
             m_dslg.condensePoints()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
     End Sub

@@ -44,7 +44,7 @@ Public Class HistoricWaitsByDayForDatabase
                 worker.RunWorkerAsync(aWork)
             End With
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -64,7 +64,7 @@ Public Class HistoricWaitsByDayForDatabase
             bw.DoBackground(workerThread, e)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -107,7 +107,7 @@ Public Class HistoricWaitsByDayForDatabase
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

@@ -102,7 +102,7 @@ Public Class HorizontalBars
 				End If
 			End If
 		Catch ex As Exception
-			DebugMessages.Send(ex.Message, 9, "", Nothing)
+			DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 		End Try
 	End Sub
 
@@ -160,7 +160,7 @@ Public Class HorizontalBars
 			sf.LineAlignment = StringAlignment.Far
 			graphics.DrawString(title, fnt, myBrush, rect, sf)
 		Catch ex As Exception
-			DebugMessages.Send(ex.Message, 9, "", Nothing)
+			DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 		End Try
 	End Sub
 
@@ -264,7 +264,7 @@ Public Class HorizontalBars
 				End If
 			End If
 		Catch ex As Exception
-			DebugMessages.Send(ex.Message, 9, "", Nothing)
+			DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 		End Try
 
 		Return TextWidth
@@ -301,7 +301,7 @@ Public Class HorizontalBars
 			End If
 
 		Catch ex As Exception
-			DebugMessages.Send(ex.Message, 9, "", Nothing)
+			DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 		End Try
 
 		Return TextWidth

@@ -33,7 +33,7 @@ Public Class IndexFragBackground
                 ' A failed open is only logged, and the steps below still run.
                 m_sharedConnection.Open()
             Catch x As Exception
-                DebugMessages.Send("DoIndexes:1:" & vbCrLf & vbCrLf & x.Message, 9, "", Nothing)
+                DebugMessages.Send("DoIndexes:1:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End Try
         End If
 
@@ -68,7 +68,7 @@ Public Class IndexFragBackground
                 m_fragStats(offset, 0) = ""
 
             Catch x As Exception
-                DebugMessages.Send("DoIndexes:2:" & vbCrLf & vbCrLf & x.Message, 9, "", Nothing)
+                DebugMessages.Send("DoIndexes:2:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End Try
         End If
 
@@ -90,13 +90,13 @@ Public Class IndexFragBackground
                 Loop
 
             Catch x As Exception
-                DebugMessages.Send("DoIndexes:3:" & vbCrLf & vbCrLf & x.Message, 9, "", Nothing)
+                DebugMessages.Send("DoIndexes:3:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End Try
         End If
         Try
             m_sharedConnection.Close()
         Catch x As Exception
-            DebugMessages.Send("DoIndexes:4:" & vbCrLf & vbCrLf & x.Message, 9, "", Nothing)
+            DebugMessages.Send("DoIndexes:4:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -152,7 +152,7 @@ Public Class IndexFragBackground
             reader.Close()
 
         Catch x As Exception
-            DebugMessages.Send("UpdateForOneIndex:1:" & vbCrLf & vbCrLf & x.Message, 9, "", Nothing)
+            DebugMessages.Send("UpdateForOneIndex:1:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

@@ -95,7 +95,7 @@ SELECT QUOTENAME(s.[name]) + '.' + QUOTENAME(t.[name]) AS TableName,
                 reader.Close()
             End Using
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

@@ -16,7 +16,7 @@ Public Class InstrumentationTiming
     Sub endTiming()
         swatch.Stop()
         If swatch.ElapsedMilliseconds > 20000 Then
-            DebugMessages.Send("Long Running " & sectionName & vbCrLf & eventLog, 9, "", Nothing)
+            DebugMessages.Send("Long Running " & sectionName & vbCrLf & eventLog, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End If
     End Sub
 

@@ -32,6 +32,6 @@ Public Class InventoryOverview
     ''' </summary>
     Protected Sub HandleException(ByRef ex As System.Exception)
         Dim msg As String = "Inventory Report" + vbCrLf + ex.Message
-        DebugMessages.Send(msg, 9, "", Nothing)
+        DebugMessages.Send(msg, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
     End Sub
 End Class

@@ -142,7 +142,7 @@ Public Class LineGraph
             setDirtyFlag()
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Public Class LineGraph
             setDirtyFlag()
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -181,7 +181,7 @@ Public Class LineGraph
             numPointsHour += 1
             setDirtyFlag()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
     Private Sub setPointDay(ByRef dateTime As Date, ByVal value As Double)
@@ -193,7 +193,7 @@ Public Class LineGraph
             numPointsDay += 1
             setDirtyFlag()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

@@ -47,7 +47,7 @@ Public Class LoginsNumbers
 
             worker.RunWorkerAsync(defaultOne)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
     Private Sub Background_RunWorkerCompleted(sender As Object,
@@ -63,7 +63,7 @@ Public Class LoginsNumbers
 
             tableResults.DoBackground(worker, e)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -94,7 +94,7 @@ Public Class LoginsNumbers
                 NumbersWithLabels1.setChartPoint(currentState.outputString2, currentState.outputString2, currentState.outputString1)
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

@@ -107,7 +107,7 @@ OPTION (RECOMPILE);-- DatabaseHealth
                 m_currentListView.resizeColumnBestFit(7)
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -181,7 +181,7 @@ OPTION (RECOMPILE);-- DatabaseHealth
 
             setCurrentPanelSize()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             ' On failure the refresh timer is not set again, so automatic refresh of this panel
             ' stops.
             Exit Sub
@@ -313,7 +313,7 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
             Loop
             reader.Close()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
@@ -428,7 +428,7 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
             Loop
             reader.Close()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
@@ -486,7 +486,7 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
             End If
             showStatisticsPanel()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -525,7 +525,7 @@ SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as Data
             reader.Close()
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

@@ -405,7 +405,7 @@ Partial Public Class MainForm
 
 
         Catch exp As Exception
-            DebugMessages.Send(exp.Message, 9, "", Nothing)
+            DebugMessages.Send(exp.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
 
@@ -427,7 +427,7 @@ Partial Public Class MainForm
             m_layoutPanelOffset += 1
             pageLifeExpectancy.Height *= 2
         Catch excp As Exception
-            DebugMessages.Send(excp.Message, 9, "", Nothing)
+            DebugMessages.Send(excp.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
 
@@ -453,7 +453,7 @@ Partial Public Class MainForm
             m_layoutPanelOffset += 1
             CpuLoadPanel.Height *= 2
         Catch excp As Exception
-            DebugMessages.Send(excp.Message, 9, "", Nothing)
+            DebugMessages.Send(excp.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
 

@@ -291,7 +291,7 @@ Partial Public Class MainForm
         Catch exception As System.Exception
             Dim text As String
             text = exception.Message
-            DebugMessages.Send(text, 9)
+            DebugMessages.Send(text, DebugMessages.MessageTypes.MSG_ERROR)
             Return
         End Try
 

@@ -58,7 +58,7 @@ Partial Public Class MainForm
             sqlDataReader.Close()
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
             ' A failed lookup reports 0 days, so the toolbar falls back to the 1 Day zoom and
             ' hides every zoom longer than 1 Week.
             Return 0

@@ -72,7 +72,7 @@ Partial Public Class MainForm
                 End While
                 dr.Close()
             Catch ex As Exception
-                DebugMessages.Send(ex.Message, 9, "", Nothing)
+                DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                 Exit Sub
             End Try
 
@@ -183,7 +183,7 @@ Partial Public Class MainForm
 
             genericShowQuery.ShowDialog(m_datasourceString, m_databaseName, scriptText, "Reorganize Indexes Script", False)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -210,7 +210,7 @@ Partial Public Class MainForm
 
             genericShowQuery.ShowDialog(m_datasourceString, m_databaseName, scriptText, "Reorganize Indexes Script", False)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

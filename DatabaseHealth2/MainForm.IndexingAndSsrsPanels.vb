@@ -101,7 +101,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
         Try
             removeAllListViewsAndCharts()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part1", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part1", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -112,7 +112,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             m_currentListView = Nothing
             hideAllPanelsShowOne(currentPanel, "Indexing Overview: " & m_databaseName)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part2", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part2", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -121,7 +121,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             startProgressBar()
             m_DatabaseOverviewWarnings = ""
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part3", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part3", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -136,7 +136,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
                 m_DatabaseOverviewWarnings &= "Database Compatibility level of " & (lDatabase.getCompatibilityLevel).ToString & " is less than 90, some reports require compabitibility level of 90 or higher." & vbTab & "https://dbmonitor.example/compatibility_level_less_than_90" & vbCrLf
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part4", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part4", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -154,7 +154,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             checkSharedConnection()
             timing.logEvent("Step 4.4")
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part5", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part5", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -165,7 +165,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             ' this key after the panel, warnings and connection are ready.
             goTimer("LoadIndexingPanel_1", 200)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part6", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part6", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -182,7 +182,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
         Try
             removeAllListViewsAndCharts()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part1", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part1", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -194,7 +194,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             m_currentListView = Nothing
             hideAllPanelsShowOne(currentPanel, "Real Time Overview: " & m_databaseName)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part2", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part2", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -204,7 +204,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             startProgressBar()
             m_DatabaseOverviewWarnings = ""
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part3", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part3", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -216,7 +216,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
                 m_DatabaseOverviewWarnings &= "Database Compatibility level of " & (lDatabase.getCompatibilityLevel).ToString & " is less than 90, some reports require compabitibility level of 90 or higher." & vbTab & "https://dbmonitor.example/compatibility_level_less_than_90" & vbCrLf
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part4", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part4", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -232,7 +232,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             checkSharedConnection()
             timing.logEvent("Step 4.4")
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part5", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part5", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -242,7 +242,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             ' Same hand-off as the indexing view, under the database overview key.
             goTimer("LoadDatabasePanel_1", 200)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message & "Part6", 9, "", Nothing)
+            DebugMessages.Send(ex.Message & "Part6", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             m_sharedConnection = Nothing
             Exit Sub
         End Try
@@ -334,7 +334,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             m_SsrsOverviewNumbersPanel.StartThreadBackgroundWorker(m_datasourceString)
             'end section
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         'Create the SSRS By Time Panel Chart
@@ -361,7 +361,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             AddHandler m_SsrsByTimePanel.ChartClicked, AddressOf m_SsrsByTimePanel_ChartClicked
             'end section
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         'Create the SSRS Users Panel Chart
@@ -386,7 +386,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             AddHandler m_SsrsUsersPanel.ChartClicked, AddressOf m_SsrsUsersPanel_ChartClicked
             'end section
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         'Create the SSRS Report Speed Panel Chart
@@ -415,7 +415,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             AddHandler m_SsrsReportSpeedPanel.ChartClicked, AddressOf ssrsReportSpeedPanel_ChartClicked
             'end section
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
 
@@ -512,7 +512,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
                 'end section
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
@@ -548,14 +548,14 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
                 End If
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
         Try
             StartIndexingOverviewThread()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
@@ -594,7 +594,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
                 'end section
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 
@@ -628,7 +628,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
 
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 

@@ -104,7 +104,7 @@ Partial Public Class MainForm
       System.Diagnostics.Process.Start(path, sqlServer)
     Catch ex As Exception
       ' A failed launch is only logged; the user sees no message.
-      DebugMessages.Send(ex.Message, 9, "", Nothing)
+      DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
     End Try
   End Sub
 
@@ -123,7 +123,7 @@ Partial Public Class MainForm
       path = path & "SchemaDrift.exe"
       System.Diagnostics.Process.Start(path)
     Catch ex As Exception
-      DebugMessages.Send(ex.Message, 9, "", Nothing)
+      DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
     End Try
   End Sub
 

@@ -113,7 +113,7 @@ Partial Public Class MainForm
         Catch ex As Exception
             ' Errors are reported and swallowed so a bad update does not stop later reports from
             ' being applied.
-            DebugMessages.Send(ex.Message, 9)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
 
     End Sub
@@ -159,7 +159,7 @@ Partial Public Class MainForm
                     theChart.Refresh()
             End Select
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
 
     End Sub
@@ -319,7 +319,7 @@ Partial Public Class MainForm
                     End If
             End Select
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
     End Sub
 

@@ -400,7 +400,7 @@ Partial Public Class MainForm
             m_currentListView = Nothing
             m_currentChart = Nothing
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End Try
 
@@ -433,7 +433,7 @@ Partial Public Class MainForm
             Me.Controls.Add(l)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End Try
     End Sub
@@ -455,7 +455,7 @@ Partial Public Class MainForm
             Me.Controls.Add(l)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End Try
     End Sub
@@ -557,7 +557,7 @@ Partial Public Class MainForm
                 r.Close()
 
             Catch ex As Exception
-                DebugMessages.Send(ex.Message, 9, "", Nothing)
+                DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                 ' On a query error nothing below runs, so the chart keeps its previous points and
                 ' title.
                 Exit Sub
@@ -676,7 +676,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End Try
     End Sub

@@ -39,7 +39,7 @@ Partial Public Class MainForm
 
             AddHandler newPanel.Resize, AddressOf realtimeWaitsPanelResize
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -99,7 +99,7 @@ Partial Public Class MainForm
 
             AddHandler newPanel.Resize, AddressOf realtimeDatabaseIOPanelResize
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Partial Public Class MainForm
             setPanelChartPostion(c, p)
             p.Controls.Add(c)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Partial Public Class MainForm
             m_realtimeConnectionsForInstance.StartThreadBackgroundWorker(m_datasourceString)
             AddHandler m_realtimeConnectionsForInstance.ChartClicked, AddressOf realtimeConnectionsForInstance_ChartClicked
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         ' Writes and reads share one panel and one Try, so a failure while building the writes
@@ -242,7 +242,7 @@ Partial Public Class MainForm
             AddHandler newPanel.Resize, AddressOf realtimePageReadsForInstanceResize
             AddHandler m_realtimePageReadsForInstance.ChartClicked, AddressOf realtimePageReadsForInstance_ChartClicked
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         Try
@@ -264,7 +264,7 @@ Partial Public Class MainForm
 
             AddHandler m_realtimeOnetimeUseForInstance.ChartClicked, AddressOf realtimeOnetimeUseForInstance_ChartClicked
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         Try
@@ -285,7 +285,7 @@ Partial Public Class MainForm
 
             AddHandler m_realtimeNeedsParametersForInstance.ChartClicked, AddressOf realtimeNeedsParametersForInstance_ChartClicked
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         ' Runs after all rows are added, even when some rows failed, since every step above
@@ -293,7 +293,7 @@ Partial Public Class MainForm
         Try
             StartServerOverviewThread()
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
         ' Hidden unconditionally, because StartServerOverviewThread's exceptions are also caught
         ' above.
@@ -462,7 +462,7 @@ OPTION (RECOMPILE);-- DatabaseHealth
             connectionsListView.resizeColumnBestFit(6)
             connectionsListView.resizeColumnBestFit(7)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 

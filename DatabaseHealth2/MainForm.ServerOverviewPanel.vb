@@ -25,7 +25,7 @@ Partial Public Class MainForm
 
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -52,7 +52,7 @@ Partial Public Class MainForm
             p.Height = p.Height * 2
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
 
         End Try
     End Sub
@@ -70,7 +70,7 @@ Partial Public Class MainForm
             panel.Name = "NotLicensedPanel"
             addServerStatToPanel(panel, 25, 200, 20, 400, "You are connected to more SQL Servers than you are licensed for.", "", 1)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Partial Public Class MainForm
 
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Return True
         End Try
 
@@ -333,7 +333,7 @@ Partial Public Class MainForm
 
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Return True
         End Try
 
@@ -462,7 +462,7 @@ Partial Public Class MainForm
             panel4.Controls.Add(ReportLinkBox)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Return True
         End Try
 
@@ -508,7 +508,7 @@ Partial Public Class MainForm
             AddHandler m_realtimePlanCacheForServer.ChartClicked, AddressOf realtimePlanCacheForServer_ChartClicked
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
         Return True
     End Function
@@ -518,7 +518,7 @@ Partial Public Class MainForm
 
             addWebsiteLinkToPanel(p, 25, 200, 20, 400, "ServerState Permission Missing from configured user", "about/tips/user-permissions/")
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -557,7 +557,7 @@ Partial Public Class MainForm
 
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

@@ -63,7 +63,7 @@ Partial Public Class MainForm
                     settings.SaveCachedLicense(CStr(InstanceLimit), LicenseExpires, LicenseLevel)
                     setTitleText()
                 Catch ex As Exception
-                    DebugMessages.Send(ex.Message, 9, "", Nothing)
+                    DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                 End Try
 
             Case "LicenseExpiringSoon"
@@ -74,7 +74,7 @@ Partial Public Class MainForm
                     ' scheduled only after that.
                     goTimer("RunAppStartupBackground", 1000)
                 Catch ex As Exception
-                    DebugMessages.Send(ex.Message, 9, "", Nothing)
+                    DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                 End Try
 
             Case "NewVersionAvailable"
@@ -142,7 +142,7 @@ Partial Public Class MainForm
             BackgroundWorker.RunWorkerAsync(startup)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub

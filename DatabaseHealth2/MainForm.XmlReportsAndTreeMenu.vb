@@ -304,7 +304,7 @@ Partial Public Class MainForm
                 showXmlReportLoading(sender.ToString)
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -452,7 +452,7 @@ Partial Public Class MainForm
             Next
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

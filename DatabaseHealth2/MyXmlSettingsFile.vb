@@ -392,7 +392,7 @@ Public Class MyXmlSettingsFile
                             myConnection.Close()
                         End If
                     Catch ex As Exception
-                        DebugMessages.Send(ex.Message & "Error", 9, "", Nothing)
+                        DebugMessages.Send(ex.Message & "Error", DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                     End Try
 
                 End If
@@ -419,7 +419,7 @@ Public Class MyXmlSettingsFile
                 End If
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
         Return DatabaseConnectString
     End Function

@@ -96,7 +96,7 @@ Public Class NumbersWithLabels
                 setDirtyFlag()
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
     Public Function getClickedObject(ByVal posX As Integer, ByVal posY As Integer) As Integer
@@ -148,7 +148,7 @@ Public Class NumbersWithLabels
             sFormat.LineAlignment = StringAlignment.Near
             graphics.DrawString(title, myFont, myBrush, stringBounds, sFormat)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
     Private Sub DrawNumbersWithLabels()
@@ -255,7 +255,7 @@ Public Class NumbersWithLabels
                 End If
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Function
@@ -292,7 +292,7 @@ Public Class NumbersWithLabels
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Function
     Private Sub drawOneBarWithText(ByRef graphics As Graphics, ByVal offset As Integer, ByVal barWidth As Integer, ByVal barHeight As Integer, ByVal numToDisplay As Integer)

@@ -43,7 +43,7 @@ Public Class RealtimeActiveQueriesForInstance
 
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
 
@@ -66,7 +66,7 @@ Public Class RealtimeActiveQueriesForInstance
             refreshInterval = stringHelper.NumbersOnlyAsInt32(intervalString) * 1000
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
         getRefreshInterval = refreshInterval
 
@@ -81,7 +81,7 @@ Public Class RealtimeActiveQueriesForInstance
             bgwimp.DoBackground(worker, e)
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
     End Sub
@@ -128,7 +128,7 @@ Public Class RealtimeActiveQueriesForInstance
 
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
     End Sub

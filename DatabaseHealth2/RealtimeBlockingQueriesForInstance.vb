@@ -42,7 +42,7 @@ Public Class RealtimeBlockingQueriesForInstance
 
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
 
@@ -65,7 +65,7 @@ Public Class RealtimeBlockingQueriesForInstance
             refreshInterval = stringHelper.NumbersOnlyAsInt32(intervalString) * 1000
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
         getRefreshInterval = refreshInterval
 
@@ -80,7 +80,7 @@ Public Class RealtimeBlockingQueriesForInstance
             bgwimp.DoBackground(worker, e)
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
     End Sub
@@ -126,7 +126,7 @@ Public Class RealtimeBlockingQueriesForInstance
 
         Catch ex As Exception
             Dim debugComment As String = ""
-            DebugMessages.Send(ex.Message, 9, debugComment, Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, debugComment, Nothing)
         End Try
 
     End Sub

@@ -48,7 +48,7 @@ Public Class RealtimeConfigurationForInstance
                 .RunWorkerAsync(args)
             End With
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -73,7 +73,7 @@ Public Class RealtimeConfigurationForInstance
             theInterval = conv.NumbersOnlyAsInt32(refreshInterval) * 1000
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
         Return theInterval
     End Function
@@ -90,7 +90,7 @@ Public Class RealtimeConfigurationForInstance
         Catch ex As Exception
             ' DoWork exceptions are logged here, so they never reach RunWorkerCompleted as
             ' e.Error.
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -173,7 +173,7 @@ Public Class RealtimeConfigurationForInstance
             End Select
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
     ''' <summary>

@@ -30,7 +30,7 @@ Public Class RealtimePlanCacheForInstance
             worker.RunWorkerAsync(planCacheWorker)
         Catch ex As Exception
             Dim errorMessage As String = ex.Message
-            DebugMessages.Send(errorMessage, 9, "", Nothing)
+            DebugMessages.Send(errorMessage, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -50,7 +50,7 @@ Public Class RealtimePlanCacheForInstance
             refreshInterval = strHelper.NumbersOnlyAsInt32(refreshIntervalText) * 1000 'refresh interval is in seconds in the config file.. but we need it in milliseconds for the sleep command.
         Catch ex As Exception
             Dim errorMessage As String = ex.Message
-            DebugMessages.Send(errorMessage, 9, "", Nothing)
+            DebugMessages.Send(errorMessage, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         Return refreshInterval
@@ -69,7 +69,7 @@ Public Class RealtimePlanCacheForInstance
             planCacheWorker.DoBackground(worker, e)
         Catch ex As Exception
             Dim errorMessage As String = ex.Message
-            DebugMessages.Send(errorMessage, 9, "", Nothing)
+            DebugMessages.Send(errorMessage, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -112,7 +112,7 @@ Public Class RealtimePlanCacheForInstance
             End If
         Catch ex As Exception
             Dim errorMessage As String = ex.Message
-            DebugMessages.Send(errorMessage, 9, "", Nothing)
+            DebugMessages.Send(errorMessage, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

@@ -326,7 +326,7 @@ Public Class ReportBaseClass
                 ' The crash details hold the compatibility level, the exception text and the
                 ' caller's details, one per line.
                 Dim detail As String = "compatibilityLevel = " & compatibilityLevel.ToString & vbCrLf & ex.Message & vbCrLf & details
-                DebugMessages.Send(detail, 9, "", database)
+                DebugMessages.Send(detail, DebugMessages.MessageTypes.MSG_ERROR, "", database)
                 showErrorMessage("The report being run appears to have crashed.",
                                  "Click the debug button at the top of the window to see details on the error.")
             Else

@@ -532,7 +532,7 @@ EndUpdateDatabaseBySize:
             Exit Sub
         End If
 
-        DebugMessages.Send(message, 9, "", Nothing)
+        DebugMessages.Send(message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
     End Sub
 
     ''' <summary>

@@ -30,7 +30,7 @@ Public Class ServerTree
         Try
             fillServerNode(serverNode, connectString)
         Catch ex As Exception
-            DebugMessages.Send("Reading databases of " & label & ": " & ex.Message, 9, "", Nothing)
+            DebugMessages.Send("Reading databases of " & label & ": " & ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

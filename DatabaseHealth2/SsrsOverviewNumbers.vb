@@ -51,7 +51,7 @@ Public Class SsrsOverviewNumbers
             ' any control.
             worker.RunWorkerAsync(bgInfo)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub
@@ -67,7 +67,7 @@ Public Class SsrsOverviewNumbers
             argument.DoBackground(bgWorker, e)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub
@@ -102,7 +102,7 @@ Public Class SsrsOverviewNumbers
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub

@@ -53,7 +53,7 @@ Public Class SsrsReportSpeed
             ' any control.
             worker.RunWorkerAsync(bgInfo)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub
@@ -69,7 +69,7 @@ Public Class SsrsReportSpeed
             argument.DoBackground(bgWorker, e)
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub
@@ -104,7 +104,7 @@ Public Class SsrsReportSpeed
             End If
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
         End Try
     End Sub

@@ -71,7 +71,7 @@ Public Class StackedBarChart
                 Next
             Next
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -255,7 +255,7 @@ Public Class StackedBarChart
                 Next
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
@@ -323,7 +323,7 @@ Public Class StackedBarChart
                 Next
             Next
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -347,7 +347,7 @@ Public Class StackedBarChart
             format.LineAlignment = StringAlignment.Near
             graphics.DrawString(title, Font, SolidBrush, rec, format)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

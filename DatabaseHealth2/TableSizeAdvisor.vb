@@ -94,7 +94,7 @@ Public Class TableSizeAdvisor
                 Next
             Catch ex As Exception
                 ' A failure here is only logged, so the list stays without percentages.
-                DebugMessages.Send(ex.Message, 9, "", Nothing)
+                DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End Try
 
         End If

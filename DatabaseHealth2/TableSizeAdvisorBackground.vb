@@ -84,7 +84,7 @@ Public Class TableSizeAdvisorBackground
                     m_totalRows += 1
                     worker.ReportProgress(0, state)
                 Catch ex As Exception
-                    DebugMessages.Send("InitTableSizeData, inside the while loop" & vbNewLine & ex.Message, 9, "", Nothing)
+                    DebugMessages.Send("InitTableSizeData, inside the while loop" & vbNewLine & ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                 End Try
             End While
 

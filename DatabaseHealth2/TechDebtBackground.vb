@@ -201,7 +201,7 @@ Public Class TechDebtBackground
 
                 Catch dbEx As Exception
                     Dim message As String = dbEx.Message + vbCrLf + tsql + vbCrLf + "id = " + objValue.ToString
-                    DebugMessages.Send(message, 9, "", Nothing)
+                    DebugMessages.Send(message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                     Return score
                 End Try
             Next

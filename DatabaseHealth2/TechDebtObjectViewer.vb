@@ -45,7 +45,7 @@ Public Class TechDebtObjectViewer
                 reader.Close()
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         Finally
             connection.Close()
         End Try

@@ -104,7 +104,7 @@ SELECT TOP (1000) --[id]
             reader.Close()
 
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
         End Try
 

@@ -35,7 +35,7 @@ Public Class SsrsUsers
                 .RunWorkerAsync(bw)
             End With
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -51,7 +51,7 @@ Public Class SsrsUsers
             Dim bw As New ServerOverviewBackground
             args.DoBackground(worker, e)
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -84,7 +84,7 @@ Public Class SsrsUsers
                 HorizontalBars1.setChartPoint(CDbl(current.outputString2), current.outputString2, current.outputString1)
             End If
         Catch ex As Exception
-            DebugMessages.Send(ex.Message, 9, "", Nothing)
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 

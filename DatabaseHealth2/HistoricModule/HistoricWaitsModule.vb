@@ -109,7 +109,7 @@ Public Module HistoricWaitsModule
                 c.Series("Series1").Points.Item(i - pointCount - 1).ToolTip = strResults(pointCount, 2) & " : " & strResults(pointCount, 0)
             Next
         Catch ex As Exception
-            Send(ex.Message, 9, "", Nothing)
+            Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Public Module HistoricWaitsModule
             End While
             dataRdr.Close()
         Catch ex As Exception
-            Send(ex.Message, 9, "", Nothing)
+            Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -204,7 +204,7 @@ Public Module HistoricWaitsModule
             MainForm.ControlsAddGenericChart(p, 0)
             AddHandler p.ChartClicked, AddressOf MainForm.ShowHistoricWaitsHostChart_Click
         Catch ex As Exception
-            Send(ex.Message, 9, "", Nothing)
+            Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Public Module HistoricWaitsModule
             MainForm.ControlsAddGenericChart(p, 0)
             AddHandler p.ChartClicked, AddressOf MainForm.ShowHistoricWaitsLoginChart_Click
         Catch ex As Exception
-            Send(ex.Message, 9, "", Nothing)
+            Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
     End Sub
 
@@ -256,7 +256,7 @@ Public Module HistoricWaitsModule
             MainForm.ControlsAddGenericChart(p, 0)
             AddHandler p.ChartClicked, AddressOf MainForm.ShowHistoricWaitsDatabaseChart_Click
         Catch ex As Exception
-            Send(ex.Message, 9, "", Nothing)
+            Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
     End Sub
