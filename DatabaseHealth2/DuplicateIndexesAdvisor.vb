@@ -192,13 +192,12 @@ Public Class DuplicateIndexesAdvisor
 
     Private Sub ListView1_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles EnhancedListView1.KeyDown
         Dim list_view = (CType(sender, ListView))
-        ' Key codes 65 and 67 are A and C. Modifiers must equal Control exactly, so Ctrl+Shift+A
-        ' does nothing.
-        If e.KeyCode = 65 AndAlso e.Modifiers = Keys.Control Then
+        ' Modifiers must equal Control exactly, so Ctrl+Shift+A does nothing.
+        If e.KeyCode = Keys.A AndAlso e.Modifiers = Keys.Control Then
             For i As Integer = 0 To list_view.Items.Count - 1
                 list_view.Items(i).Selected = True
             Next
-        ElseIf e.KeyCode = 67 AndAlso e.Modifiers = Keys.Control Then
+        ElseIf e.KeyCode = Keys.C AndAlso e.Modifiers = Keys.Control Then
             Dim paste_d_values As String = ""
             Clipboard.Clear()
             With list_view
