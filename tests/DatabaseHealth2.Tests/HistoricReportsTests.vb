@@ -91,7 +91,7 @@ Public Class HistoricReportsTests
     ''' The day and query views draw with the chart library's Chart; the list below it holds the
     ''' same rows.
     ''' </summary>
-    Private Shared Function TheLibrarysChart(ByVal c As Object) As String
+    Private Shared Function TypeNameOf(ByVal c As Object) As String
         Return c.GetType().Name
     End Function
 
@@ -116,12 +116,12 @@ Public Class HistoricReportsTests
                        End If
                    End Sub,
                    AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
-                   AddressOf ClickTheHistoricWaitsChart, WaitsListShown(byDay), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
+                   AddressOf ClickTheHistoricWaitsChart, WaitsListShown(byDay), ChartIs("Chart", charts, AddressOf TypeNameOf),
                    ClickToolbar("ViewByDatabase"), ChartIs("PieChart", charts, AddressOf Slices),
                    ClickToolbar("ViewByLogin"), ChartIs("PieChart", charts, AddressOf Slices),
                    ClickToolbar("ViewByHost"), ChartIs("PieChart", charts, AddressOf Slices),
-                   ClickToolbar("ViewByQuery"), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
-                   ClickToolbar("ViewByDay"), ChartIs("Chart", charts, AddressOf TheLibrarysChart),
+                   ClickToolbar("ViewByQuery"), ChartIs("Chart", charts, AddressOf TypeNameOf),
+                   ClickToolbar("ViewByDay"), ChartIs("Chart", charts, AddressOf TypeNameOf),
                    ClickToolbar("GranularityHour"), Function(main) main.m_toolbarHistoricGranularity = "GranularityHour",
                    ClickToolbar("Zoom2Weeks"), Function(main) main.m_toolbarHistoricRange = "Zoom2Weeks",
                    ClickToolbar("HideCXPACKET"), ClickToolbar("HideTRACEWRITE"),

@@ -69,8 +69,8 @@ Public Class QuickScanTests
         Dim x11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
         Dim keyboard As Object = x11.GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         Dim keys() As Byte = CType(keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(keyboard), Byte())
-        keys(&H10) = If(down, CByte(&H80), CByte(0))
-        keys(&H11) = keys(&H10)
+        keys(Windows.Forms.Keys.ShiftKey) = If(down, CByte(&H80), CByte(0))
+        keys(Windows.Forms.Keys.ControlKey) = keys(Windows.Forms.Keys.ShiftKey)
     End Sub
 
     Private Shared Function Row(ByVal main As MainForm, ByVal issue As String) As ListViewItem
