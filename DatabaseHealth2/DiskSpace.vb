@@ -78,7 +78,7 @@ ORDER BY TotalSpaceKB desc; -- DatabaseHealth
 
             rowsRead = 0
             Dim oldData(50, 3) As String
-            Dim rowNumber As String
+            Dim partitionNumber As String
             Dim tableName As String
 
             While (reader.Read())
@@ -86,11 +86,11 @@ ORDER BY TotalSpaceKB desc; -- DatabaseHealth
 
                 ' Partitions after the first get a suffix, e.g. "[dbo].[Sales] (partition 2)", so
                 ' each partition is its own list row. Partition 1 keeps the bare table name.
-                rowNumber = reader("partition_number")
+                partitionNumber = reader("partition_number")
                 tableName = reader("TableName")
 
-                If (rowNumber > 1) Then
-                    tableName &= " (partition " & rowNumber.ToString() & ")"
+                If (partitionNumber > 1) Then
+                    tableName &= " (partition " & partitionNumber.ToString() & ")"
                 End If
 
                 ' Columns 2 to 6 come back in KB. Multiplying by 1024 gives bytes for

@@ -173,13 +173,13 @@ WHERE fs.database_id = DB_ID()
                 cms.Items.Add("-")
                 Dim tsi As ToolStripItem = cms.Items.Add("Manage TempDB Files")
                 tsi.Tag = -1
-                AddHandler tsi.Click, AddressOf runDbccCheckDB
+                AddHandler tsi.Click, AddressOf manageTempDbFiles
             End If
             cms.Show(sender, e.Location)
         End If
     End Sub
 
-    Private Sub runDbccCheckDB(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub manageTempDbFiles(ByVal sender As Object, ByVal e As EventArgs)
         If Me.listView.SelectedItems.Count = 1 Then
             MsgBox("Not Yet Implemented.")
 

@@ -266,18 +266,17 @@ OPTION (MAXRECURSION 0); -- DatabaseHealth
 
                 Dim dataReader As SqlDataReader = queryRunner.WrapExecuteReader(command, 90)
 
-                Dim idleCpu As Decimal = -1
-                Dim sqlCpu As Decimal
+                Dim sqlCpu As Decimal = -1
+                Dim idleCpu As Decimal
                 Do While dataReader.Read() And Not worker.CancellationPending
 
-                    ' Item(1) is the IdleCpu column and Item(2) is SqlCpu, so despite their names
-                    ' sqlCpu holds idle CPU and idleCpu holds SQL CPU. The control reads the last
+                    ' Item(1) is the IdleCpu column and Item(2) is SqlCpu. The control reads the last
                     ' output string as SQL CPU. Rows with a NULL average are empty hours and get
                     ' no bar.
                     If dataReader.Item(1) IsNot DBNull.Value Then
-                        sqlCpu = dataReader.Item(1)
-                        idleCpu = dataReader.Item(2)
-                        reportProgress(worker, e, "", dataReader("logTime"), sqlCpu.ToString, idleCpu.ToString)
+                        idleCpu = dataReader.Item(1)
+                        sqlCpu = dataReader.Item(2)
+                        reportProgress(worker, e, "", dataReader("logTime"), idleCpu.ToString, sqlCpu.ToString)
                     End If
                 Loop
 

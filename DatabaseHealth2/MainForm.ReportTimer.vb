@@ -402,10 +402,10 @@ Partial Public Class MainForm
                 Dim ilobc As New LOBColumnIndexes(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "ShowMostUsedIndexesPanel"
-                Dim ilobc As New MostUsedIndexes(Me, New Database(m_datasourceString, m_databaseName))
+                Dim iMostUsed As New MostUsedIndexes(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "ShowUnusedIndexesPanel"
-                Dim iInefficient As New UnusedIndexes(Me, New Database(m_datasourceString, m_databaseName))
+                Dim iUnused As New UnusedIndexes(Me, New Database(m_datasourceString, m_databaseName))
 
             Case "ShowIndexDuplicatesPanel"
                 Dim iDups As New DuplicateIndexes(Me, New Database(m_datasourceString, m_databaseName))

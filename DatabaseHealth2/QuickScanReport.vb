@@ -1572,12 +1572,12 @@ VALUES ('DailyCheckup', 'SnoozeIgnore', " & item.ToString & ", '" & snoozedays.T
         issuesXml = New System.Xml.XmlDocument
         issuesXml.LoadXml(My.Resources.QuickScanDetails)
 
-        Dim failedChecks As Dictionary(Of String, Integer)
-        failedChecks = New Dictionary(Of String, Integer)
+        Dim passedChecks As Dictionary(Of String, Integer)
+        passedChecks = New Dictionary(Of String, Integer)
 
         Dim nodes As System.Xml.XmlNodeList = issuesXml.GetElementsByTagName("Issue")
         For Each xn As XmlElement In nodes
-            failedChecks.Add(xn.Attributes("IssueID").InnerText, 1)
+            passedChecks.Add(xn.Attributes("IssueID").InnerText, 1)
         Next
 
         lv.SortColumn(4)
@@ -1595,8 +1595,8 @@ VALUES ('DailyCheckup', 'SnoozeIgnore', " & item.ToString & ", '" & snoozedays.T
 
             If (currentIssue <> lastIssue) Then
 
-                If (failedChecks.ContainsKey("issue" + currentIssue.ToString)) Then
-                    Call failedChecks.Remove("issue" + currentIssue.ToString)
+                If (passedChecks.ContainsKey("issue" + currentIssue.ToString)) Then
+                    Call passedChecks.Remove("issue" + currentIssue.ToString)
                 End If
 
 
@@ -1677,12 +1677,12 @@ SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 
         issuesXml = New System.Xml.XmlDocument
         issuesXml.LoadXml(My.Resources.QuickScanDetails)
 
-        Dim failedChecks As Dictionary(Of String, Integer)
-        failedChecks = New Dictionary(Of String, Integer)
+        Dim passedChecks As Dictionary(Of String, Integer)
+        passedChecks = New Dictionary(Of String, Integer)
 
         Dim nodes As System.Xml.XmlNodeList = issuesXml.GetElementsByTagName("Issue")
         For Each xn As XmlElement In nodes
-            failedChecks.Add(xn.Attributes("IssueID").InnerText, 1)
+            passedChecks.Add(xn.Attributes("IssueID").InnerText, 1)
         Next
 
         lv.SortColumn(1)
@@ -1715,8 +1715,8 @@ SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 
             End If
 
             If (currentIssue <> lastIssue) Then
-                If (failedChecks.ContainsKey("issue" + currentIssue.ToString)) Then
-                    Call failedChecks.Remove("issue" + currentIssue.ToString)
+                If (passedChecks.ContainsKey("issue" + currentIssue.ToString)) Then
+                    Call passedChecks.Remove("issue" + currentIssue.ToString)
                 End If
 
                 Dim currentIssueItem As XmlElement
@@ -1776,7 +1776,7 @@ SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 
         Next
 
         Dim lef As String = ""
-        For Each kvp As KeyValuePair(Of String, Integer) In failedChecks
+        For Each kvp As KeyValuePair(Of String, Integer) In passedChecks
             Dim lefXml As XmlElement
             lefXml = issuesXml.GetElementById(kvp.Key)
             If (lefXml IsNot Nothing) Then

@@ -79,22 +79,22 @@ Public Class RealtimeBlockingQueriesForInstance_BackgroundWorker
                 "))
             Dim useSQL As String = sql2000.Value
 
-            Dim commandQueryPlan As New SqlCommand(useSQL, m_sharedConnection)
+            Dim blockedCountCommand As New SqlCommand(useSQL, m_sharedConnection)
             If worker.CancellationPending Then
                 e.Cancel = True
                 Return
             End If
 
             Dim q As New Query
-            Dim readerQueryPlan As SqlDataReader = q.WrapExecuteReader(commandQueryPlan, 90)
+            Dim blockedCountReader As SqlDataReader = q.WrapExecuteReader(blockedCountCommand, 90)
 
             ' And evaluates both sides, so Read is always called before the cancel check.
-            If readerQueryPlan.Read() And Not (worker.CancellationPending) Then
+            If blockedCountReader.Read() And Not (worker.CancellationPending) Then
                 ' Style 108 cut to CHAR(5) gives RecordTime as hh:mm.
-                reportProgress(worker, e, "UpdateBlockingQueries", CType(readerQueryPlan("RecordTime"), String), CType(readerQueryPlan("numBlocked"), String), "")
+                reportProgress(worker, e, "UpdateBlockingQueries", CType(blockedCountReader("RecordTime"), String), CType(blockedCountReader("numBlocked"), String), "")
             End If
 
-            readerQueryPlan.Close()
+            blockedCountReader.Close()
 
         Catch ex As Exception
             HandleException(ex, "RealtimeBlockingQueriesForInstance_BackgroundWorker:Update")

@@ -51,9 +51,9 @@ Public Class RealtimeConnectionsForDatabase
     Private Function getRefreshInterval() As Integer
         Dim retVal As Integer = 0
         Try
-            Dim IniFile As New MyXmlSettingsFile
+            Dim settingsFile As New MyXmlSettingsFile
             Dim valueString As String
-            valueString = IniFile.GetValue("DatabaseRefreshInterval", "5")
+            valueString = settingsFile.GetValue("DatabaseRefreshInterval", "5")
             Dim h As New StringHelper
             ' The setting is in seconds: the default "5" gives 5000 ms. If reading it throws, 0 is
             ' returned.

@@ -48,11 +48,11 @@ Public Class RealtimeConnectionsForInstance
     Private Function getRefreshInterval() As Integer
         Dim retVal As Integer = 0
         Try
-            Dim IniFile As New MyXmlSettingsFile
+            Dim settingsFile As New MyXmlSettingsFile
             Dim valueString As String
             ' A separate setting from DatabaseRefreshInterval, in seconds; "5" gives 5000 ms, and
             ' 0 comes back if reading throws.
-            valueString = IniFile.GetValue("ServerRefreshInterval", "5")
+            valueString = settingsFile.GetValue("ServerRefreshInterval", "5")
             Dim h As New StringHelper
             retVal = h.NumbersOnlyAsInt32(valueString) * 1000 'return value in milliseconds
 

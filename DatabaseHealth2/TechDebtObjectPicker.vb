@@ -24,13 +24,13 @@ Public Class TechDebtObjectPicker
 
   Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
 
-    Dim reg As MyXmlSettingsFile
-    reg = New MyXmlSettingsFile()
+    Dim settingsFile As MyXmlSettingsFile
+    settingsFile = New MyXmlSettingsFile()
 
     ' Cancel resets the stored choice to 0 instead of keeping the last picked object id.
-    reg.setSectionValue("TechDebt", "AnalyzeSingleObject", "0")
+    settingsFile.setSectionValue("TechDebt", "AnalyzeSingleObject", "0")
 
-    reg.Save()
+    settingsFile.Save()
 
     Me.DialogResult = Windows.Forms.DialogResult.Cancel
     Me.Close()
@@ -57,7 +57,7 @@ Public Class TechDebtObjectPicker
 
   Private Sub TechDebtObjectPicker_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-    Dim reg As New MyXmlSettingsFile
+    Dim settingsFile As New MyXmlSettingsFile
     Dim q As New Query
     Dim cmd As SqlCommand
     Dim reader As SqlDataReader
@@ -74,7 +74,7 @@ Public Class TechDebtObjectPicker
     theSchema = ""
     theType = ""
 
-    lastObjectID = reg.GetSectionValue("TechDebt", "LastAnalyzeSingleObject", "")
+    lastObjectID = settingsFile.GetSectionValue("TechDebt", "LastAnalyzeSingleObject", "")
 
     lastAnalyzeSingleObject = 0
 
@@ -151,14 +151,14 @@ Public Class TechDebtObjectPicker
       ' dialog open.
       If theSelectedNode.ToolTipText <> "" Then
 
-        Dim reg As MyXmlSettingsFile
+        Dim settingsFile As MyXmlSettingsFile
 
-        reg = New MyXmlSettingsFile()
+        settingsFile = New MyXmlSettingsFile()
 
-        reg.setSectionValue("TechDebt", "AnalyzeSingleObject", theSelectedNode.ToolTipText)
-        reg.setSectionValue("TechDebt", "AnalyzeSingleObjectName", theSelectedNode.Text)
+        settingsFile.setSectionValue("TechDebt", "AnalyzeSingleObject", theSelectedNode.ToolTipText)
+        settingsFile.setSectionValue("TechDebt", "AnalyzeSingleObjectName", theSelectedNode.Text)
 
-        reg.Save()
+        settingsFile.Save()
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

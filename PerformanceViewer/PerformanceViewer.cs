@@ -129,7 +129,7 @@ namespace PerformanceViewer
 
             mysettings.SetValue("PerformanceViewerLastConnectedDatabase", this.serverName1);
             mysettings.SetValue("PerformanceViewerLastConnectedAuthType", this.authType.ToString());
-            mySQLServer.previousDatabases.Add(this.serverName1);
+            mySQLServer.previousServers.Add(this.serverName1);
             mySQLServer.SaveHistoryList(mysettings);
             if (this.authType == 1)
             {

@@ -3,12 +3,12 @@ Namespace Global.DatabaseHealthComponents
     ''' <summary>
     ''' The server connect dialog (ConnectToDatabase) used by a caller that saves the result
     ''' itself: it stores nothing, and hands back the connect string and the details entered.
-    ''' previousDatabases holds the servers connected before, offered as completions.
+    ''' previousServers holds the servers connected before, offered as completions.
     ''' </summary>
     Public Class ConnectToSqlServer
         Inherits Global.DatabaseHealth2.ConnectToDatabase
 
-        Public previousDatabases As New List(Of String)
+        Public previousServers As New List(Of String)
         Private m_instance As String = ""
         Private m_authType As Integer = 0
         Private m_userName As String = ""
@@ -22,18 +22,18 @@ Namespace Global.DatabaseHealthComponents
             UserNameTextbox.Text = m_userName
             DBName.AutoCompleteMode = AutoCompleteMode.SuggestAppend
             DBName.AutoCompleteSource = AutoCompleteSource.CustomSource
-            DBName.AutoCompleteCustomSource.AddRange(previousDatabases.ToArray())
+            DBName.AutoCompleteCustomSource.AddRange(previousServers.ToArray())
         End Sub
 
         Public Sub LoadHistoryList(ByVal settings As Global.DatabaseHealth2.MyXmlSettingsFile)
-            previousDatabases.Clear()
+            previousServers.Clear()
             For Each server As String In Split(settings.GetValue("ConnectHistory", ""), "|")
-                If server.Length > 0 Then previousDatabases.Add(server)
+                If server.Length > 0 Then previousServers.Add(server)
             Next
         End Sub
 
         Public Sub SaveHistoryList(ByVal settings As Global.DatabaseHealth2.MyXmlSettingsFile)
-            settings.SetValue("ConnectHistory", String.Join("|", previousDatabases.Distinct()))
+            settings.SetValue("ConnectHistory", String.Join("|", previousServers.Distinct()))
         End Sub
 
         Public Sub SetInstanceName(ByVal instanceName As String)
