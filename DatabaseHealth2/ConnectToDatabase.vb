@@ -49,9 +49,9 @@ Public Class ConnectToDatabase
                 ' Quoting keeps a password containing ";" as one connection-string value.
                 str = """" + str + """"
             End If
-            strDBLoginString = New String("server=" + strServerName + ";user id=" + UserNameTextbox.Text + ";Password=" + str)
+            strDBLoginString = "server=" + strServerName + ";user id=" + UserNameTextbox.Text + ";Password=" + str
         Else
-            strDBLoginString = New String("server=" + strServerName + ";Integrated Security=SSPI;Persist Security Info=False")
+            strDBLoginString = "server=" + strServerName + ";Integrated Security=SSPI;Persist Security Info=False"
         End If
         Try
             ' With pooling off, each Open performs a fresh login, so the checks below test the

@@ -287,7 +287,7 @@ Partial Public Class MainForm
 
                 newLVItem.SubItems.Add(NumberFormatter.BytesAsString(CLng(m_fragStats(m_fragOffset, 4))))
                 newLVItem.SubItems.Add(NumberFormatter.BytesAsString(CLng(m_fragStats(m_fragOffset, 5))))
-                newLVItem.SubItems.Add(CStr(m_fragStats(m_fragOffset, 13).ToString))
+                newLVItem.SubItems.Add(m_fragStats(m_fragOffset, 13).ToString)
                 newLVItem.SubItems.Add("[" + m_fragStats(m_fragOffset, 0) + "].[" + m_fragStats(m_fragOffset, 1) + "]")
                 If m_fragStats(m_fragOffset, 3) = "CLUSTERED" Then
                     newLVItem.SubItems.Add("Clustered")

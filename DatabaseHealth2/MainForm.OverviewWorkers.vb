@@ -203,7 +203,7 @@ Partial Public Class MainForm
                     ' Store the raw total and the time only after plotting, so the next sample
                     ' measures from this one.
                     m_lastPageReadsPerSecond = currentState.output1
-                    m_lastServerOverview4 = CDate(Now)
+                    m_lastServerOverview4 = Now
                 ' Charts follow a Reset, point, Redraw sequence: Reset clears the points and caps
                 ' the chart at 5, each point message adds one bar, and Redraw repaints.
                 Case "ResetServerCpuByDatabase"

@@ -1591,7 +1591,7 @@ VALUES ('DailyCheckup', 'SnoozeIgnore', " & item.ToString & ", '" & snoozedays.T
             currentIssue = CInt(currentItem.SubItems(4).Text)
 
             Dim currentItemType As String
-            currentItemType = CStr(currentItem.SubItems(3).Text)
+            currentItemType = currentItem.SubItems(3).Text
 
             If (currentIssue <> lastIssue) Then
 
@@ -1697,10 +1697,10 @@ SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 
             currentIssue = CInt(currentItem.SubItems(4).Text)
 
             Dim currentItemType As String
-            currentItemType = CStr(currentItem.SubItems(3).Text)
+            currentItemType = currentItem.SubItems(3).Text
 
             Dim nowReportType As String
-            nowReportType = CStr(currentItem.SubItems(1).Text)
+            nowReportType = currentItem.SubItems(1).Text
 
             If (currentIssue <> lastIssue) Then
                 If (recommendation.Length > 0) Then

@@ -270,19 +270,19 @@ Public Class ReportBaseClass
     ''' </summary>
     Protected Sub HandleException(ByRef ex As Exception, Optional ByVal details As String = "")
         If exceptionHandled = False Then
-            Dim pos As Integer = CType(ex.Message.IndexOf("A network-related or instance-specific error occurred while establishing a connection to SQL Server"), Integer)
+            Dim pos As Integer = ex.Message.IndexOf("A network-related or instance-specific error occurred while establishing a connection to SQL Server")
             If pos = -1 Then
-                pos = CType(ex.Message.IndexOf("A transport-level error has occurred when sending the request to the server."), Integer)
+                pos = ex.Message.IndexOf("A transport-level error has occurred when sending the request to the server.")
             End If
             If pos = -1 Then
-                pos = CType(ex.Message.IndexOf("Login failed for user '"), Integer)
+                pos = ex.Message.IndexOf("Login failed for user '")
             End If
 
             ' The permission checks only run when no connection error matched, because a match
             ' leaves pos above -1.
             If pos = -1 Then
                 'User permissions issues
-                pos = CType(ex.Message.IndexOf("The EXECUTE permission was denied on the object 'xp_readerrorlog'"), Integer)
+                pos = ex.Message.IndexOf("The EXECUTE permission was denied on the object 'xp_readerrorlog'")
                 If pos > -1 Then
                     showHtmlErrorMessage("UserPermisionsxp_readerrorlog")
                     Return
@@ -290,7 +290,7 @@ Public Class ReportBaseClass
             End If
             If pos = -1 Then
                 'User permissions issues
-                pos = CType(ex.Message.IndexOf("The EXECUTE permission was denied on the object 'agent_datetime', database 'msdb', schema 'dbo'."), Integer)
+                pos = ex.Message.IndexOf("The EXECUTE permission was denied on the object 'agent_datetime', database 'msdb', schema 'dbo'.")
                 If pos > -1 Then
                     showHtmlErrorMessage("UserPermisions_agent_datetime")
                     Return
@@ -298,7 +298,7 @@ Public Class ReportBaseClass
             End If
             If pos = -1 Then
                 'User permissions issues
-                pos = CType(ex.Message.IndexOf("The SELECT permission was denied on the object 'sysaltfiles', database 'mssqlsystemresource', schema 'sys'."), Integer)
+                pos = ex.Message.IndexOf("The SELECT permission was denied on the object 'sysaltfiles', database 'mssqlsystemresource', schema 'sys'.")
                 If pos > -1 Then
                     showHtmlErrorMessage("UserPermisions_sysaltfiles")
                     Return
@@ -306,7 +306,7 @@ Public Class ReportBaseClass
             End If
             If pos = -1 Then
                 'User permissions issues
-                pos = CType(ex.Message.IndexOf("The SELECT permission was denied on the object 'sysjobhistory', database 'msdb', schema 'dbo'."), Integer)
+                pos = ex.Message.IndexOf("The SELECT permission was denied on the object 'sysjobhistory', database 'msdb', schema 'dbo'.")
                 If pos > -1 Then
                     showHtmlErrorMessage("UserPermisions_sysjobhistory")
                     Return
@@ -314,7 +314,7 @@ Public Class ReportBaseClass
             End If
             If pos = -1 Then
                 'User permissions issues
-                pos = CType(ex.Message.IndexOf("VIEW SERVER STATE permission was denied on object 'server', database 'master'."), Integer)
+                pos = ex.Message.IndexOf("VIEW SERVER STATE permission was denied on object 'server', database 'master'.")
                 If pos > -1 Then
                     showHtmlErrorMessage("UserPermisions_ViewServerState")
                     Return

@@ -232,7 +232,7 @@ Public Class SettingsDialog
                     If names(j) <> "" Then
                         Dim tmpDb As New Database(names(j), "")
                         Dim servername As String = tmpDb.getServerNameFromConnectString
-                        If servername <> CStr(Me.lbSQLServers.SelectedItems(i).ToString) Then
+                        If servername <> Me.lbSQLServers.SelectedItems(i).ToString Then
                             tmp = tmp + "|" + names(j)
                         End If
                     End If
@@ -261,10 +261,10 @@ Public Class SettingsDialog
             For i As Integer = 0 To Me.lbHistoricDBs.SelectedItems.Count - 1
                 ' The instance name is recovered by stripping the state suffix that the fill
                 ' method appended.
-                Dim tmpDB As String = CStr(lbHistoricDBs.SelectedItems.Item(i).ToString.Replace(" (Enabled)", "").Replace(" (Disabled)", ""))
+                Dim tmpDB As String = lbHistoricDBs.SelectedItems.Item(i).ToString.Replace(" (Enabled)", "").Replace(" (Disabled)", "")
                 Try
                     Dim SQLText As String
-                    If InStr(CStr(Me.lbHistoricDBs.SelectedItems.Item(i).ToString()), "(Enabled)") > 0 Then
+                    If InStr(Me.lbHistoricDBs.SelectedItems.Item(i).ToString(), "(Enabled)") > 0 Then
                         SQLText = "UPDATE [dbo].[instanceMonitor] SET [enabled] = 0 WHERE [InstanceName] = @InstanceName;"
                     Else
                         SQLText = "UPDATE [dbo].[instanceMonitor] SET [enabled] = 1 WHERE [InstanceName] = @InstanceName;"
