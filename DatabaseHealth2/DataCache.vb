@@ -17,14 +17,14 @@ Public Class DataCache
                 m_isConnectionOpen = True
             End If
         Catch ex As Exception
-            Dim str As Integer = ex.Message.IndexOf("The server was not found or was not accessible.")
-            If str = -1 Then
-                str = ex.Message.IndexOf("Login failed for user")
+            Dim pos As Integer = ex.Message.IndexOf("The server was not found or was not accessible.")
+            If pos = -1 Then
+                pos = ex.Message.IndexOf("Login failed for user")
             End If
-            If str = -1 Then
-                str = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
+            If pos = -1 Then
+                pos = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
             End If
-            If str = -1 Then
+            If pos = -1 Then
                 DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End If
         End Try
@@ -34,14 +34,14 @@ Public Class DataCache
         Try
             m_connection.Close()
         Catch ex As Exception
-            Dim str As Integer = ex.Message.IndexOf("The server was not found or was not accessible.")
-            If str = -1 Then
-                str = ex.Message.IndexOf("Login failed for user")
+            Dim pos As Integer = ex.Message.IndexOf("The server was not found or was not accessible.")
+            If pos = -1 Then
+                pos = ex.Message.IndexOf("Login failed for user")
             End If
-            If str = -1 Then
-                str = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
+            If pos = -1 Then
+                pos = ex.Message.IndexOf("A connection was successfully established With the server, but then an error occurred during the login process")
             End If
-            If str = -1 Then
+            If pos = -1 Then
                 DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             End If
         End Try

@@ -316,7 +316,7 @@ Public Module HistoricWaitsModule
 
     ''' <summary>
     ''' Positions the bar so that historicScrollBarChanged maps its value back to the day after
-    ''' historicDateTime. For Zoom1Week with historicDateTime 20 days after the start day, dblVal is
+    ''' historicDateTime. For Zoom1Week with historicDateTime 20 days after the start day, scrollValue is
     ''' 14 and Value is 15, and 15 + 7 - 1 gives 21 days past the start day.
     ''' </summary>
     Public Sub setScrollPosition(sb As HScrollBar, ByVal startTime As DateTime, ByVal endTime As DateTime, ByVal historicDateTime As DateTime, ByVal historicRange As String)
@@ -358,27 +358,27 @@ Public Module HistoricWaitsModule
         End Select
         'set the maximum depending on the timegranularity & range
 
-        Dim dblMax As Integer = CInt(DateDiff(timeGranularity, dateStartofTimeFrame, dateEndOfTimeFrame) - 1)
+        Dim scrollMax As Integer = CInt(DateDiff(timeGranularity, dateStartofTimeFrame, dateEndOfTimeFrame) - 1)
         'set the value to the width - latest record
-        Dim dblVal As Integer = CInt(DateDiff(timeGranularity, DateAdd(timeGranularity, largeChange, dateStartofTimeFrame), DateAdd(DateInterval.Day, 1, historicDateTime.Date)))
-        ' dblMax counts whole units from the start day to the day after endTime, less one, so a
+        Dim scrollValue As Integer = CInt(DateDiff(timeGranularity, DateAdd(timeGranularity, largeChange, dateStartofTimeFrame), DateAdd(DateInterval.Day, 1, historicDateTime.Date)))
+        ' scrollMax counts whole units from the start day to the day after endTime, less one, so a
         ' 30-day span gives 29. A scroll bar can only be moved by the user up to Maximum -
-        ' LargeChange + 1, so capping dblVal at dblMax - largeChange keeps dblVal + 1 within that
+        ' LargeChange + 1, so capping scrollValue at scrollMax - largeChange keeps scrollValue + 1 within that
         ' reach.
-        If dblVal > (dblMax - largeChange) Then
-            dblVal = dblMax - largeChange
+        If scrollValue > (scrollMax - largeChange) Then
+            scrollValue = scrollMax - largeChange
         End If
-        If dblVal < 0 Then
-            dblVal = 0
+        If scrollValue < 0 Then
+            scrollValue = 0
         End If
         'set the minimum
         sb.Visible = False
         sb.Minimum = 0
-        sb.Maximum = dblMax
+        sb.Maximum = scrollMax
         sb.LargeChange = largeChange
         ' With a maximum of 0 or less, Value keeps whatever it held before.
-        If dblMax > 0 Then
-            sb.Value = dblVal + 1
+        If scrollMax > 0 Then
+            sb.Value = scrollValue + 1
         End If
         sb.Visible = True
     End Sub
