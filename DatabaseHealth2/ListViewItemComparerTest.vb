@@ -60,8 +60,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -93,8 +92,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0 - 1)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
     Protected Sub TestStringsEqual()
@@ -121,8 +119,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -154,8 +151,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0 - 1)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -193,8 +189,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -232,8 +227,7 @@ Public Class ListViewItemComparerTest
                 tryCompare(item1, item2, i, ASC, 0 - 1)
             Next
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -245,13 +239,12 @@ Public Class ListViewItemComparerTest
             ' exact value is checked and not only its sign.
             AssertNotEqual(CStr(returned), CStr(expected))
         Catch ex As Exception
-            Dim e As Exception = ex
             ' If column is past the last subitem, this line throws again from inside the Catch.
             ' That exception then reaches the calling test's own Catch.
             Dim s1 As String = item1.SubItems(column).Text
             Dim s2 As String = item2.SubItems(column).Text
             errors += "error comparing " + s1 + " to " + s2
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 

@@ -34,8 +34,7 @@ Public Class MyXmlSettingsFileTest
             Dim settings As MyXmlSettingsFile = New MyXmlSettingsFile()
             settings.Reload()
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -56,8 +55,7 @@ Public Class MyXmlSettingsFileTest
             settingValueInSettings = settings.GetValue(settingName, "")
             AssertNotEqual(settingValue, settingValueInSettings)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -72,8 +70,7 @@ Public Class MyXmlSettingsFileTest
             settingValueInSettings = settings.GetValue(settingName, settingValue)
             AssertNotEqual(settingValue, settingValueInSettings)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -97,8 +94,7 @@ Public Class MyXmlSettingsFileTest
 
             AssertNotEqual(settingValue, settingValueInSettings)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -115,8 +111,7 @@ Public Class MyXmlSettingsFileTest
             settingValueInSettings = settings.GetSectionValue(sectionName, settingName, settingValue)
             AssertNotEqual(settingValue, settingValueInSettings)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -146,8 +141,7 @@ Public Class MyXmlSettingsFileTest
             AssertNotEqual(settingValue, settingValueInSettings.ToString())
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 

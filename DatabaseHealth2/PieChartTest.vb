@@ -38,15 +38,13 @@ Public Class PieChartTest
             Me.TestDelete()
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
         Try
             ' This is a separate Try so that TextBox1 is shown again even when a step above threw.
             Me.displayTestsDialog.TextBox1.Visible = True
         Catch ex2 As Exception
-            Dim e As Exception = ex2
-            errors += HandleException(e)
+            errors += HandleException(ex2)
         End Try
         Return errors
     End Function
@@ -59,8 +57,7 @@ Public Class PieChartTest
             pieChart.Height = displayTestsDialog.TextBox1.Height
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -77,8 +74,7 @@ Public Class PieChartTest
             pieChart.Width = CInt(displayTestsDialog.TextBox1.Width / 2)
             pieChart.Height = CInt(displayTestsDialog.TextBox1.Height / 2)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -95,8 +91,7 @@ Public Class PieChartTest
             TestSingleMouseMove(Int16.MaxValue, Int16.MaxValue)
             TestSingleMouseMove(CInt(displayTestsDialog.TextBox1.Width / 2), CInt(displayTestsDialog.TextBox1.Height / 2))
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -108,8 +103,7 @@ Public Class PieChartTest
             pieChart.HandleMouseMove(posX, posY)
             delay(10)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -123,8 +117,7 @@ Public Class PieChartTest
             Next
             displayTestsDialog.Refresh()
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -141,8 +134,7 @@ Public Class PieChartTest
             Next
             displayTestsDialog.Refresh()
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -156,8 +148,7 @@ Public Class PieChartTest
 
             pieChart = Nothing
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 

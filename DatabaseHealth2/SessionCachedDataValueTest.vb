@@ -38,8 +38,7 @@ Public Class SessionCachedDataValueTest
 
             End Try
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -54,8 +53,7 @@ Public Class SessionCachedDataValueTest
             val2 = SessionCachedDataValue.getSetting(sec, "Setting")
             AssertNotEqual(val2, val)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -89,8 +87,7 @@ Public Class SessionCachedDataValueTest
             val2 = SessionCachedDataValue.getSetting("foo.bar", "Setting")
             AssertNotEqual(val2, val)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 

@@ -37,15 +37,13 @@ Public Class StackedBarChartTest
             Me.TestDelete()
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
         ' This is a separate Try so that TextBox1 is shown again even when a step above threw.
         Try
             Me.displayTestsDialog.TextBox1.Visible = True
         Catch ex2 As Exception
-            Dim e As Exception = ex2
-            errors += HandleException(e)
+            errors += HandleException(ex2)
         End Try
         Return errors
     End Function
@@ -58,8 +56,7 @@ Public Class StackedBarChartTest
             stackedBarChart.Height = displayTestsDialog.TextBox1.Height
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -76,8 +73,7 @@ Public Class StackedBarChartTest
             stackedBarChart.Width = CInt(displayTestsDialog.TextBox1.Width / 2)
             stackedBarChart.Height = CInt(displayTestsDialog.TextBox1.Height / 2)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -94,8 +90,7 @@ Public Class StackedBarChartTest
             TestSingleMouseMove(Int16.MaxValue, Int16.MaxValue)
             TestSingleMouseMove(CInt(displayTestsDialog.TextBox1.Width / 2), CInt(displayTestsDialog.TextBox1.Height / 2))
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -107,8 +102,7 @@ Public Class StackedBarChartTest
             stackedBarChart.HandleMouseMove(posX, posY)
             delay(10)
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -136,8 +130,7 @@ Public Class StackedBarChartTest
             Me.displayTestsDialog.Refresh()
 
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
@@ -151,8 +144,7 @@ Public Class StackedBarChartTest
 
             stackedBarChart = Nothing
         Catch ex As Exception
-            Dim e As Exception = ex
-            errors += HandleException(e)
+            errors += HandleException(ex)
         End Try
     End Sub
 
