@@ -93,8 +93,8 @@ Public Class CPUByDatabase
 
     Private Sub ChartClicked(ByVal sender As Object, ByVal ea As DatabaseHealthComponents.ChartsAndGraphs.HalfPieEventArgs)
         Try
-            ' And does not short-circuit, so ea.name is read even when indexClicked is 0.
-            If ea.indexClicked > 0 And ea.name.Length > 0 Then
+            ' And does not short-circuit, so ea.name is read even when indexClicked is -1.
+            If ea.indexClicked > -1 And ea.name.Length > 0 Then
                 doClickAction(ea.name)
             End If
         Catch exception As Exception

@@ -103,9 +103,9 @@ OPTION (RECOMPILE);  -- DatabaseHealth
     End Sub
     Private Sub ChartClicked(sender As Object, ea As DatabaseHealthComponents.ChartsAndGraphs.HalfPieEventArgs)
         Try
-            ' Only a click with a positive index and a non-empty name changes the selected
+            ' Only a click on a slice (index 0 or more) with a non-empty name changes the selected
             ' database.
-            If (ea.indexClicked > 0 And ea.name.Length > 0) Then
+            If (ea.indexClicked > -1 And ea.name.Length > 0) Then
                 mainForm.m_databaseName = ea.name
                 mainForm.activateDatabaseSubNode("Connections")
             End If

@@ -31,13 +31,24 @@ Public Class DatabaseTests
                End Function
     End Function
 
+    ''' <summary>
+    ''' A point in the half pie's first slice, the leftmost: half way out from the centre and a
+    ''' little above the flat edge.
+    ''' </summary>
+    Private Shared Function InTheFirstSlice(ByVal pie As Control) As Drawing.Point
+        Dim geometry() As Object = {Nothing, Nothing}
+        pie.GetType().GetMethod("getPieGeometry", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pie, geometry)
+        Dim center As Drawing.PointF = geometry(0), radius As Single = geometry(1)
+        Return New Drawing.Point(CInt(center.X - radius / 2), CInt(center.Y - radius / 4))
+    End Function
+
     Private Shared Sub CpuByDatabase()
         Dim pie As HalfPie = Nothing
         RunProgram(AddressOf AcceptAsAUser, ServerTests.DatabasesShown(New List(Of String)),
                    ClickMenu(AddressOf ServerTests.ServerMenu, "CPU by Database"),
                    ChartShown(Of HalfPie)(Sub(c) pie = c),
-                   ClickAt(Function() pie, Function(c) New Drawing.Point(c.Width - 20, 8 + CInt(1.5 * (c.Font.Height + 2)))),
-                   Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "Archive")
+                   ClickAt(Function() pie, AddressOf InTheFirstSlice),
+                   Function(main) main.Tree.SelectedNode IsNot Nothing AndAlso main.Tree.SelectedNode.Name = "Sales")
         ' Percentages times ten, largest CPU first.
         Assert.Equal({600L, 300L, 100L}, Field(pie, "values"))
         Assert.Equal({"Sales", "Archive", "master"}, Field(pie, "labels"))
