@@ -372,8 +372,7 @@ Public Class LineGraph
                            ByVal scaleMessage As String, ByVal bFull As Boolean)
         If drawPoints IsNot Nothing Then
 
-            ' The last point in the array is not drawn.
-            Dim numPoints As Integer = drawPoints.GetUpperBound(0) - 1
+            Dim numPoints As Integer = drawPoints.GetUpperBound(0)
 
             If numPoints > 0 Then
                 ' The Y scale comes only from the points in view. The bottom edge is 0 and the top

@@ -169,7 +169,7 @@ Public Class HistoricReportsTests
     End Sub
 
     Private Shared Sub HistoricViewer()
-        Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed, points() As String = {}, days As Integer
+        Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed, points() As String = {}, days As Integer, lineAtTheRightEdge() As Double = {}
         RunProgram(AddressOf AcceptAsAUser,
                    AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
                    Function(main)
@@ -186,6 +186,9 @@ Public Class HistoricReportsTests
                        title = main.GenericPageTitle.Text
                        connection = CType(Field(viewer, "m_sharedHistoryConnection"), Data.SqlClient.SqlConnection).State
                        Dim graph As LineGraph = CType(Field(viewer, "m_dslg"), DateSliderLineGraph).LineGraph1
+                       Dim image As Drawing.Bitmap = graph.PictureBox1.Image
+                       If image Is Nothing Then Return False
+                       lineAtTheRightEdge = Enumerable.Range(0, image.Height).Where(Function(y) image.GetPixel(image.Width - 1, y).R < 128).Select(Function(y) y / image.Height).ToArray()
                        points = CType(Field(graph, "points"), LineGraphPoint()).Select(Function(p) p.getDateTime().ToString("MM/dd") & "=" & p.getPointValue()).ToArray()
                        days = CInt(Field(graph, "numPointsDay"))
                        Return True
@@ -195,6 +198,9 @@ Public Class HistoricReportsTests
         ' The instance's waits by day from its first sample to its last, in date order.
         Assert.Equal({"12/04=100000", "12/05=0", "12/14=200000"}, points)
         Assert.Equal(3, days)
+        ' The line runs to the last day's point, the largest, at the graph's top right corner.
+        Assert.NotEmpty(lineAtTheRightEdge)
+        Assert.True(lineAtTheRightEdge.Max() < 0.25, "the line meets the right edge at " & String.Join(", ", lineAtTheRightEdge) & " of the height")
         Assert.Empty(Messages)
     End Sub
 
