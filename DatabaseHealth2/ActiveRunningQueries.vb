@@ -47,7 +47,7 @@ Public Class ActiveRunningQueries
                                       ControlChars.Tab & ControlChars.Tab & "   ISNULL(SUBSTRING(CONVERT(nvarchar(max), s2.text),(statement_start_offset/2)+1,  " & ControlChars.Lf &
                                       ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & "( (CASE WHEN statement_end_offset = -1 " & ControlChars.Lf &
                                       ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & "THEN (LEN(CONVERT(nvarchar(max), s2.text)) * 2) " & ControlChars.Lf &
-                                      ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & "ELSE statement_end_offset END) - statement_start_offset / 2 ) ), '') AS theQuery, " & ControlChars.Lf &
+                                      ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & ControlChars.Tab & "ELSE statement_end_offset END) - statement_start_offset) / 2 + 1 ), '') AS theQuery, " & ControlChars.Lf &
                                       ControlChars.Tab & ControlChars.Tab & "isnull((SELECT query_plan FROM sys.dm_exec_query_plan (plan_handle) ), '') as thePlan" & ControlChars.Lf &
                                       ControlChars.Tab & "  FROM sys.dm_exec_requests s1 WITH (NOLOCK) " & ControlChars.Lf &
                                       ControlChars.Tab & " CROSS APPLY sys.dm_exec_sql_text(sql_handle) AS s2 " & ControlChars.Lf &
