@@ -179,7 +179,7 @@ Public Class AppStartupSubtreeBackground
             If m_majorVersion >= 10 Then
                 Dim sCommand As XElement = _
                     <code><![CDATA[
-SELECT CAST( total_physical_memory_kb * 10 / 1024 / 1000 / 10.0  AS DECIMAL(18,1)) AS Total_Memory_GB, 
+SELECT CAST( total_physical_memory_kb * 10 / 1024 / 1024 / 10.0  AS DECIMAL(18,1)) AS Total_Memory_GB, 
        CAST( available_physical_memory_kb * 10 / 1024 / 1024 / 10.0 AS DECIMAL(18,1)) AS Available_Memory_GB
   FROM sys.dm_os_sys_memory; --DatabaseHealth
 ]]></code>
