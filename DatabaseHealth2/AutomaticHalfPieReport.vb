@@ -39,7 +39,7 @@ Public Class AutomaticHalfPieReport
                               , ByRef lvIn As EnhancedListView _
                               , Optional ByVal parameter1 As String = "")
         lv = lvIn
-        OpenQuery(tsqlQuery, parameter1)
+        If Not OpenQuery(tsqlQuery, parameter1) Then Exit Sub
 
         Dim i As Integer = 0
         While reader.Read()
@@ -84,6 +84,7 @@ Public Class AutomaticHalfPieReport
             Next
             lv.Items.Add(lvrows)
         End While
+        CloseQuery()
     End Sub
     Protected Sub showPieChartPanelWithParamsForDatabase(ByVal numColumns As String _
                               , ByVal chartNumColumn As Integer _
