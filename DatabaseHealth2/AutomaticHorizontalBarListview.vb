@@ -30,6 +30,7 @@ Public Class AutomaticHorizontalBarListview
                                                            Optional ByVal parameter1 As String = "")
         Try
             If MyBase.OpenQuery(Me.tsqlQuery, parameter1) = True Then
+                Try
                 Dim x As Integer = 0
                 Do While reader.Read() = True
                     x = x + 1
@@ -79,7 +80,9 @@ Public Class AutomaticHorizontalBarListview
                     mainForm.ControlsAddGenericChart(Me.horizontalBars, 0)
                     Me.mainForm.hideAllPanelsShowOneListView(Me.lv, listName)
                 End If
-                MyBase.CloseQuery()
+                Finally
+                    MyBase.CloseQuery()
+                End Try
             Else
                 'Nothing - the error was trapped inside OpenQuery
             End If
