@@ -38,6 +38,7 @@ Public Class AutomaticHtmlReport
                     rowNumber += 1
                     html += reader.Item(0)
                 End While
+                CloseQuery()
             End If
 
             If rowNumber > 0 Then
