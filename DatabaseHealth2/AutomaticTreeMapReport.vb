@@ -40,7 +40,7 @@ Public Class AutomaticTreeMapReport
                               , ByRef lvIn As EnhancedListView _
                               , Optional ByVal parameter1 As String = "")
         lv = lvIn
-        OpenQuery(tsqlQuery, parameter1)
+        If Not OpenQuery(tsqlQuery, parameter1) Then Exit Sub
 
         Dim i As Integer = 0
         While reader.Read()
@@ -82,6 +82,7 @@ Public Class AutomaticTreeMapReport
             Next
             lv.Items.Add(lvrows)
         End While
+        CloseQuery()
     End Sub
     Protected Sub showTreeMapChartPanelWithParamsForDatabase(ByVal numColumns As String _
                               , ByVal chartNumColumn As Integer _
