@@ -34,6 +34,7 @@ Public Class AutomaticStackedBarListview
             OpenQuery(tsqlQuery, parameter1, "")
             Dim rowCount As Integer = 0
             Dim chartNumber As Decimal
+            Try
             While reader.Read()
                 rowCount += 1
 
@@ -59,7 +60,9 @@ Public Class AutomaticStackedBarListview
                 stackedBars.setXAxisText(-1, reader(chartLabelColumn).ToString())
                 stackedBars.setChartPoint(-1, 0, Convert.ToInt64(chartNumber), reader(chartToolTipColumn).ToString())
             End While
-            CloseQuery()
+            Finally
+                CloseQuery()
+            End Try
 
             ' If there's a grid query run it.
             If tsqlQueryGrid <> "" Then
