@@ -101,14 +101,15 @@ Public Class ConnectToDatabase
 
         'lets query the server to see if user has permissions to master.
         Try
-            Dim DBSQLConn2 As New SqlConnection(strDBLoginString + ";App=Database Health Monitor;database=master;Pooling=false;")
-            DBSQLConn2.Open()
-            ' Any failure running this query is reported as a missing serveradmin role.
-            Dim myCommand As New SqlCommand(My.Resources.tsqlServerInfo, DBSQLConn2)
-            Dim myReader As SqlDataReader = myCommand.ExecuteReader()
-            myReader.Read()
-            myReader.Close()
-            DBSQLConn2.Close()
+            Using DBSQLConn2 As New SqlConnection(strDBLoginString + ";App=Database Health Monitor;database=master;Pooling=false;")
+                DBSQLConn2.Open()
+                ' Any failure running this query is reported as a missing serveradmin role.
+                Dim myCommand As New SqlCommand(My.Resources.tsqlServerInfo, DBSQLConn2)
+                Dim myReader As SqlDataReader = myCommand.ExecuteReader()
+                myReader.Read()
+                myReader.Close()
+                DBSQLConn2.Close()
+            End Using
         Catch ex As Exception
             MsgBox("User does not have needed permissions.  Missing server role of serveradmin." & vbCrLf & vbCrLf & "(" + ex.Message + ")" _
                    , vbInformation + vbOKOnly, "Unable to connect.")
