@@ -32,6 +32,7 @@ Public Class ConnectionAdvisor
         ' of Load really ends.
         Dim sqlConnectionObject As SqlClient.SqlConnection = New SqlClient.SqlConnection(m_datasourceString & ";App=Database Health Monitor;database=" & m_databaseName & ";Pooling=false;")
         sqlConnectionObject.Open()
+        Try
 
         Dim sqlCommandObject As SqlClient.SqlCommand = New SqlClient.SqlCommand(My.Resources.tsqlSpidInfo, sqlConnectionObject)
         sqlCommandObject.Parameters.Add("@SpidToFind", SqlDbType.Int)
@@ -120,7 +121,9 @@ Public Class ConnectionAdvisor
         ' The input buffer may fill the text box after the no-data branch hid it.
         If QueryText.Text.Length > 0 Then QueryText.Visible = True
 
-        sqlConnectionObject.Close()
+        Finally
+            sqlConnectionObject.Close()
+        End Try
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
