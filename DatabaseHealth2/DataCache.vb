@@ -33,6 +33,7 @@ Public Class DataCache
     Public Sub closeConnection()
         Try
             m_connection.Close()
+            m_isConnectionOpen = False
         Catch ex As Exception
             Dim pos As Integer = ex.Message.IndexOf("The server was not found or was not accessible.")
             If pos = -1 Then
