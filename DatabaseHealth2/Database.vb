@@ -64,7 +64,7 @@ Public Class Database
     Public Sub ExecuteNonQueryNoTryCatch(ByVal tsql As String, Optional ByVal timeoutSeconds As Integer = 30)
         'this is called by the all tables analysis class, but it is already inside a reconnect/retry loop so this function should not be wrapped in a reconnect/retry loop.
 
-        Dim connection As SqlConnection = New SqlConnection(getFullDataSourceString & ";Pooling=false;")
+        Using connection As SqlConnection = New SqlConnection(getFullDataSourceString & ";Pooling=false;")
         ' Exceptions from Open or ExecuteNonQuery reach the caller unchanged. Pooling=false gives
         ' every call a fresh physical connection.
         Dim command As New SqlCommand(tsql)
@@ -76,6 +76,7 @@ Public Class Database
         command.ExecuteNonQuery()
         command.Connection.Close()
         connection.Close()
+        End Using
 
     End Sub
 
@@ -86,7 +87,7 @@ Public Class Database
     Public Sub ExecuteNonQuery(ByVal tsql As String, Optional ByVal timeoutSeconds As Integer = 30)
         'this is called by the all tables analysis class, but it is already inside a reconnect/retry loop so this function should not be wrapped in a reconnect/retry loop.
         Try
-            Dim connection As SqlConnection = New SqlConnection(getFullDataSourceString & ";Pooling=false;")
+            Using connection As SqlConnection = New SqlConnection(getFullDataSourceString & ";Pooling=false;")
             Dim command As New SqlCommand(tsql)
             command.CommandTimeout = timeoutSeconds
 
@@ -95,6 +96,7 @@ Public Class Database
             command.ExecuteNonQuery()
             command.Connection.Close()
             connection.Close()
+            End Using
 
 
         Catch ex As Exception
@@ -167,7 +169,7 @@ Public Class Database
             If value.Length > 0 Then
                 ServerName = value
             Else
-                Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+                Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
                 Connection.Open()
                 Dim Command As New SqlCommand("select @@SERVERNAME; -- DatabaseHealth", Connection)
                 Dim cmd As New Query
@@ -180,6 +182,7 @@ Public Class Database
                 End If
                 reader.Close()
                 Connection.Close()
+                End Using
             End If
 
         Catch exp As Exception
@@ -342,7 +345,7 @@ Public Class Database
             If value.Length > 0 Then
                 Edition = value
             Else
-                Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+                Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
                 Connection.Open()
                 Dim tsql As String = "SELECT SERVERPROPERTY('Edition') AS Edition; -- DatabaseHealth"
                 Dim Command As New SqlCommand(tsql, Connection)
@@ -355,6 +358,7 @@ Public Class Database
 
                 reader.Close()
                 Connection.Close()
+                End Using
             End If
 
         Catch exp As Exception
@@ -380,7 +384,7 @@ Public Class Database
                 ' 0.
                 CompatibilityLevel = CInt(value)
             Else
-                Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+                Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
                 Connection.Open()
                 ' The name is passed as a parameter, so names containing quotes or brackets need
                 ' no escaping.
@@ -396,6 +400,7 @@ Public Class Database
 
                 reader.Close()
                 Connection.Close()
+                End Using
             End If
 
         Catch exp As Exception
@@ -414,7 +419,7 @@ Public Class Database
     Sub killSpid(ByVal spid As Integer)
         Try
             Dim tsql As String = "KILL " + spid.ToString
-            Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+            Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
             Dim Command As New SqlCommand(tsql)
 
 
@@ -424,6 +429,7 @@ Public Class Database
             Command.ExecuteNonQuery()
             Command.Connection.Close()
             Connection.Close()
+            End Using
         Catch exp As Exception
             DebugMessages.Send(exp.Message, DebugMessages.MessageTypes.MSG_ERROR)
         End Try
@@ -434,7 +440,7 @@ Public Class Database
         Dim Name As String = ""
 
         Try
-            Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+            Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
             Connection.Open()
             Dim tsql As String = "SELECT InstanceName FROM [DBHealthHistory].[dbo].[instanceMonitor] WHERE [InstanceName] = @@SERVERNAME; -- DatabaseHealth"
             Dim Command As New SqlCommand(tsql, Connection)
@@ -445,6 +451,7 @@ Public Class Database
             End If
             reader.Close()
             Connection.Close()
+            End Using
 
         Catch exp As Exception
 
@@ -466,7 +473,7 @@ Public Class Database
             If value.Length > 0 Then
                 serverpermission = value
             Else
-                Dim Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
+                Using Connection As SqlConnection = New SqlConnection(dataSource & ";App=Database Health Monitor;database=" & databaseName & ";Pooling=false;")
                 Connection.Open()
                 ' Holding either permission counts. The count is 0 only when neither is held.
                 Dim Command As New SqlCommand("SELECT count(*) FROM sys.fn_my_permissions(NULL, 'server') " + vbCrLf +
@@ -490,6 +497,7 @@ Public Class Database
                 End If
                 reader.Close()
                 Connection.Close()
+                End Using
             End If
 
         Catch exp As Exception
