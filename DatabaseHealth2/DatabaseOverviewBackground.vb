@@ -5,8 +5,8 @@ Imports DatabaseHealth2.DebugMessages
 ''' <summary>
 ''' Runs the per-database checks on a BackgroundWorker thread and passes each result to
 ''' ReportProgress as a CurrentState. The percentage is always 0; the type field tells the messages
-''' apart. All queries share m_sharedConnection, and each check closes its reader at the end of its
-''' normal path before the next check runs.
+''' apart. All queries share m_sharedConnection, and each check closes its reader before the next
+''' check runs, also when it fails or is cancelled.
 ''' </summary>
 Public Class DatabaseOverviewBackground
     Public m_sharedConnection As SqlConnection
@@ -82,7 +82,7 @@ Public Class DatabaseOverviewBackground
                            SUM([i].[user_scans]) AS [scans],
                            SUM([i].[user_lookups]) AS [lookups]
                     FROM [sys].[tables] [t]
-                         INNER JOIN [sys].[dm_db_index_usage_stats] [i] ON [t].object_id = [i].object_id
+                         INNER JOIN [sys].[dm_db_index_usage_stats] [i] ON [t].object_id = [i].object_id AND [i].database_id = DB_ID()
                     GROUP BY [i].object_id,
                              [i].[index_id]
                   ) AS [iv]
@@ -187,7 +187,7 @@ Public Class DatabaseOverviewBackground
                            SUM([i].[user_scans]) AS [scans],
                            SUM([i].[user_lookups]) AS [lookups]
                     FROM [sys].[tables] [t]
-                         INNER JOIN [sys].[dm_db_index_usage_stats] [i] ON [t].object_id = [i].object_id
+                         INNER JOIN [sys].[dm_db_index_usage_stats] [i] ON [t].object_id = [i].object_id AND [i].database_id = DB_ID()
                     GROUP BY [i].object_id,
                              [i].[index_id]
                   ) AS [iv]
@@ -287,6 +287,7 @@ Public Class DatabaseOverviewBackground
     ''' </summary>
     Public Sub UpdateIndexesPanel(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
         Dim loopState As CurrentState
+        Dim viewIndexesDataReader As SqlDataReader = Nothing
 
         Try
 
@@ -299,7 +300,7 @@ Public Class DatabaseOverviewBackground
                 Exit Sub
             End If
 
-            Dim viewIndexesDataReader As SqlDataReader = thisQuery.WrapExecuteReader(viewIndexes, 90)
+            viewIndexesDataReader = thisQuery.WrapExecuteReader(viewIndexes, 90)
 
             If worker.CancellationPending = True Then
                 Exit Sub
@@ -330,6 +331,8 @@ Public Class DatabaseOverviewBackground
 
             checkException(worker, ex.Message)
 
+        Finally
+            If viewIndexesDataReader IsNot Nothing Then viewIndexesDataReader.Close()
         End Try
 
 
@@ -383,15 +386,17 @@ Public Class DatabaseOverviewBackground
             End If
 
             If Not drLastFullBackup Is Nothing Then
-                If drLastFullBackup.Read() = True Then
-                    If worker.CancellationPending Then
-                        e.Cancel = True
-                        drLastFullBackup.Close()
-                        Exit Sub
+                Try
+                    If drLastFullBackup.Read() = True Then
+                        If worker.CancellationPending Then
+                            e.Cancel = True
+                            Exit Sub
+                        End If
+                        loopState.outputString1 = CStr(drLastFullBackup("backup_finish_date"))
                     End If
-                    loopState.outputString1 = CStr(drLastFullBackup("backup_finish_date"))
-                End If
-                drLastFullBackup.Close()
+                Finally
+                    drLastFullBackup.Close()
+                End Try
             End If
 
             If worker.CancellationPending Then
@@ -433,7 +438,7 @@ Public Class DatabaseOverviewBackground
     ''' </summary>
     Public Sub UpdateBackupsPanelRecoveryModel(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
         Dim loopState As CurrentState
-        Dim drGetRecoveryModel As SqlDataReader
+        Dim drGetRecoveryModel As SqlDataReader = Nothing
         Try
 
             If m_databaseName.ToLower = "tempdb" Then
@@ -470,6 +475,8 @@ Public Class DatabaseOverviewBackground
 
             checkException(worker, ex.Message)
 
+        Finally
+            If drGetRecoveryModel IsNot Nothing Then drGetRecoveryModel.Close()
         End Try
 
 
@@ -480,13 +487,13 @@ Public Class DatabaseOverviewBackground
     ''' current database, and only the first row's Verify column is sent.
     ''' </summary>
     Public Sub CheckForVerifyOption(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
+        Dim drPageVerify As SqlDataReader = Nothing
 
         Try
             If m_databaseName.ToLower = "tempdb" Then
                 Exit Sub
             End If
             Dim loopState As CurrentState
-            Dim drPageVerify As SqlDataReader
             If worker.CancellationPending = True Then
                 Exit Sub
             End If
@@ -517,6 +524,8 @@ Public Class DatabaseOverviewBackground
 
             checkException(worker, ex.Message)
 
+        Finally
+            If drPageVerify IsNot Nothing Then drPageVerify.Close()
         End Try
 
 
@@ -526,13 +535,13 @@ Public Class DatabaseOverviewBackground
     ''' Skips tempdb. One state is sent per returned row, with column 1 carried in output1.
     ''' </summary>
     Public Sub UpdateBackupsPanel(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
+        Dim drDatabaseOverviewBackups As SqlDataReader = Nothing
 
         Try
             If m_databaseName.ToLower = "tempdb" Then
                 Exit Sub
             End If
             Dim loopState As CurrentState
-            Dim drDatabaseOverviewBackups As SqlDataReader
             If worker.CancellationPending = True Then
                 Exit Sub
             End If
@@ -570,6 +579,8 @@ Public Class DatabaseOverviewBackground
 
             checkException(worker, ex.Message)
 
+        Finally
+            If drDatabaseOverviewBackups IsNot Nothing Then drDatabaseOverviewBackups.Close()
         End Try
 
     End Sub
@@ -579,10 +590,10 @@ Public Class DatabaseOverviewBackground
     ''' reads only the first row.
     ''' </summary>
     Public Sub CheckForAutoShrinkOn(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
+        Dim drAutoShrinkOn As SqlDataReader = Nothing
 
         Try
             Dim loopState As CurrentState
-            Dim drAutoShrinkOn As SqlDataReader
             If worker.CancellationPending = True Then
                 Exit Sub
             End If
@@ -613,15 +624,17 @@ Public Class DatabaseOverviewBackground
 
             checkException(worker, ex.Message)
 
+        Finally
+            If drAutoShrinkOn IsNot Nothing Then drAutoShrinkOn.Close()
         End Try
 
     End Sub
 
     Public Sub CheckForMultipleDatabaseWarnings(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
+        Dim drDatabaseWarnings As SqlDataReader = Nothing
 
         Try
             Dim loopState As CurrentState
-            Dim drDatabaseWarnings As SqlDataReader
             If worker.CancellationPending = True Then
                 Exit Sub
             End If
@@ -702,6 +715,8 @@ WITH databasesWithVeaamFull
 
             checkException(worker, ex.Message)
 
+        Finally
+            If drDatabaseWarnings IsNot Nothing Then drDatabaseWarnings.Close()
         End Try
 
     End Sub
