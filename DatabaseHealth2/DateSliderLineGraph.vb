@@ -107,7 +107,10 @@ Public Class DateSliderLineGraph
             e.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
             e.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
             LineGraph1.drawLinesOnGraph(e, PictureBox1.Width, PictureBox1.Height, True)
+            e.Dispose()
+            Dim oldImage As Image = PictureBox1.Image
             PictureBox1.Image = graphics_bitmap
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         End If
     End Sub
 
