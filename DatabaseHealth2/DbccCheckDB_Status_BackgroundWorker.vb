@@ -18,11 +18,11 @@ Public Class DbccCheckDB_Status_BackgroundWorker
             Return
         End If
 
+        Dim connection As SqlConnection = Nothing
         Try
 
             ' Check Lock Status     
             Dim database As New Database(connectString, databaseName)
-            Dim connection As SqlConnection
             connection = New SqlConnection(connectString & ";Pooling=false;")
             connection.Open()
 
@@ -118,6 +118,10 @@ Public Class DbccCheckDB_Status_BackgroundWorker
 
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            If connection IsNot Nothing Then
+                connection.Close()
+            End If
         End Try
     End Sub
 
