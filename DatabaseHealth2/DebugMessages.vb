@@ -91,7 +91,7 @@ Module DebugMessages
         If message.IndexOf("el nivel del transporte al recibir los resultados del servidor") <> -1 Then reconnect = True 'spanish
         If message.IndexOf("transport-level error has occurred") <> -1 Then reconnect = True
         If message.IndexOf("connection Is broken And recovery Is Not possible") <> -1 Then reconnect = True
-        If message.IndexOf("specified network name Is no longer available") <> -1 Then reconnect = True
+        If message.IndexOf("specified network name is no longer available") <> -1 Then reconnect = True
         If message.IndexOf("connection is broken") <> -1 Then reconnect = True
         Return reconnect
     End Function
