@@ -52,6 +52,7 @@ Public Class DeepScanDialog
         ' after the last issue; for 5 issues, Maximum is 6 and Value steps 1 to 6.
         ProcessingProgressBar.Maximum = issues.Count + 1
         ProcessingProgressBar.Value = 1
+        Try
         For Each issue As System.Xml.XmlElement In issues
             Application.DoEvents()
             Dim name As String = issue.Attributes("Name").InnerText
@@ -64,7 +65,9 @@ Public Class DeepScanDialog
             Application.DoEvents()
             ProcessingProgressBar.Value += 1
         Next
-        connection.Close()
+        Finally
+            connection.Close()
+        End Try
         ProcessingLabel.Text = "Processing: Complete"
 
     End Sub
@@ -80,6 +83,7 @@ Public Class DeepScanDialog
         Dim dr As System.Data.SqlClient.SqlDataReader
 
         dr = q.WrapExecuteReader(command, 90)
+        Try
         While dr.Read
             ' Each query must return message, details and url as its first three columns, in that
             ' order.
@@ -87,7 +91,9 @@ Public Class DeepScanDialog
         End While
         ' The reader must be closed before the next query, because a SqlConnection without MARS
         ' allows only one open reader at a time.
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
     End Sub
    
 End Class
