@@ -18,26 +18,30 @@ Public Class Downloads
             request2.Timeout = 10000
 
             Dim response As Net.HttpWebResponse = Nothing
+            Dim data As IO.Stream = Nothing
+            Dim second As FileStream = Nothing
 
-            ' For an HTTP request, cast the WebResponse to the derived HttpWebResponse.
-            response = request2.GetResponse()
+            Try
+                ' For an HTTP request, cast the WebResponse to the derived HttpWebResponse.
+                response = request2.GetResponse()
 
-            Dim data As IO.Stream = response.GetResponseStream()
+                data = response.GetResponseStream()
 
-            Dim second As FileStream = New FileStream(fileName, FileMode.Create)
-            Dim readBytes(0 To 255) As Byte
-            Dim bytesRead As Integer = data.Read(readBytes, 0, readBytes.Length)
-            Do While bytesRead > 0
-                second.Write(readBytes, 0, bytesRead)
-                bytesRead = data.Read(readBytes, 0, readBytes.Length)
-            Loop
+                second = New FileStream(fileName, FileMode.Create)
+                Dim readBytes(0 To 255) As Byte
+                Dim bytesRead As Integer = data.Read(readBytes, 0, readBytes.Length)
+                Do While bytesRead > 0
+                    second.Write(readBytes, 0, bytesRead)
+                    bytesRead = data.Read(readBytes, 0, readBytes.Length)
+                Loop
+            Finally
+                If second IsNot Nothing Then second.Close()
 
-            second.Close()
+                ' You must always close the response stream when you are done with it.
+                If data IsNot Nothing Then data.Close()
 
-            ' You must always close the response stream when you are done with it.
-            data.Close()
-
-            response.Close()
+                If response IsNot Nothing Then response.Close()
+            End Try
 
             ' Extracting only the DatabaseHealthSetup.exe file from the Zip file to a file.
 
@@ -53,6 +57,7 @@ Public Class Downloads
 
                 MainForm.Close()
             Catch ex As Exception ' File in use
+                System.Diagnostics.Process.Start("https://vendor.example/download")
             End Try
         Catch ex As Exception
             ' Most likely a connection failure
