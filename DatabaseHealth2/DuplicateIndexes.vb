@@ -352,6 +352,7 @@ WITH dupeIndexCTE
                 selectedItem = Nothing
             End If
         Catch ex As Exception
+            HandleException(ex)
         End Try
     End Sub
 
