@@ -75,9 +75,10 @@ Public Class DuplicateIndexesAdvisor
         ' this database.
         m_cleanupScript = "use [" + database.getDatabaseName() + "];" + vbCrLf + "GO" + vbCrLf
 
+        Dim conn As SqlConnection = Nothing
         Try
             Dim stringHelper As New StringHelper
-            Dim conn As New SqlConnection(database.getFullDataSourceString + ";Pooling=false;")
+            conn = New SqlConnection(database.getFullDataSourceString + ";Pooling=false;")
             conn.Open()
             Dim command As New SqlCommand(My.Resources.tsqlDupeIndexStats, conn)
             command.Parameters.Add("@TableName", System.Data.SqlDbType.VarChar)
@@ -150,6 +151,8 @@ Public Class DuplicateIndexesAdvisor
 
         Catch ex As Exception
 
+        Finally
+            If conn IsNot Nothing Then conn.Close()
         End Try
 
     End Sub
@@ -215,7 +218,7 @@ Public Class DuplicateIndexesAdvisor
                     End If
                 Next
             End With
-            Clipboard.SetText(paste_d_values, TextDataFormat.Text)
+            If paste_d_values <> "" Then Clipboard.SetText(paste_d_values, TextDataFormat.Text)
         End If
 
     End Sub
