@@ -21,7 +21,9 @@ Module Email
                 set_items.Add("sqlVersion", serverVersion)
                 set_items.Add("Summary", subject)
                 set_items.Add("Details", body)
-                client.UploadValues("http://crash-reports.example/databaseHealthCrashReport_2023.php", "POST", set_items)
+                If Not testCaseDontSend Then
+                    client.UploadValues("http://crash-reports.example/databaseHealthCrashReport_2023.php", "POST", set_items)
+                End If
             End Using
         Catch exp As Exception
 
