@@ -2,6 +2,7 @@ Partial Public Class EnhancedListView
 
     Private m_lastColumnSort As Integer = 0
     Private m_lastColumnOrder As Integer = 1
+    Private m_popupMenu As ContextMenuStrip = Nothing
 
     Public Sub SortColumn(ByVal columnNumber As Integer)
         ' This always sorts with order 0 and leaves the click-toggle state unchanged.
@@ -117,9 +118,11 @@ Partial Public Class EnhancedListView
 
     Protected Overrides Sub OnMouseClick(ByVal e As System.Windows.Forms.MouseEventArgs)
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            ' A new menu is built on every right-click.
-            Dim contextMenu1 As ContextMenuStrip = getPopupContextMenuStrip()
-            contextMenu1.Show(Me, e.Location)
+            ' The menu is built on the first right-click and reused after that.
+            If m_popupMenu Is Nothing Then
+                m_popupMenu = getPopupContextMenuStrip()
+            End If
+            m_popupMenu.Show(Me, e.Location)
         End If
         MyBase.OnMouseClick(e)
     End Sub
