@@ -77,7 +77,9 @@ DEALLOCATE @JobCursor;
     Private Sub FixJobsWithoutOperators_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' Operators are loaded first so that one is preselected before the jobs are listed.
         loadOperators()
-        loadJobsList()
+        If OperatorListBox.Items.Count > 0 Then
+            loadJobsList()
+        End If
 
     End Sub
 
@@ -93,18 +95,20 @@ DEALLOCATE @JobCursor;
         --DatabaseHealth
         ]]>)
         Dim sql = code.Value
-        Dim conn As New System.Data.SqlClient.SqlConnection(database.getDataSource & ";App=Database Health Monitor;database=" & "msdb" & ";Pooling=false;")
-        conn.Open()
+        Using conn As New System.Data.SqlClient.SqlConnection(database.getDataSource & ";App=Database Health Monitor;database=" & "msdb" & ";Pooling=false;")
+            conn.Open()
 
-        Dim sqlCommand As New System.Data.SqlClient.SqlCommand(sql, conn)
+            Dim sqlCommand As New System.Data.SqlClient.SqlCommand(sql, conn)
 
-        Dim q As New Query
-        Dim reader As SqlClient.SqlDataReader = q.WrapExecuteReader(sqlCommand, 90)
-        While (reader.Read())
-            JobsListBox.Items.Add(reader(0))
-        End While
-        reader.Close()
-        conn.Close()
+            Dim q As New Query
+            Using reader As SqlClient.SqlDataReader = q.WrapExecuteReader(sqlCommand, 90)
+                While (reader.Read())
+                    JobsListBox.Items.Add(reader(0))
+                End While
+                reader.Close()
+            End Using
+            conn.Close()
+        End Using
         ' The list is empty when every enabled job already sends email on failure, success or
         ' completion.
         If JobsListBox.Items.Count = 0 Then
@@ -116,22 +120,24 @@ DEALLOCATE @JobCursor;
     Private Sub loadOperators()
         Dim code As XElement = <code></code>
         code.Add(<![CDATA[
-        SELECT name + ' --- ' + email_address as Operator FROM msdb.dbo.sysoperators where enabled = 1;
+        SELECT name + ' --- ' + ISNULL(email_address, '') as Operator FROM msdb.dbo.sysoperators where enabled = 1;
         --DatabaseHealth
         ]]>)
         Dim sql = code.Value
-        Dim conn As New System.Data.SqlClient.SqlConnection(database.getDataSource & ";App=Database Health Monitor;database=" & "msdb" & ";Pooling=false;")
-        conn.Open()
+        Using conn As New System.Data.SqlClient.SqlConnection(database.getDataSource & ";App=Database Health Monitor;database=" & "msdb" & ";Pooling=false;")
+            conn.Open()
 
-        Dim sqlCommand As New System.Data.SqlClient.SqlCommand(sql, conn)
+            Dim sqlCommand As New System.Data.SqlClient.SqlCommand(sql, conn)
 
-        Dim q As New Query
-        Dim reader As SqlClient.SqlDataReader = q.WrapExecuteReader(sqlCommand, 90)
-        While (reader.Read())
-            OperatorListBox.Items.Add(reader(0))
-        End While
-        reader.Close()
-        conn.Close()
+            Dim q As New Query
+            Using reader As SqlClient.SqlDataReader = q.WrapExecuteReader(sqlCommand, 90)
+                While (reader.Read())
+                    OperatorListBox.Items.Add(reader(0))
+                End While
+                reader.Close()
+            End Using
+            conn.Close()
+        End Using
         If OperatorListBox.Items.Count > 0 Then
             OperatorListBox.SelectedIndex = 0
         Else
