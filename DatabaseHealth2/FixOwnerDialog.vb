@@ -33,11 +33,11 @@ Public Class FixOwnerDialog
           SELECT COUNT(*) AS LoginCount FROM master.dbo.syslogins WHERE LOWER(name) = 'dbowner'; --DatabaseHealth
         ]]></code>
         Dim query As String = sqlcode.Value
-        Dim conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=msdb;Pooling=false;")
+        Using conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=msdb;Pooling=false;")
         conn.Open()
         Dim cmd As New SqlCommand(query, conn)
         Dim q As New Query
-        Dim reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
+        Using reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
         While reader.Read
             ' The database list stays hidden until the login exists, because setting an owner
             ' needs that login.
@@ -53,8 +53,8 @@ Public Class FixOwnerDialog
                 DatabseGroupBox.Visible = True
             End If
         End While
-        reader.Close()
-        conn.Close()
+        End Using
+        End Using
     End Sub
 
     Private Sub showDatabasesWithSysadminOwner()
@@ -83,11 +83,11 @@ SELECT QUOTENAME(name) as name
         ]]></code>
         Dim query As String = sqlcode.Value
         DatabasesListBox.Items.Clear()
-        Dim conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=msdb;Pooling=false;")
+        Using conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=msdb;Pooling=false;")
         conn.Open()
         Dim cmd As New SqlCommand(query, conn)
         Dim q As New Query
-        Dim reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
+        Using reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
         While reader.Read
             DatabasesListBox.Items.Add(reader(0))
         End While
@@ -95,8 +95,8 @@ SELECT QUOTENAME(name) as name
             ' Preselecting the first row gives Set Owner a target.
             DatabasesListBox.SelectedIndex = 0
         End If
-        reader.Close()
-        conn.Close()
+        End Using
+        End Using
     End Sub
 
     Private Sub AddLoginButton_Click(sender As System.Object, e As System.EventArgs) Handles AddLoginButton.Click
