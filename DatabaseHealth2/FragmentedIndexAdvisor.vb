@@ -27,9 +27,9 @@ Public Class FragmentedIndexAdvisor
     ''' </summary>
     Overloads Function ShowDialog(datasourceString As String, database As String, table As String, index As String, fragmentation As String, size As String) As DialogResult
         Dim result As DialogResult
-        ' Only the reorganize worker is checked. When it is busy the dialog is not shown, and the
+        ' All three workers are checked. When any is busy the dialog is not shown, and the
         ' unassigned result comes back as DialogResult.None.
-        If BackgroundWorker1.IsBusy Then
+        If BackgroundWorker1.IsBusy OrElse BackgroundWorker2.IsBusy OrElse BackgroundWorker3.IsBusy Then
             MsgBox("Previous defrag already running, please wait for it to complete before starting another")
             Close()
         Else
@@ -235,17 +235,25 @@ Public Class FragmentedIndexAdvisor
         Dim sqlcmd As New SqlCommand(m_tsql)
         sqlcmd.Connection = sqlconn
         sqlconn.Open()
-        ' Zero means no command timeout, because a reorganize or rebuild of a large index can run
-        ' far longer than the default 30 seconds.
-        sqlcmd.CommandTimeout = 0
-        sqlcmd.ExecuteNonQuery()
-        sqlcmd.Connection.Close()
-        sqlconn.Close()
+        Try
+            ' Zero means no command timeout, because a reorganize or rebuild of a large index can run
+            ' far longer than the default 30 seconds.
+            sqlcmd.CommandTimeout = 0
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+            sqlconn.Close()
+            sqlcmd.Dispose()
+        End Try
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ' Runs on the UI thread, so updating the label here is allowed.
-        Label15.Text += ControlChars.NewLine + "Complete..."
+        If e.Error IsNot Nothing Then
+            Label15.Text += ControlChars.NewLine + "Failed: " + e.Error.Message
+        Else
+            Label15.Text += ControlChars.NewLine + "Complete..."
+        End If
     End Sub
 
     Private Sub ReorganizeStandard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReorganizeStandard.Click
@@ -352,14 +360,22 @@ Public Class FragmentedIndexAdvisor
         Dim sqlcmd As New SqlCommand(m_tsql)
         sqlcmd.Connection = sqlconn
         sqlconn.Open()
-        sqlcmd.CommandTimeout = 0
-        sqlcmd.ExecuteNonQuery()
-        sqlcmd.Connection.Close()
-        sqlconn.Close()
+        Try
+            sqlcmd.CommandTimeout = 0
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+            sqlconn.Close()
+            sqlcmd.Dispose()
+        End Try
     End Sub
 
     Private Sub BackgroundWorker2_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
-        Label15.Text += ControlChars.NewLine + "Complete..."
+        If e.Error IsNot Nothing Then
+            Label15.Text += ControlChars.NewLine + "Failed: " + e.Error.Message
+        Else
+            Label15.Text += ControlChars.NewLine + "Complete..."
+        End If
     End Sub
 
     Private Sub BackgroundWorker3_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker3.DoWork
@@ -372,13 +388,21 @@ Public Class FragmentedIndexAdvisor
         Dim sqlcmd As New SqlCommand(m_tsql)
         sqlcmd.Connection = sqlconn
         sqlconn.Open()
-        sqlcmd.CommandTimeout = 0
-        sqlcmd.ExecuteNonQuery()
-        sqlcmd.Connection.Close()
-        sqlconn.Close()
+        Try
+            sqlcmd.CommandTimeout = 0
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+            sqlconn.Close()
+            sqlcmd.Dispose()
+        End Try
     End Sub
 
     Private Sub BackgroundWorker3_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker3.RunWorkerCompleted
-        Label15.Text += ControlChars.NewLine + "Complete..."
+        If e.Error IsNot Nothing Then
+            Label15.Text += ControlChars.NewLine + "Failed: " + e.Error.Message
+        Else
+            Label15.Text += ControlChars.NewLine + "Complete..."
+        End If
     End Sub
 End Class

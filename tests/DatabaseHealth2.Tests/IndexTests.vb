@@ -108,6 +108,7 @@ Public Class IndexTests
 
     Private Shared Sub Fragmentation()
         Dim settingsDone As Boolean = False, advisorDone As Boolean = False, rebuildClicked As Boolean = False
+        Dim reorganizeClicked As Boolean = False, reorganized As String = Nothing
         Dim fragRows As New List(Of String), script As String = Nothing
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
@@ -122,7 +123,11 @@ Public Class IndexTests
                            If Not rebuildClicked Then
                                rebuildClicked = True
                                ClickButton(f, "OnlineRebuildNow")
-                           ElseIf advisor.Label15.Text.EndsWith("Complete...") AndAlso Not advisorDone Then
+                           ElseIf advisor.Label15.Text.EndsWith("Complete...") AndAlso Not reorganizeClicked Then
+                               reorganizeClicked = True
+                               ClickButton(f, "Reorganize")
+                           ElseIf advisor.Label15.Text.Contains("REORGANIZE") AndAlso (advisor.Label15.Text.EndsWith("Complete...") OrElse advisor.Label15.Text.Contains("Failed: ")) AndAlso Not advisorDone Then
+                               reorganized = advisor.Label15.Text
                                advisorDone = True
                                ClickButton(f, "OK_Button")
                            End If
@@ -151,6 +156,9 @@ Public Class IndexTests
                         Global.DatabaseHealth2.My.MyProject.Forms.FragmentedIndexAdvisor.Dispose()
                         Return True
                     End Function})
+        ' The server refused the reorganize, and the advisor says so.
+        Assert.Contains("Failed: The index ""PK_Orders"" (partition 1) on table ""Orders"" cannot be reorganized", reorganized)
+        Assert.DoesNotContain("Complete...", reorganized)
         ' Above 100 pages only: the 5-page index of Customers is left out.
         Assert.Equal(2, fragRows.Count)
         Assert.All(fragRows, Sub(r) Assert.Contains("|45.5%|", r))
