@@ -56,7 +56,7 @@ BEGIN
 		'EXEC [DBHealthHistory].[dbo].[showIndexUsageOverTime] @databaseName = ''' + DatabaseName +''', @tableName = ''' + TableName + ''', @indexName = ''' + IndexName + ''';' as SqlToInvestigate
 	FROM SumCTE
 	WHERE seeks + scans + lookups = 0
-	AND IndexType  NOT IN ('CLUSTERED')
+	AND IndexType  NOT IN ('CLUSTERED', 'PRIMARY KEY CLUSTERED', 'UNIQUE CLUSTERED')
 	ORDER BY updates DESC;
 
 	DROP TABLE #tempResults1;
@@ -319,7 +319,7 @@ BEGIN
 		-- round to every eight hours for older than 28 days, but less than 2 months
 		; with rounderCTE as
 		(
-			SELECT dateadd(hh, 0 - datepart(hh, timeLogged) % 4, timeLogged) as TruncTime, id, timeLogged
+			SELECT dateadd(hh, 0 - datepart(hh, timeLogged) % 8, timeLogged) as TruncTime, id, timeLogged
 			  FROM IndexUsageOverTime
 			 WHERE timeLogged < dateadd(day, -28, getdate())
 			   AND timeLogged > dateadd(month, -2, getdate())
@@ -359,6 +359,7 @@ BEGIN
 				scans,
 				lookups,
 				updates,
+				COUNT(*) OVER (PARTITION BY database_id, object_id, index_id, timeLogged) as groupCount,
 				SUM(seeks  )  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)  as totalseeks,
 				SUM(scans  )  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)  as totalscans,
 				SUM(lookups)  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)	as totallookups,
@@ -368,10 +369,7 @@ BEGIN
 		SELECT * 
 		INTO #tempPurge
 		FROM rollupCheckCTE
-		WHERE seeks <> totalseeks
-			OR scans <> totalscans
-			OR lookups <> totallookups
-			OR updates <> totalupdates;
+		WHERE groupCount > 1;
 
 		UPDATE h
 		SET h.seeks = t.totalseeks,
@@ -414,7 +412,7 @@ BEGIN
 			FROM [DBHealthHistory].[dbo].[IndexUsageDatabaseTableIndexNameLookup] t
 			LEFT JOIN sys.objects o on t.object_id = o.object_id
 			LEFT JOIN sys.schemas s on o.schema_id = s.schema_id
-			LEFT JOIN sys.indexes i on i.index_id = t.index_id
+			LEFT JOIN sys.indexes i on i.index_id = t.index_id and i.object_id = t.object_id
 			WHERE database_id = DB_ID();' ;
 
 			EXEC sp_executesql @command ;
@@ -577,10 +575,10 @@ END
 
             Dim fileContents As XElement = <code><![CDATA[
 CREATE NONCLUSTERED INDEX [ncIndexUsageOverTime_database_id_object_id_index_id]
-	ON [dbo].[ncIndexUsageOverTime] ([database_id],[object_id],[index_id]);
+	ON [dbo].[IndexUsageOverTime] ([database_id],[object_id],[index_id]);
 
 CREATE NONCLUSTERED INDEX [ncIndexUsageOverTime_timeLogged]
-	ON [dbo].[ncIndexUsageOverTime] ([timeLogged]);
+	ON [dbo].[IndexUsageOverTime] ([timeLogged]);
 ]]></code>
 
             Dim sprocCode As String = fileContents.Value
