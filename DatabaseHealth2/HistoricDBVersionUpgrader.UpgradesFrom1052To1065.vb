@@ -124,7 +124,8 @@ BEGIN
 
 			 SET @instancesCursor = CURSOR FOR
 			 SELECT [iMonitorID], [InstanceName], dbo.dbHealthEncryptomatic([ConnectString], 182) 
-				FROM [dbo].[instanceMonitor];
+				FROM [dbo].[instanceMonitor]
+				WHERE isnull([enabled], 1) != 0;
 
 			OPEN @instancesCursor;
 			FETCH NEXT FROM @instancesCursor INTO @iMonitorID, @instanceName, @connectString;
@@ -609,7 +610,7 @@ BEGIN
 	SELECT @failedMailMessages = ISNULL(COUNT(*), 0)
 	  FROM msdb.dbo.sysmail_allitems WITH (NOLOCK)
 	 WHERE sent_status not in ('sent')
-	   AND send_request_date > getdate() - ABS(@hoursBack);
+	   AND send_request_date > DATEADD(hour, -ABS(@hoursBack), getdate());
 END
 "))
             Dim newStoredProc As String = codeNode.Value
