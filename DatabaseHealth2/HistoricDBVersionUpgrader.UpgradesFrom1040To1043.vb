@@ -281,7 +281,7 @@ BEGIN
 		-- round to every eight hours for older than 28 days, but less than 2 months
 		; with rounderCTE as
 		(
-			SELECT dateadd(hh, 0 - datepart(hh, timeLogged) % 4, timeLogged) as TruncTime, id, timeLogged
+			SELECT dateadd(hh, 0 - datepart(hh, timeLogged) % 8, timeLogged) as TruncTime, id, timeLogged
 			  FROM IndexUsageOverTime
 			 WHERE timeLogged < dateadd(day, -28, getdate())
 			   AND timeLogged > dateadd(month, -2, getdate())
@@ -321,6 +321,7 @@ BEGIN
 				scans,
 				lookups,
 				updates,
+				COUNT(*) OVER (PARTITION BY database_id, object_id, index_id, timeLogged) as groupCount,
 				SUM(seeks  )  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)  as totalseeks,
 				SUM(scans  )  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)  as totalscans,
 				SUM(lookups)  OVER (PARTITION BY database_id, object_id, index_id, timeLogged)	as totallookups,
@@ -330,10 +331,7 @@ BEGIN
 		SELECT * 
 		INTO #tempPurge
 		FROM rollupCheckCTE
-		WHERE seeks <> totalseeks
-			OR scans <> totalscans
-			OR lookups <> totallookups
-			OR updates <> totalupdates;
+		WHERE groupCount > 1;
 
 		UPDATE h
 		SET h.seeks = t.totalseeks,
@@ -376,7 +374,7 @@ BEGIN
 			FROM [DBHealthHistory].[dbo].[IndexUsageDatabaseTableIndexNameLookup] t
 			LEFT JOIN sys.objects o on t.object_id = o.object_id
 			LEFT JOIN sys.schemas s on o.schema_id = s.schema_id
-			LEFT JOIN sys.indexes i on i.index_id = t.index_id
+			LEFT JOIN sys.indexes i on i.object_id = t.object_id AND i.index_id = t.index_id
 			WHERE database_id = DB_ID();' ;
 
 			EXEC sp_executesql @command ;
