@@ -64,7 +64,7 @@ END
             ' levels are recorded, and a result of a single row is discarded. Mail goes out only
             ' when all of these hold: @emailTo is longer than three characters, a profile name is
             ' given, the head blocker's count exceeds the count threshold, its wait exceeds the
-            ' seconds threshold, and no alert mailed in the last 15 minutes is still active. A run
+            ' seconds threshold, and no alert mailed in the last @minutesBetweenNotifications minutes is still active. A run
             ' that finds no blocking sends one cleared message, resets AlertActive and deletes at
             ' most 100 rows older than @purgeDays. With the default of 30, rows logged more than
             ' 30 days ago are eligible.
@@ -287,12 +287,12 @@ BEGIN
 
 			IF @blockCount > @blockCountNotifyThreshold
 			BEGIN
-				-- check to see if we have sent email in the last 15 minutes
+				-- check to see if we have sent email in the last @minutesBetweenNotifications minutes
 				IF NOT EXISTS (SELECT id
 							  FROM DBHealthHistory.dbo.blockingOverTime b		
 							  WHERE b.NotifyEmailSent is not null 
 							  AND b.AlertActive = 1
-							  AND b.logTime > dateadd(minute, -15, getdate()) )
+							  AND b.logTime > dateadd(minute, 0 - @minutesBetweenNotifications, getdate()) )
 				BEGIN
 					IF LEN(@emailTo) > 3 AND LEN(@sendProfileName) > 0
 					BEGIN
@@ -311,6 +311,8 @@ Time                                  Database       Count       Block Time (Sec
 							CROSS APPLY blocking.nodes('/Blocking') n(c)  
 			 				 WHERE topBlock = @topBlockQuery
 							   AND [blockDatabase] = @blockDatabase
+							   AND n.c.value('./spid[1]', 'INTEGER') = n.c.value('./topBlock[1]', 'INTEGER')
+							   AND ISNULL(n.c.value('./theQuery[1]', 'VARCHAR(MAX)'), '') = topBlock
 						)
 						SELECT @previousBlockHistory = @previousBlockHistory + 
 									  SUBSTRING(ISNULL(CAST(FORMAT ([logTime], 'MM/dd/yyyy HH:mm:ss ') AS VARCHAR(MAX)), '') + '                                             ', 0, 25) +
@@ -318,7 +320,7 @@ Time                                  Database       Count       Block Time (Sec
 									  SUBSTRING(ISNULL(CAST([blockCount] AS VARCHAR(MAX)), '') + '                                             ', 0, 20) +
 									  SUBSTRING(ISNULL(CAST([blockTimeSeconds] AS VARCHAR(MAX)), '') + '                                             ', 0, 20) +
 									  	+ CHAR(13) + CHAR(10),
-							 @blockingUser = ISNULL(UserName, 'unknown')
+							 @blockingUser = CASE WHEN [id] IN (SELECT i.[id] FROM #insertedIds i) THEN ISNULL(UserName, 'unknown') ELSE @blockingUser END
 						  FROM blockingCTE
 						 ORDER BY [logTime] DESC;
 						 
@@ -441,15 +443,15 @@ BEGIN
 END
 
 
-ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN seeks BIGINT;
-ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN scans BIGINT;
-ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN lookups BIGINT;
-ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN updates BIGINT;
+ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN seeks BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN scans BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN lookups BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTimeQueue ALTER COLUMN updates BIGINT NOT NULL;
 
-ALTER TABLE IndexUsageOverTime ALTER COLUMN seeks BIGINT;
-ALTER TABLE IndexUsageOverTime ALTER COLUMN scans BIGINT;
-ALTER TABLE IndexUsageOverTime ALTER COLUMN lookups BIGINT;
-ALTER TABLE IndexUsageOverTime ALTER COLUMN updates BIGINT;
+ALTER TABLE IndexUsageOverTime ALTER COLUMN seeks BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTime ALTER COLUMN scans BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTime ALTER COLUMN lookups BIGINT NOT NULL;
+ALTER TABLE IndexUsageOverTime ALTER COLUMN updates BIGINT NOT NULL;
 ]]>
             </code>
             ' INTEGER stops at 2,147,483,647, while BIGINT holds counts up to
