@@ -229,12 +229,12 @@ BEGIN
 
 			IF @blockCount > @blockCountNotifyThreshold
 			BEGIN
-				-- check to see if we have sent email in the last 15 minutes
+				-- check to see if we have sent email in the last @minutesBetweenNotifications minutes
 				IF NOT EXISTS (SELECT id
 							  FROM DBHealthHistory.dbo.blockingOverTime b		
 							  WHERE b.NotifyEmailSent is not null 
 							  AND b.AlertActive = 1
-							  AND b.logTime > dateadd(minute, -15, getdate()) )
+							  AND b.logTime > dateadd(minute, 0 - @minutesBetweenNotifications, getdate()) )
 				BEGIN
 					IF LEN(@emailTo) > 3 AND LEN(@sendProfileName) > 0
 					BEGIN
@@ -254,6 +254,8 @@ Time                                  Database       Count       Block Time (Sec
 						  FROM DBHealthHistory.dbo.blockingOverTime
 						CROSS APPLY blocking.nodes('/Blocking') n(c)  
 			 			 WHERE topBlock = @topBlockQuery
+						   AND n.c.value('./spid[1]', 'INTEGER') = n.c.value('./topBlock[1]', 'INTEGER')
+						   AND ISNULL(n.c.value('./theQuery[1]', 'VARCHAR(MAX)'), '') = topBlock
 						 ORDER BY [logTime] DESC;
 
 						 print @blockingUser
