@@ -231,12 +231,12 @@ BEGIN
 
 			IF @blockCount > @blockCountNotifyThreshold
 			BEGIN
-				-- check to see if we have sent email in the last 15 minutes
+				-- check to see if we have sent email in the last @minutesBetweenNotifications minutes
 				IF NOT EXISTS (SELECT id
 							  FROM DBHealthHistory.dbo.blockingOverTime b		
 							  WHERE b.NotifyEmailSent is not null 
 							  AND b.AlertActive = 1
-							  AND b.logTime > dateadd(minute, -15, getdate()) )
+							  AND b.logTime > dateadd(minute, 0 - @minutesBetweenNotifications, getdate()) )
 				BEGIN
 					IF LEN(@emailTo) > 3 AND LEN(@sendProfileName) > 0
 					BEGIN
@@ -256,6 +256,8 @@ Time                                  Database       Count       Block Time (Sec
 						  FROM DBHealthHistory.dbo.blockingOverTime
 						CROSS APPLY blocking.nodes('/Blocking') n(c)  
 			 			 WHERE topBlock = @topBlockQuery
+						   AND n.c.value('./spid[1]', 'INTEGER') = n.c.value('./topBlock[1]', 'INTEGER')
+						   AND ISNULL(n.c.value('./theQuery[1]', 'VARCHAR(MAX)'), '') = topBlock
 						 ORDER BY [logTime] DESC;
 
 						 print @blockingUser
@@ -495,7 +497,7 @@ BEGIN
 		'EXEC [DBHealthHistory].[dbo].[showIndexUsageOverTime] @databaseName = ''' + DatabaseName +''', @tableName = ''' + TableName + ''', @indexName = ''' + IndexName + ''';' as SqlToInvestigate
 	FROM SumCTE
 	WHERE seeks + scans + lookups > 10
-	AND IndexType  NOT IN ('CLUSTERED')
+	AND IndexType  NOT IN ('CLUSTERED', 'PRIMARY KEY CLUSTERED', 'UNIQUE CLUSTERED')
 	ORDER BY seeks + scans + lookups DESC;
 
 	DROP TABLE #tempResults1;
