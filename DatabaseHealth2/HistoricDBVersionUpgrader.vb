@@ -224,7 +224,7 @@ Partial Public Class HistoricDBVersionUpgrader
                     ' Versions stored as plain build numbers are handled below. They are bucketed
                     ' by numeric value, so a run skips whole groups that lie behind the stored
                     ' version.
-                    If currentVersionNumber < 1059 Then
+                    If currentVersionNumber <= 1059 Then
 
                         ' == upgrading Database type 1 , run upgades for specific versions == '
 
@@ -434,7 +434,7 @@ Partial Public Class HistoricDBVersionUpgrader
                         End If
 
                         ' From here on the checks are not grouped; each one is evaluated on every
-                        ' run that starts below 1059.
+                        ' run that starts at or below 1059.
                         If getCurrentVersion(connectionHistory) = "1034" Then
                             upgradeFrom_1034(connectionHistory)
                         End If
@@ -543,7 +543,7 @@ Partial Public Class HistoricDBVersionUpgrader
 
                     End If
 
-                    If currentVersionNumber < 1067 Then
+                    If currentVersionNumber <= 1067 Then
 
 
                         If getCurrentVersion(connectionHistory) = "1060" Then
@@ -586,6 +586,8 @@ Partial Public Class HistoricDBVersionUpgrader
                     ' The steps already applied stay applied. The next start reads whatever
                     ' version is stored then and continues from that step.
                     MsgBox(ex.Message)
+                Finally
+                    connectionHistory.Dispose()
                 End Try
 
             End If

@@ -152,6 +152,16 @@ Public Class HistoricSetupTests
             log = older.Log()
             Assert.Equal(AllVersions.SkipWhile(Function(v) v <> "1040").ToArray(), VersionsWritten(log))
             Assert.DoesNotContain("CREATE TABLE dbo.dbHealthDbVersion", log)
+
+            ' A database left at the first version of a group of steps goes on from there too.
+            For Each version In {"1059", "1067"}
+                Using at As New StandIn("historic.data")
+                    SaveTheHistoricConnection(sql.Server, at.Server)
+                    HistoryDatabaseAt(at.Server, version)
+                    StartInNewProcess("HistoricSetupTests.OpenTheOverview")
+                    Assert.Equal(AllVersions.SkipWhile(Function(v) v <> version).ToArray(), VersionsWritten(at.Log()))
+                End Using
+            Next
         End Using
     End Sub
 
