@@ -32,11 +32,12 @@ Public Class HistoricSettings
 
             SettingCMD.Parameters.Add("@SettingValue", SqlDbType.VarChar)
             SettingCMD.Parameters("@SettingValue").Value = SettingValue
-            ' Failures, including a closed connection or a missing Settings table, are swallowed
-            ' silently.
+            ' Failures, including a closed connection or a missing Settings table, are shown to
+            ' the user.
             SettingCMD.ExecuteNonQuery()
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
