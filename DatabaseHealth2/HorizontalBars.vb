@@ -18,6 +18,7 @@ Public Class HorizontalBars
 	Private bDirty As Boolean = False
 	Private numRowsToDisplay As Integer = 20
 	Private title As String = ""
+	Private copyMenu As ContextMenuStrip = Nothing
 
 	Sub New()
 		InitializeComponent()
@@ -25,6 +26,7 @@ Public Class HorizontalBars
 
 	Public Sub setTitle(title As String)
 		Me.title = title
+		setDirtyFlag()
 	End Sub
 
 	Public Sub setMaxPoints(points As Integer)
@@ -52,7 +54,12 @@ Public Class HorizontalBars
 			bitmap.SetResolution(300, 300)
 			Dim g As Graphics = Graphics.FromImage(bitmap)
 			g.Clear(Color.White)
+			g.Dispose()
+			Dim oldImage As Image = PictureBox1.Image
 			PictureBox1.Image = bitmap
+			If oldImage IsNot Nothing Then
+				oldImage.Dispose()
+			End If
 		End If
 	End Sub
 
@@ -121,6 +128,9 @@ Public Class HorizontalBars
 			End If
 
 			lineNumber = posY \ barheight
+			If (lineNumber >= numRows) Then
+				lineNumber = -1
+			End If
 		End If
 
 		Return lineNumber
@@ -186,8 +196,13 @@ Public Class HorizontalBars
 					drawBars(g)
 				End If
 				drawTitle(g)
+				g.Dispose()
 
+				Dim oldImage As Image = PictureBox1.Image
 				PictureBox1.Image = bitmap
+				If oldImage IsNot Nothing Then
+					oldImage.Dispose()
+				End If
 			End If
 		End If
 	End Sub
@@ -388,7 +403,10 @@ Public Class HorizontalBars
 	Private Sub PictureBox1_MouseClick(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseClick
 		If e.Button = Windows.Forms.MouseButtons.Right Then
 			If (e.Button = MouseButtons.Right) Then
-				Dim popupMenu As ContextMenuStrip = getPopupContextMenuStrip()
+				If copyMenu Is Nothing Then
+					copyMenu = getPopupContextMenuStrip()
+				End If
+				Dim popupMenu As ContextMenuStrip = copyMenu
 				popupMenu.Show(Me, e.Location)
 			End If
 			' Raises the control's own MouseClick event for right clicks.
@@ -406,6 +424,6 @@ Public Class HorizontalBars
 	End Function
 
 	Private Sub CopyToClipboard(ByVal sender As Object, ByVal e As EventArgs)
-		Clipboard.SetDataObject(PictureBox1.Image)
+		Clipboard.SetDataObject(PictureBox1.Image, True)
 	End Sub
 End Class
