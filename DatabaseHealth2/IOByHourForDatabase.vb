@@ -136,7 +136,7 @@ SELECT	r1.[iMonitorID],
 )
 SELECT LEFT(DATENAME(dw, logTime), 3) + ' ' + CONVERT(varchar, DATEPART(mm, logTime)) + '/' + CONVERT(varchar, DATEPART(dd, logTime)),
 	   LTRIM(RIGHT(CONVERT(VARCHAR(20), logTime, 100), 7)), 
-       ISNULL(sum(MB_TotalIO), 0) / (CASE WHEN maxTotalIO.maxIO / 1024 * 8 / 60/ 60 > 10 then maxTotalIO.maxIO else maxTotalIO.maxIO * 3 END ) * 100 MB_TotalIO,
+       ISNULL(ISNULL(sum(MB_TotalIO), 0) / NULLIF(CASE WHEN maxTotalIO.maxIO / 1024 * 8 / 60/ 60 > 10 then maxTotalIO.maxIO else maxTotalIO.maxIO * 3 END, 0) * 100, 0) MB_TotalIO,
 	   ISNULL(cast(logTime as varchar(100)) + ' IO For Database: ' + cast(isnull(sum(MB_TotalIO), '') as varchar(100)) + 'mb', ''),
    	   cast(CAST(ISNULL(CAST(sum(MB_TotalIO) / 1024.0 * 8 AS DECIMAL(20,2)) , 0) / 60 / 60 AS DECIMAL(20,1)) as VARCHAR(100)) + 'mb/s'  as AvgMbitPerSecond  -- convert to megabits then /min / seconds
   FROM GrouperCTE
