@@ -298,7 +298,7 @@ SELECT top 200 SUBSTRING(qt.TEXT, (qs.statement_start_offset/2)+1,
 CROSS APPLY sys.dm_exec_sql_text(qs.sql_handle) qt
 OUTER APPLY sys.dm_exec_plan_attributes(qs.plan_handle) AS epa
 WHERE qt.TEXT NOT LIKE 'FETCH API_CURSOR%'  AND qt.TEXT not like '%-- DatabaseHealth'
-	AND total_logical_reads > 0
+	AND total_logical_writes > 0
 	AND epa.attribute = 'dbid'
 	and epa.value = db_id()
     AND qt.TEXT NOT LIKE '%-- DatabaseHealth%'
@@ -307,8 +307,8 @@ order by total_logical_writes desc; -- DatabaseHealth
 
                 Dim query As String = code.Value
 
-                ' The SQL filter keeps statements with reads, not writes. Statements with zero
-                ' writes are dropped by the check in LoadFromReader.
+                ' The SQL filter keeps statements with writes. Statements with zero
+                ' writes are also dropped by the check in LoadFromReader.
                 If OpenQuery(query) Then
                     LoadFromReader()
                     CloseQuery()
@@ -371,7 +371,7 @@ order by total_logical_writes desc; -- DatabaseHealth
         Try
 
             While (reader.Read)
-                ' Column 1 is total_logical_writes. This check is what removes statements that
+                ' Column 1 is total_logical_writes. This check also removes statements that
                 ' never wrote.
                 If reader.Item(1) > 0 Then
                     rowsRead += 1
