@@ -58,13 +58,15 @@ WHERE i.InstanceName = @instanceName;
 
         ListBox1.Items.Clear()
 
-        Dim dr As SqlDataReader = query.WrapExecuteReader(cmd, 90)
-        Do While dr.Read
-            ListBox1.Items.Add(dr.Item(0).ToString)
-        Loop
-        dr.Close()
-
-        conn.Close()
+        Try
+            Dim dr As SqlDataReader = query.WrapExecuteReader(cmd, 90)
+            Do While dr.Read
+                ListBox1.Items.Add(dr.Item(0).ToString)
+            Loop
+            dr.Close()
+        Finally
+            conn.Close()
+        End Try
 
         ' Clearing the list drops any selection, so Remove is disabled again after every reload.
         Button2.Enabled = False
@@ -96,9 +98,13 @@ INSERT INTO [dbo].[ignoreWaitTypes] (iMonitorID, IgnoreWaitType) VALUES ((SELECT
             cmd.Parameters.Add("@waitType", SqlDbType.VarChar)
             cmd.Parameters("@waitType").Value = waitType
 
-            cmd.ExecuteNonQuery()
-
-            conn.Close()
+            Try
+                cmd.ExecuteNonQuery()
+            Catch ex As SqlException
+                MessageBox.Show(ex.Message)
+            Finally
+                conn.Close()
+            End Try
 
             ReloadWaitsList()
         End If
