@@ -39,7 +39,7 @@ CREATE TABLE #tableSizes
  
 DECLARE @tsql NVARCHAR(MAX) = ' 
 INSERT INTO #tableSizes
-SELECT ''['' + s.Name + ''].['' + t.NAME + '']'' AS TableName,
+SELECT QUOTENAME(s.Name) + ''.'' + QUOTENAME(t.NAME) AS TableName,
 	   p.rows AS EstimatedRowCounts,
 	   CAST(ROUND(((SUM(a.total_pages) * 8) / 1024.00), 2) AS NUMERIC(36, 2)) AS TotalSpaceMB,
 	   c.COLUMN_NAME,
@@ -79,7 +79,7 @@ BEGIN
 		 SET @tsql = CONCAT('
 		 ;WITH typeCTE as
 		 (
-			 SELECT TOP 10000 CASE CAST([', @columnName, '] AS BINARY(2)) 
+			 SELECT TOP 10000 CASE CAST(', QUOTENAME(@columnName), ' AS BINARY(2)) 
 						   WHEN 0x8950 THEN ''PNG'' 
 						   WHEN 0xFFD8 THEN ''JPG''
 						   WHEN 0x2550 THEN ''PDF''
@@ -94,10 +94,10 @@ BEGIN
 		FROM typeCTE
 		GROUP BY FileType, TotalRows;
 
-		UPDATE #tablesizes SET PercentPNG = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''PNG''), 0) WHERE TableName = ''', @tableName, ''';
-		UPDATE #tablesizes SET PercentJPG = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''JPG''), 0) WHERE TableName = ''', @tableName, ''';
-		UPDATE #tablesizes SET PercentPDF = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''PDF''), 0) WHERE TableName = ''', @tableName, ''';
-		UPDATE #tablesizes SET PercentBMP = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''BMP''), 0) WHERE TableName = ''', @tableName, ''';
+		UPDATE #tablesizes SET PercentPNG = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''PNG''), 0) WHERE TableName = ''', REPLACE(@tableName, '''', ''''''), ''';
+		UPDATE #tablesizes SET PercentJPG = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''JPG''), 0) WHERE TableName = ''', REPLACE(@tableName, '''', ''''''), ''';
+		UPDATE #tablesizes SET PercentPDF = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''PDF''), 0) WHERE TableName = ''', REPLACE(@tableName, '''', ''''''), ''';
+		UPDATE #tablesizes SET PercentBMP = ISNULL((SELECT Pct FROM #temp1 WHERE FileType = ''BMP''), 0) WHERE TableName = ''', REPLACE(@tableName, '''', ''''''), ''';
 		DROP TABLE #temp1;
 		');
 
@@ -185,8 +185,8 @@ DROP TABLE #tableSizes;
             listView.MakeColumnHeaders({
                                         "Row", 60, HorizontalAlignment.Center,
                                         "Table", 200, HorizontalAlignment.Center,
+                                        "Rows", 85, HorizontalAlignment.Center,
                                         "Total Size", 85, HorizontalAlignment.Center,
-                                        "Used", 85, HorizontalAlignment.Center,
                                         "PNG", 85, HorizontalAlignment.Center,
                                         "JPG", 85, HorizontalAlignment.Center,
                                         "BMP", 85, HorizontalAlignment.Center,

@@ -134,7 +134,7 @@ Public Class TablesAndBackupsTests
         Dim sizes As New List(Of String), images As New List(Of String)
         Dim treeMap As TreeMapChart = Nothing
         Dim columnSizes As New List(Of String)
-        Dim compressed As String = ""
+        Dim compressed As String = "", headers As String() = Nothing
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
                        Dim advisor = TryCast(f, TableSizeAdvisor)
@@ -163,6 +163,7 @@ Public Class TablesAndBackupsTests
                        Return True
                    End Function,
                    Shown("Possible Image Compression Columns for Sales", images),
+                   Function(main) Assign(headers, main.m_currentListView.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text).ToArray()) IsNot Nothing,
                    RightClickRow("[dbo].[Photos]", "Image Compressor"),
                    Function(main) compressed <> ""}).ToArray())
         Assert.Equal({"1|[dbo].[Photos]|2|3.91 MB|2.93 MB|1000 KB|3.91 MB|0 bytes",
@@ -170,6 +171,7 @@ Public Class TablesAndBackupsTests
         Assert.Equal({4000, 800}, Field(treeMap, "values"))
         Assert.Equal({"Id|1000 bytes|25.00", "Picture|2.93 KB|75.00"}, columnSizes)
         Assert.Equal({"1|[dbo].[Photos]|2|150.5 MB|0.0%|0.0%|50.0%|50.0%"}, images)
+        Assert.Equal({"Row", "Table", "Rows", "Total Size", "PNG", "JPG", "BMP", "PDF"}, headers)
         Assert.Matches("^\[dbo\]\.\[Photos\] Picture: 1 of 1 images compressed, .* saved\.$", compressed)
         Assert.Empty(Messages)
     End Sub
