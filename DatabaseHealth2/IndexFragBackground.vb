@@ -45,7 +45,7 @@ Public Class IndexFragBackground
 
                 Dim cmd As New SqlClient.SqlCommand(My.Resources.tsqlIndexesBySize, m_sharedConnection)
                 Dim q As New Query
-                Dim reader As SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, m_queryTimeoutTime)
+                Using reader As SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, m_queryTimeoutTime)
 
                 ' Stopping at 9998 leaves room in the array for the end marker written after the
                 ' loop.
@@ -64,7 +64,7 @@ Public Class IndexFragBackground
                     End If
                 Loop
 
-                reader.Close()
+                End Using
                 m_fragStats(offset, 0) = ""
 
             Catch x As Exception
@@ -122,7 +122,7 @@ Public Class IndexFragBackground
             cmd.Parameters.Add("@indexId", SqlDbType.Int)
             cmd.Parameters("@indexId").Value = m_fragStats(fragOffset, 7)
 
-            Dim reader As SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, m_queryTimeoutTime)
+            Using reader As SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, m_queryTimeoutTime)
             If worker.CancellationPending Then
                 e.Cancel = True
             Else
@@ -149,7 +149,7 @@ Public Class IndexFragBackground
                 End If
             End If
             ' The reader is closed whether or not cancellation was seen after the query.
-            reader.Close()
+            End Using
 
         Catch x As Exception
             DebugMessages.Send("UpdateForOneIndex:1:" & vbCrLf & vbCrLf & x.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
