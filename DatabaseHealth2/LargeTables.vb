@@ -39,7 +39,7 @@ FROM sys.databases db
     LEFT JOIN (SELECT database_id, SUM(size) TextIndexSize FROM sys.master_files WHERE type = 4 GROUP BY database_id, type) mftext ON mftext.database_id = db.database_id;
 
 
-DECLARE @totalSize BIGINT;
+DECLARE @totalSize FLOAT;
 SET @totalSize = 0;
 SELECT @totalSize = sum(TotalSizeGB) 
 FROM #tempDatabases
