@@ -56,8 +56,8 @@ Class ListViewItemComparer
 
                 Dim numberPattern As String = "(\-?\d+\.?\d*)\.*"
                 Dim r As New System.Text.RegularExpressions.Regex(numberPattern, RegexOptions.IgnoreCase)
-                ' Takes the first number in the text, e.g. "1.5" from "1.5 GB". CLng rounds it, so
-                ' 1.5 becomes 2 before scaling.
+                ' Takes the first number in the text, e.g. "1.5" from "1.5 GB". The fraction is
+                ' kept through scaling.
                 Dim m As Match = r.Match(sx)
 
                 If (m.Success) Then
@@ -67,15 +67,14 @@ Class ListViewItemComparer
                         Dim yn As String = m.Groups(1).ToString()
 
                         Try
-                            Dim v1 As Long = CLng(xn)
-                            Dim v2 As Long = CLng(yn)
+                            Dim v1 As Double = CDbl(xn)
+                            Dim v2 As Double = CDbl(yn)
 
                             sx = sx.ToLower
 
-                            ' A lone k anywhere also counts as kilobytes, and this test comes
-                            ' first. So any text with a k in it is scaled by 1024, whatever other
-                            ' unit it shows.
-                            If (InStr(sx, "kb") > 0) Or (InStr(sx, "k") > 0) Then
+                            ' A lone k anywhere also counts as kilobytes, but only when
+                            ' no other unit is found.
+                            If InStr(sx, "kb") > 0 Then
                                 v1 = v1 * 1024
                             ElseIf InStr(sx, "mb") > 0 Then
                                 v1 = v1 * 1024 * 1024
@@ -86,15 +85,14 @@ Class ListViewItemComparer
                             ElseIf InStr(sx, "pb") > 0 Then
                                 v1 = v1 * 1024 * 1024 * 1024 * 1024 * 1024
                             ElseIf InStr(sx, "eb") > 0 Then
-                                ' Long overflows above about 8 EB. The exception is caught,
-                                ' alreadySorted stays False, and the string comparison below
-                                ' decides instead.
                                 v1 = v1 * 1024 * 1024 * 1024 * 1024 * 1024 * 1024
+                            ElseIf InStr(sx, "k") > 0 Then
+                                v1 = v1 * 1024
                             End If
 
                             sy = sy.ToLower
 
-                            If (InStr(sy, "kb") > 0) Or (InStr(sy, "k") > 0) Then
+                            If InStr(sy, "kb") > 0 Then
                                 v2 = v2 * 1024
                             ElseIf InStr(sy, "mb") > 0 Then
                                 v2 = v2 * 1024 * 1024
@@ -106,6 +104,8 @@ Class ListViewItemComparer
                                 v2 = v2 * 1024 * 1024 * 1024 * 1024 * 1024
                             ElseIf InStr(sy, "eb") > 0 Then
                                 v2 = v2 * 1024 * 1024 * 1024 * 1024 * 1024 * 1024
+                            ElseIf InStr(sy, "k") > 0 Then
+                                v2 = v2 * 1024
                             End If
 
                             If (v1 - v2) < 0 Then
