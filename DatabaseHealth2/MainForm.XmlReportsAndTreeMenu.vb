@@ -316,7 +316,7 @@ Partial Public Class MainForm
         ' The count therefore changes even if no Report matches.
         Dim lastshownDict As Dictionary(Of String, Integer) = GetDict(xml.GetValue("InstanceReportHistory", ""))
 
-        lastshownDict(reportName) = lastshownDict(reportName) + 1
+        If lastshownDict.ContainsKey(reportName) Then lastshownDict(reportName) += 1 Else lastshownDict(reportName) = 1
         xml.SetValue("InstanceReportHistory", GetLine(lastshownDict))
         xml.Save()
 
