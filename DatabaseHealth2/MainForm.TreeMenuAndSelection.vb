@@ -506,7 +506,7 @@ End Sub
             If Not parent.HorizontalScroll Is Nothing Then 
            ' Rows are stacked by index. Height 80 at offset 2 with scroll 0 gives top 165. Height
            ' - 2 leaves a 2 pixel gap between rows.
-           p.Top = ((height * offset) + 5) - (parent.HorizontalScroll.Value)
+           p.Top = ((height * offset) + 5) - (parent.VerticalScroll.Value)
             End If
         End If
         ' Width fills the client area right of the tree, less a 30 pixel margin.
