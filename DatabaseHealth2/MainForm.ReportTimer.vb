@@ -306,7 +306,7 @@ Partial Public Class MainForm
                 End If
 
             Case "SsrsSpeed"
-                If isDatabaseOnlineForInstanceReport(m_datasourceString, "Logins For Instance") Then
+                If isDatabaseOnlineForInstanceReport(m_datasourceString, "SSRS Report Speed") Then
                     Tree.SelectedNode = Nothing
                     Dim qsr As New SsrsSpeed(Me, New Database(m_datasourceString, m_databaseName), m_timerExtraParam)
                 End If
