@@ -239,6 +239,7 @@ Partial Public Class MainForm
             If Not (m_lastFailedHistoricTime > DateTime.Now.AddSeconds(-300) And m_lastFailedHistoricConnection = strConfigHistoricDbConStr) Then
 
                 If strConfigHistoricDbConStr.Length > 0 Then
+                    Dim sdr As SqlDataReader = Nothing
                     Try
                         'need to check if this is the historic db.
                         m_sharedHistoryConnection = New SqlConnection(strConfigHistoricDbConStr & ";App=Database Health Monitor;database=DBHealthHistory;Pooling=false;")
@@ -250,7 +251,7 @@ Partial Public Class MainForm
                             "SELECT DATABASEPROPERTYEX(name,'status') as DbStatus FROM master.sys.sysdatabases WHERE name = 'DBHealthHistory'; -- DatabaseHealth"
 
                         Dim command As New SqlCommand(sqlDbState, m_sharedHistoryConnection)
-                        Dim sdr As SqlDataReader = qDb.WrapExecuteReader(command, 90)
+                        sdr = qDb.WrapExecuteReader(command, 90)
                         If sdr.Read Then
                             m_lastFailedHistoricConnection = ""
                             ' A success clears the failure marker and moves the time 300000
@@ -276,6 +277,18 @@ Partial Public Class MainForm
                     Catch ex As Exception
                         ' Callers must check the field for Nothing after this call. The return
                         ' value is the same field.
+                        Try
+                            If Not sdr Is Nothing Then
+                                sdr.Close()
+                            End If
+                        Catch exReader As Exception
+                        End Try
+                        Try
+                            If Not m_sharedHistoryConnection Is Nothing Then
+                                m_sharedHistoryConnection.Dispose()
+                            End If
+                        Catch exConn As Exception
+                        End Try
                         m_sharedHistoryConnection = Nothing
                         m_lastFailedHistoricConnection = strConfigHistoricDbConStr
                         m_lastFailedHistoricTime = DateTime.Now
