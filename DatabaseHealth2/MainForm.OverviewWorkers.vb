@@ -131,9 +131,9 @@ Partial Public Class MainForm
             theName = currentState.type
             Select Case theName
                 Case "IndexingOverviewIndexesPanelNoneFound"
-                    If Me.Controls("IndexingOverview").Controls("IndexesPanel1") Is Nothing Then Exit Sub
+                    If Me.Controls("IndexingOverview").Controls("Panel-Indexes") Is Nothing Then Exit Sub
                     Dim thePanel As Panel
-                    thePanel = Me.Controls("IndexingOverview").Controls("IndexesPanel1")
+                    thePanel = Me.Controls("IndexingOverview").Controls("Panel-Indexes")
                     ' The control name joins the datasource after a backtick.
                     addServerStatToPanel(thePanel, 25, 0, 20, 200, "Unused Indexes: 0", "UnusedIndexesOverview`" & m_datasourceString, 1)
                     addServerStatToPanel(thePanel, 43, 0, 20, 200, "Duplicate Indexes: 0", "DuplicateIndexesOverview`" & m_datasourceString, 1)
