@@ -222,7 +222,7 @@ Partial Public Class MainForm
                     If i = 0 Then
                         newDatasourcestring = parts(parts.Length - 1)
                     Else
-                        newDatasourcestring = parts(i - 1)
+                        newDatasourcestring = FixDatasourceString(parts(i - 1))
                     End If
                 End If
             End If
@@ -252,7 +252,7 @@ Partial Public Class MainForm
                 If i = (parts.Length - 1) Then
                     newDatasourcestring = parts(0)
                 ElseIf m_datasourceString = parts(i) Then
-                    newDatasourcestring = parts(i + 1)
+                    newDatasourcestring = FixDatasourceString(parts(i + 1))
                 End If
             End If
 
@@ -399,7 +399,7 @@ Partial Public Class MainForm
 
     Private Sub MainForm_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
         ' The wheel scrolls the form sideways, and the vertical position is kept.
-        Me.AutoScrollPosition = New Point(Me.AutoScrollPosition.X + e.Delta, Me.AutoScrollPosition.Y)
+        Me.AutoScrollPosition = New Point(-Me.AutoScrollPosition.X - e.Delta, -Me.AutoScrollPosition.Y)
     End Sub
 
     Private Sub DatabaseHealthcomToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DatabaseHealthcomToolStripMenuItem.Click
