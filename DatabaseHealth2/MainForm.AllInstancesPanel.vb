@@ -159,8 +159,8 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' Adds one server panel per call and is re-entered through the "ShowMainPanel_1" timer.
-    ''' m_serverCount is both the number of panels already added and the position, among non-empty
-    ''' entries, of the server to add next.
+    ''' m_serverCount is both the number of panels already added and the position, among entries
+    ''' that have a tree node, of the server to add next.
     ''' </summary>
     Private Sub showMainPanel1()
         Try
@@ -175,9 +175,9 @@ Partial Public Class MainForm
             Dim j As Int32 = 0
 
             For i = 0 To databases.Length - 1
-                If databases(i) <> "" Then
+                If databases(i) <> "" AndAlso Tree.Nodes("ServerHealth").Nodes(FixDatasourceString(databases(i))) IsNot Nothing Then
                     databases(i) = FixDatasourceString(databases(i))
-                    ' j counts non-empty entries only, so empty slots from the split never shift
+                    ' j counts only entries in the tree, so empty or left-out entries never shift
                     ' which server a given m_serverCount selects.
                     If j = m_serverCount Then
                         Dim datasource As String = databases(i)
@@ -187,15 +187,14 @@ Partial Public Class MainForm
 
                         LayoutHorizontalPanel(m_currentPanel, tempPanel, m_serverCount, 63)
                         Dim serverTextFromTree As String
-                        ' Each datasource needs a child node under "ServerHealth" keyed by its
-                        ' decoded text. If there is none, reading Text throws, and the catch below
-                        ' logs it and ends this call. The node text carries the connection state
-                        ' as a suffix.
+                        ' Only entries with a child node under "ServerHealth", keyed by the decoded
+                        ' text, are counted; the tree leaves out those past the instance limit. The
+                        ' node text carries the connection state as a suffix.
                         serverTextFromTree = Tree.Nodes("ServerHealth").Nodes(databases(i)).Text
                         If serverTextFromTree.IndexOf(" (Disconnected)") > -1 Then
-                            fillMainDisconnectedPanelForDatabase(tempPanel, serverTextFromTree)
+                            fillMainDisconnectedPanelForDatabase(tempPanel, serverTextFromTree, datasource)
                         ElseIf serverTextFromTree.IndexOf(" (connecting...)") > -1 Then
-                            fillMainDisconnectedPanelForDatabase(tempPanel, serverTextFromTree)
+                            fillMainDisconnectedPanelForDatabase(tempPanel, serverTextFromTree, datasource)
                         Else
                             fillMainPanelForDatabase(tempPanel, serverName, datasource)
                         End If
@@ -208,13 +207,13 @@ Partial Public Class MainForm
                     j += 1
                 End If
             Next
-            ' m_serverCount is still zero only when no non-empty entry existed.
+            ' m_serverCount is still zero only when no entry was in the tree.
             If m_serverCount = 0 Then
                 goTimer("showMainPanelEmpty", 200)
             End If
-            If j < databases.Length - 1 Then
+            If m_serverCount < j Then
                 goTimer("ShowMainPanel_1", 200)
-                GenericProgressBar.Value = CInt((j * 100) / (databases.Length - 1))
+                GenericProgressBar.Value = CInt((m_serverCount * 100) / j)
             Else
                 FinishProgressBar()
             End If
@@ -554,10 +553,10 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub fillMainDisconnectedPanelForDatabase(ByRef p As Panel, ByVal serverName As String)
+    Private Sub fillMainDisconnectedPanelForDatabase(ByRef p As Panel, ByVal serverName As String, ByVal datasource As String)
         ' Label and panel names follow "Action`datasource". MainPanelLabelClick splits on the
         ' backtick, so a datasource containing one is cut at that point.
-        addTitleToPanel(p, serverName, "Server`" & m_datasourceString, 400)
+        addTitleToPanel(p, serverName, "Server`" & datasource, 400)
     End Sub
 
     Private Sub fillMainPanelForDatabase(ByRef p As Panel, ByVal serverName As String, ByVal datasource As String)
