@@ -25,7 +25,7 @@ Partial Public Class MainForm
 
             ' Connect to master rather than the database itself, because an offline or restoring
             ' database cannot be opened.
-            Dim DBConnection As New SqlConnection(m_datasourceString & ";App=Database Health Monitor;database=master;Pooling=false;")
+            Using DBConnection As New SqlConnection(m_datasourceString & ";App=Database Health Monitor;database=master;Pooling=false;")
             DBConnection.Open()
 
 
@@ -58,8 +58,11 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
 
 
             DBConnection.Close()
+            End Using
 
         Catch ex As Exception
+            DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
+            Return bDatabaseOnline
         End Try
 
         If bDatabaseOnline = True Then
@@ -148,6 +151,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             ' instead of reusing the existing one.
             If m_sharedConnection IsNot Nothing Then
                 timing.logEvent("Step 4.2")
+                m_sharedConnection.Close()
                 m_sharedConnection = Nothing
             End If
             timing.logEvent("Step 4.3")
@@ -226,6 +230,7 @@ SELECT DATABASEPROPERTYEX(sd.name,'status') as DbStatus, user_access_desc
             timing.logEvent("Step 4.1")
             If m_sharedConnection IsNot Nothing Then
                 timing.logEvent("Step 4.2")
+                m_sharedConnection.Close()
                 m_sharedConnection = Nothing
             End If
             timing.logEvent("Step 4.3")
