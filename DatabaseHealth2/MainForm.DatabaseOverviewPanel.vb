@@ -47,7 +47,7 @@ Partial Public Class MainForm
 
             ' The batch returns one row per file type (ROWS, LOG and so on) plus one VLF_COUNT
             ' row. Sizes come from page counts times 8, so they are in KB. CDrive is a 0/1 flag
-            ' counted over all database files, so every type row carries the same value. VLFs are
+            ' set when any file of that row's type is on drive C. VLFs are
             ' counted only for sysadmin members; for anyone else #VLFInfo stays empty and the
             ' count is 0. From version 11.0, DBCC LOGINFO returns an extra leading RecoveryUnitID
             ' column, so it goes through #VLFInfo2 first. @sqlVersion takes the first four
@@ -116,8 +116,7 @@ set @tsql = '
 	SELECT CAST( type_desc as varchar(100)) COLLATE DATABASE_DEFAULT  as type_desc, 
 		   sum(cast(size as bigint)) * 8 as sizeInK, 
 		   sum(cast(FILEPROPERTY(name, ''SpaceUsed'') as bigint)) * 8 usedInK,
-		   (SELECT CAST(CAST(COUNT(1) as bit) AS int) 
-	          FROM sys.database_files WHERE upper(left(physical_name, 1)) = ''C'') as CDrive,
+		   MAX(CASE WHEN upper(left(physical_name, 1)) = ''C'' THEN 1 ELSE 0 END) as CDrive,
 		   0 as VLF
 	  FROM sys.database_files
 	 GROUP BY type_desc  
