@@ -68,7 +68,7 @@ Partial Class MainForm
         Me.Tree.Indent = 12
         Me.Tree.Location = New System.Drawing.Point(2, 38)
         Me.Tree.Name = "Tree"
-        Me.Tree.Size = New System.Drawing.Size(174, 8687)
+        Me.Tree.Size = New System.Drawing.Size(174, 675)
         Me.Tree.TabIndex = 0
         Me.Tree.Visible = False
         '
