@@ -33,7 +33,7 @@ Public Class MostUsedIndexes
 		   s.user_lookups, 
 		   s.user_updates
 	  FROM sys.indexes AS i WITH (NOLOCK)
-	  LEFT OUTER JOIN sys.dm_db_index_usage_stats s WITH (NOLOCK) ON i.object_id=s.object_id AND i.index_id=s.index_id
+	  LEFT OUTER JOIN sys.dm_db_index_usage_stats s WITH (NOLOCK) ON i.object_id=s.object_id AND i.index_id=s.index_id AND s.database_id = DB_ID()
 	 INNER JOIN sys.partitions AS p WITH (NOLOCK) ON p.object_id = i.object_id AND p.index_id = i.index_id
 	 INNER JOIN sys.allocation_units AS a WITH (NOLOCK) ON a.container_id = p.partition_id
 	 INNER JOIN sys.[tables] AS t WITH (NOLOCK) ON t.[object_id] = i.[object_id] 
