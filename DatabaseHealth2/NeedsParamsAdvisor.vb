@@ -51,6 +51,7 @@ Public Class NeedsParamsAdvisor
     ' Pooling=false makes Close end the server connection instead of keeping it in a pool.
     Dim connstr As String = database.getFullDataSourceString() + ";Pooling=false;"
     Dim conn As SqlConnection = New SqlConnection(connstr)
+    Try
     conn.Open()
 
     Dim cmd As SqlCommand = New SqlCommand(My.Resources.Resources.tsqlNeedsParamsMatch, conn)
@@ -94,6 +95,9 @@ Public Class NeedsParamsAdvisor
     savingsLabel.Text = ("Parameterizing the following query will save " + _
                           NumberFormatter.BytesAsString(totalBytesSaved) + _
                           " in the plan cache.")
+    Finally
+      conn.Close()
+    End Try
 
   End Sub
 
