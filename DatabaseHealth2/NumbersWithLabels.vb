@@ -6,8 +6,8 @@ Public Class NumbersWithLabels
     Public Event ChartClicked(ByRef sender As Object, X As Integer, tooltip As String, name As String)
     Dim maxPoints As Integer = 10
     ''' <summary>
-    ''' Each array holds indices 0 to 10, eleven slots. The extra slot receives the entry pushed off
-    ''' the end during insertion.
+    ''' Each array holds indices 0 to 10, eleven slots, and grows to 0 to maxPoints when setMaxPoints
+    ''' goes above 10. The extra slot receives the entry pushed off the end during insertion.
     ''' </summary>
     Dim chartPoints(10) As Double
     Dim names(10) As String
@@ -35,6 +35,11 @@ Public Class NumbersWithLabels
     End Sub
     Public Sub setMaxPoints(ByVal points As Integer)
         maxPoints = points
+        If points > chartPoints.GetUpperBound(0) Then
+            ReDim Preserve chartPoints(points)
+            ReDim Preserve names(points)
+            ReDim Preserve tooltips(points)
+        End If
     End Sub
     Private Sub setDirtyFlag()
         bDirty = True
@@ -51,7 +56,10 @@ Public Class NumbersWithLabels
             myBitmap.SetResolution(300, 300)
             Dim gfx As Graphics = Graphics.FromImage(myBitmap)
             gfx.Clear(ColorHelper.getColors("horizontalpanelbackground"))
+            gfx.Dispose()
+            Dim oldImage As Image = PictureBox1.Image
             PictureBox1.Image = myBitmap
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         End If
     End Sub
     Public Sub setChartPoint(ByVal value As Double, ByVal tooltip As String, Optional itemName As String = "")
@@ -173,7 +181,10 @@ Public Class NumbersWithLabels
                 End If
                 ' Drawn last, so the title sits over the bars.
                 drawTitle(gfx)
+                gfx.Dispose()
+                Dim oldImage As Image = PictureBox1.Image
                 PictureBox1.Image = myBitmap
+                If oldImage IsNot Nothing Then oldImage.Dispose()
             End If
         End If
     End Sub
@@ -343,11 +354,15 @@ Public Class NumbersWithLabels
         PictureBox1.Top = 0
         DrawNumbersWithLabels()
     End Sub
+    Dim popupMenu As ContextMenuStrip
     Private Sub PictureBox1_MouseClick(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseClick
         If e.Button = MouseButtons.Right Then
             If e.Button = MouseButtons.Right Then
-                ' A new menu is built on each right-click.
-                With getPopupContextMenuStrip()
+                ' The menu is built on the first right-click and reused.
+                If popupMenu Is Nothing Then
+                    popupMenu = getPopupContextMenuStrip()
+                End If
+                With popupMenu
                     .Show(Me, e.Location)
                 End With
             End If
@@ -362,7 +377,12 @@ Public Class NumbersWithLabels
     End Function
     Private Sub CopyToClipboard(sender As Object, e As EventArgs)
         ' Copies whatever image was last drawn, including a blank one after ClearPoints.
-        Clipboard.SetDataObject(PictureBox1.Image)
+        Clipboard.SetDataObject(PictureBox1.Image, True)
+    End Sub
+    Private Sub NumbersWithLabels_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        If popupMenu IsNot Nothing Then
+            popupMenu.Dispose()
+        End If
     End Sub
 
 End Class
