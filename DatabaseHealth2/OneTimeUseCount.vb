@@ -34,7 +34,7 @@ Public Class OneTimeUseCount
 	          WHERE objtype <> 'Trigger' AND objtype <> 'Proc'
 			    AND cp.usecounts = 1 
 			    AND st.TEXT NOT LIKE 'FETCH API_CURSOR%'  
-                AND st.TEXT not like '%-- DatabaseHealth'
+                AND st.TEXT not like '%-- DatabaseHealth%'
 			) AS ecpa 
 			  PIVOT (MAX(ecpa.value) FOR ecpa.attribute IN ("dbid", "sql_handle")) AS pvt
 )
