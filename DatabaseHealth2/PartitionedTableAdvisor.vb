@@ -28,7 +28,7 @@ Public Class PartitionedTableAdvisor
 
         ' Pooling=false makes Close release the physical connection instead of returning it to a
         ' pool.
-        Dim conn As New SqlClient.SqlConnection(database.getFullDataSourceString + ";Pooling=false;")
+        Using conn As New SqlClient.SqlConnection(database.getFullDataSourceString + ";Pooling=false;")
         conn.Open()
 
         ' Percentage uses integer division, so 1 row out of 3 shows 33 and the column may not add
@@ -75,7 +75,7 @@ SELECT st.partition_number, st.row_count, st.row_count * 100 / NULLIF(sum(st.row
         query.setQueryParamVarchar(cmd, "@tableName", m_table)
 
         ListView1.Items.Clear()
-        Dim dr As SqlClient.SqlDataReader = query.WrapExecuteReader(cmd, 90)
+        Using dr As SqlClient.SqlDataReader = query.WrapExecuteReader(cmd, 90)
 
         Do While dr.Read
             ' Every row carries the same function name, so the label shows it once; with no rows
@@ -84,7 +84,9 @@ SELECT st.partition_number, st.row_count, st.row_count * 100 / NULLIF(sum(st.row
             ListView1.AddRow(6, dr(0), dr(1), dr(2).ToString + "%", dr(4).ToString, dr(5).ToString, dr(6), "", "", "", "", "", "", "")
         Loop
         dr.Close()
+        End Using
         conn.Close()
+        End Using
         ' Only the first five columns are best-fitted; Filegroup keeps its width of 150.
         If ListView1.Items.Count > 0 Then
             ListView1.resizeColumnBestFit(0)
