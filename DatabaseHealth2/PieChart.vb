@@ -219,9 +219,11 @@ Public Class PieChart
     End Function
 
     Private Sub CopyToClipboard(sender As Object, e As EventArgs)
-        ' Copies the bitmap shown last, not a fresh render. Without the copy flag, the data does
-        ' not remain on the clipboard after the application exits.
-        Clipboard.SetDataObject(PictureBox1.Image)
+        ' Copies the bitmap shown last, not a fresh render. With the copy flag, the data remains
+        ' on the clipboard after the application exits.
+        If PictureBox1.Image IsNot Nothing Then
+            Clipboard.SetDataObject(PictureBox1.Image, True)
+        End If
 
     End Sub
 
@@ -257,7 +259,12 @@ Public Class PieChart
                         calculateTotalPoints()
                         drawPie(chartGraphics)
                         drawLabels(chartGraphics)
+                        chartGraphics.Dispose()
+                        Dim oldImage As Image = PictureBox1.Image
                         PictureBox1.Image = Bitmap
+                        If oldImage IsNot Nothing Then
+                            oldImage.Dispose()
+                        End If
                     End If
                 End If
             End If
@@ -285,6 +292,9 @@ Public Class PieChart
     Private Sub drawPieHittestBitmap(ByRef rect As Rectangle, startAngle As Single, sweepAngle As Single, sliceIndex As Integer)
         ' draw the segment onto its own hit test bitmap:
         Try
+            If bitmaps(sliceIndex) IsNot Nothing Then
+                bitmaps(sliceIndex).Dispose()
+            End If
             bitmaps(sliceIndex) = New Bitmap(PictureBox1.Width, PictureBox1.Height, System.Drawing.Imaging.PixelFormat.Format16bppRgb555)
             bitmaps(sliceIndex).SetResolution(300, 300)
             Dim mapGraphics As Graphics = System.Drawing.Graphics.FromImage(bitmaps(sliceIndex))
@@ -293,6 +303,7 @@ Public Class PieChart
             mapGraphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
             mapGraphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             mapGraphics.FillPie(Brushes.Black, rect, startAngle, sweepAngle)
+            mapGraphics.Dispose()
         Catch ex As Exception
             DebugMessages.Send(ex.Message)
         End Try
@@ -319,6 +330,9 @@ Public Class PieChart
                 drawFormat.Alignment = StringAlignment.Center
                 drawFormat.LineAlignment = StringAlignment.Center
                 graphics.DrawString(names(sliceIndex), font, brush, textOffset, drawFormat)
+                font.Dispose()
+                brush.Dispose()
+                drawFormat.Dispose()
             End If
         Catch ex As Exception
             DebugMessages.Send(ex.Message)
@@ -417,6 +431,7 @@ Public Class PieChart
             End If
             ' Draw the segment of pie.
             graphics.FillPie(fillBrush, rect, startAngle, sweepAngle)
+            fillBrush.Dispose()
         Catch ex As Exception
             DebugMessages.Send(ex.Message)
         End Try
