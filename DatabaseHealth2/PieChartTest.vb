@@ -143,6 +143,7 @@ Public Class PieChartTest
             For Each c As Object In displayTestsDialog.Controls
                 If (TypeOf (c) Is PieChart) Then
                     displayTestsDialog.Controls.Remove(CType(c, Control))
+                    CType(c, Control).Dispose()
                 End If
             Next
 
