@@ -23,8 +23,8 @@ SELECT [t].[DatabaseName],
 FROM( 
       SELECT DB_NAME([dbid]) AS [DatabaseName],
              [dbid],
-             isnull([sqlbytes], 0) as sqlbytes,
-             SUM(isnull([sqlbytes], 0)) OVER() AS [TotalSize]
+             CAST(isnull([pagesused], 0) AS BIGINT) * 8192 as sqlbytes,
+             SUM(CAST(isnull([pagesused], 0) AS BIGINT) * 8192) OVER() AS [TotalSize]
       FROM [syscacheobjects]
       WHERE [dbid] > 4
         AND DB_NAME([dbid]) IS NOT NULL ) AS [t]
