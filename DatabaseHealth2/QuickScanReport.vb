@@ -1393,6 +1393,7 @@ BEGIN TRY
 
     Private Function getAssignToPopupMenu() As ToolStripMenuItem
         Dim assignToPopupMenu As New ToolStripMenuItem("Assign To")
+        Dim sqlConnection1 As SqlConnection = Nothing
 
         Try
             Dim item As ToolStripItem = assignToPopupMenu.DropDownItems.Add("Add New User")
@@ -1401,7 +1402,7 @@ BEGIN TRY
 
             Dim qy As New Query()
 
-            Dim sqlConnection1 As New SqlConnection(database.getFullDataSourceString() & ";App=Database Health Monitor;database=master;Pooling=false;")
+            sqlConnection1 = New SqlConnection(database.getFullDataSourceString() & ";App=Database Health Monitor;database=master;Pooling=false;")
             sqlConnection1.Open()
             Dim sqlAssignedUsers As String =
 <code><![CDATA[
@@ -1443,6 +1444,7 @@ ORDER BY dranevikTeam;
 
             sqlConnection1.Close()
         Catch ex As Exception
+            If (sqlConnection1 IsNot Nothing) Then sqlConnection1.Close()
             assignToPopupMenu.DropDownItems.Add("Historic monitoring must be enabled on this instance")
         End Try
         Return (assignToPopupMenu)
@@ -1643,7 +1645,7 @@ SELECT 'Cores' as Heading,  (SELECT cpu_count FROM [sys].[dm_os_sys_info]) as Ke
             sqlMachineInfo = sqlMachineInfo +
 <code><![CDATA[            
 UNION ALL
-SELECT 'Total Memory' as Heading, CAST(CAST( total_physical_memory_kb * 10 / 1024 / 1000 / 10.0  AS DECIMAL(18,1)) as VARCHAR(100)) + 'GB' AS KeyValue, 6 as sort FROM sys.dm_os_sys_memory
+SELECT 'Total Memory' as Heading, CAST(CAST( total_physical_memory_kb * 10 / 1024 / 1024 / 10.0  AS DECIMAL(18,1)) as VARCHAR(100)) + 'GB' AS KeyValue, 6 as sort FROM sys.dm_os_sys_memory
 UNION ALL
 SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 10 / 1024 / 1024 / 10.0 AS DECIMAL(18,1)) as VARCHAR(100)) + 'GB' AS KeyValue, 7 as sort FROM sys.dm_os_sys_memory  
 ]]></code>.Value
@@ -1774,6 +1776,9 @@ SELECT 'Available Memory' as Heading, CAST(CAST( available_physical_memory_kb * 
             End If
 
         Next
+        If (recommendation.Length > 0) Then
+            reportText = reportText & "<p>Recommendation: " & recommendation & "</p>"
+        End If
 
         Dim lef As String = ""
         For Each kvp As KeyValuePair(Of String, Integer) In passedChecks
@@ -2102,12 +2107,12 @@ FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
  
 WHILE @@FETCH_STATUS = 0
 BEGIN
-    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
     DECLARE @query as NVARCHAR(MAX);
     set @query = 'INSERT INTO ##tempDatabaseFiles SELECT ''' + @DatabaseName + ''' as DatabaseName, size / 128.0 as sizeMB, name, 
 	type_desc, max_size, growth, is_percent_growth  FROM [' + @DatabaseName + '].sys.database_files	ORDER by type_desc;' 
 	--print @query;
     EXEC sp_executesql @query;
+    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
 END
  
 CLOSE @DatabaseCursor;
@@ -2189,12 +2194,12 @@ FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
  
 WHILE @@FETCH_STATUS = 0
 BEGIN
-    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
     DECLARE @query as NVARCHAR(MAX);
     set @query = 'INSERT INTO ##tempDatabaseFiles SELECT ''' + @DatabaseName + ''' as DatabaseName, size / 128.0 as sizeMB, name, 
 	type_desc, max_size, growth, is_percent_growth  FROM [' + @DatabaseName + '].sys.database_files	ORDER by type_desc;' 
 	--print @query;
     EXEC sp_executesql @query;
+    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
 END
  
 CLOSE @DatabaseCursor;
@@ -2273,11 +2278,11 @@ FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
  
 WHILE @@FETCH_STATUS = 0
 BEGIN
-    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
     DECLARE @query as NVARCHAR(MAX);
     set @query = 'INSERT INTO ##tempDatabaseFiles SELECT ''' + @DatabaseName + ''' as DatabaseName, size / 128.0 as sizeMB, name, 
 	type_desc, max_size, growth, is_percent_growth  FROM [' + @DatabaseName + '].sys.database_files	ORDER by type_desc;' 
 	EXEC sp_executesql @query;
+    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
 END
  
 CLOSE @DatabaseCursor;
@@ -2348,11 +2353,11 @@ FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
  
 WHILE @@FETCH_STATUS = 0
 BEGIN
-    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
     DECLARE @query as NVARCHAR(MAX);
     set @query = 'INSERT INTO ##tempDatabaseFiles SELECT ''' + @DatabaseName + ''' as DatabaseName, size / 128.0 as sizeMB, name, 
 	type_desc, max_size, growth, is_percent_growth  FROM [' + @DatabaseName + '].sys.database_files	ORDER by type_desc;' 
 	EXEC sp_executesql @query;
+    FETCH NEXT FROM @DatabaseCursor INTO @DatabaseName, @DatabaseID;
 END
  
 CLOSE @DatabaseCursor;

@@ -309,6 +309,10 @@ Public Class QuickScanTests
         ' Each finding under its check's name, and the checks that found nothing.
         Assert.Contains("<h2>Orphan users.</h2>", report)
         Assert.Contains("<li>Large msdb</li>", report)
+        ' Each finding's recommendation, the last one's too: the Security findings come last.
+        For Each recommendation In {"Map each user to a login or drop it.", "Make a disabled login with no rights the owner.", "Set the default database to master or tempdb."}
+            Assert.Contains("<p>Recommendation: " & recommendation & "</p>", report)
+        Next
         ' The vendor's web host can't be reached: the request fails and leaves the click handler.
         Assert.IsType(Of Net.WebException)(failure)
     End Sub
