@@ -74,6 +74,7 @@ Public Class QuickScanSendToLorveza
         End Using
         ' This blocks the UI thread until the server replies, and a non-success status raises
         ' WebException out of the click handler.
-        Dim webResponse = DirectCast(request.GetResponse(), HttpWebResponse)
+        Using webResponse = DirectCast(request.GetResponse(), HttpWebResponse)
+        End Using
     End Sub
 End Class
