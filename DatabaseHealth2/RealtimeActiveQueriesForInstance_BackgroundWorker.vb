@@ -83,14 +83,17 @@ Public Class RealtimeActiveQueriesForInstance_BackgroundWorker
             Dim tempQuery As New DatabaseHealth2.Query
             Dim wrappedDataReader As SqlClient.SqlDataReader = tempQuery.WrapExecuteReader(sqlCommand, 90)
 
-            If wrappedDataReader.Read() And Not worker.CancellationPending Then
-                reportProgress(worker, e, "UpdateActiveQueries", CType(wrappedDataReader("RecordTime"), String), CType(wrappedDataReader("Count Active"), String), "")
-            End If
+            Try
+                If wrappedDataReader.Read() And Not worker.CancellationPending Then
+                    reportProgress(worker, e, "UpdateActiveQueries", CType(wrappedDataReader("RecordTime"), String), CType(wrappedDataReader("Count Active"), String), "")
+                End If
+            Finally
 
 
-            ' The connection is shared across passes, so the reader must be closed before the next
-            ' command runs on it.
-            wrappedDataReader.Close()
+                ' The connection is shared across passes, so the reader must be closed before the next
+                ' command runs on it.
+                wrappedDataReader.Close()
+            End Try
 
         Catch ex As Exception
             HandleException(ex, "RealtimeActiveQueriesForInstance_BackgroundWorker:Update")
