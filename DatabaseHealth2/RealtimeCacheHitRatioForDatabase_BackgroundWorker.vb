@@ -44,6 +44,7 @@ Public Class RealtimeCacheHitRatioForDatabase_BackgroundWorker
             End If
 
         Catch ex As Exception
+            HandleException(ex, "RealtimeCacheHitRatioForDatabase_BackgroundWorker:Update")
         End Try
 
 
