@@ -177,8 +177,8 @@ Public Class RealtimeConnectionsForDatabase_BackgroundWorker
     '-------------------------------------------------------------------------------
     Private Sub Update(ByVal worker As System.ComponentModel.BackgroundWorker, ByVal e As System.ComponentModel.DoWorkEventArgs)
         If worker.CancellationPending = False Then
-            ' Any exception from the query is swallowed here, so a failed poll reports nothing and
-            ' the loop keeps going.
+            ' Any exception from the query is passed to HandleException, so a failed poll reports
+            ' nothing and either counts toward the stop or asks for a reconnect.
             Try
 
                 ' With no shared connection the poll is skipped and nothing is reported.
@@ -188,14 +188,18 @@ Public Class RealtimeConnectionsForDatabase_BackgroundWorker
 
                         Dim q As New Query
                         Dim r As System.Data.SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, 90)
-                        If r.Read() = True And worker.CancellationPending = False Then
-                            Me.reportProgress(worker, e, "", CStr(r("RecordTime")), CStr(r("NumDbConnections")), "")
-                        End If
-                        r.Close()
+                        Try
+                            If r.Read() = True And worker.CancellationPending = False Then
+                                Me.reportProgress(worker, e, "", CStr(r("RecordTime")), CStr(r("NumDbConnections")), "")
+                            End If
+                        Finally
+                            r.Close()
+                        End Try
 
                     End If
                 End If
             Catch ex As Exception
+                Me.HandleException(ex, "RealtimeConnectionsForDatabase_BackgroundWorker:Update")
             End Try
         End If
     End Sub
