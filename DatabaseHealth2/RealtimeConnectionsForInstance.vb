@@ -182,15 +182,17 @@ Public Class RealtimeConnectionsForInstance_BackgroundWorker
 
                     Dim q As New Query()
                     Dim r As System.Data.SqlClient.SqlDataReader = q.WrapExecuteReader(cmd, 90)
-                    If r.Read() And worker.CancellationPending = False Then
-                        Me.reportProgress(worker, e, "", CStr(r("RecordTime")), CStr(r("NumDbConnections")), "")
-                    End If
-                    r.Close()
+                    Try
+                        If r.Read() And worker.CancellationPending = False Then
+                            Me.reportProgress(worker, e, "", CStr(r("RecordTime")), CStr(r("NumDbConnections")), "")
+                        End If
+                    Finally
+                        r.Close()
+                    End Try
                 End If
 
             Catch ex As Exception
-                ' Query errors go to HandleException rather than being swallowed, unlike the
-                ' database worker.
+                ' Query errors go to HandleException rather than being swallowed.
                 Me.HandleException(ex, "RealtimeConnectionsForInstance_BackgroundWorker:Update")
             End Try
 
