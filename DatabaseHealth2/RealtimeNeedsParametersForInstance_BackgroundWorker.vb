@@ -15,10 +15,9 @@ Public Class RealtimeNeedsParametersForInstance_BackgroundWorker
             Dim iteration As Integer = 0
             While worker.CancellationPending = False And m_exceptionCount < 30
                 'keep the refresh interval from being too fast
-                If iteration Mod 50 = 0 Then
-                    ' The interval doubles at iteration 0 and every 50 passes after that, so even
-                    ' the first wait is twice the setting. For example, 5000 ms becomes 10000, and
-                    ' from pass 50 it is 20000.
+                If iteration = 0 Then
+                    ' The interval doubles once, at iteration 0, so even the first wait is twice
+                    ' the setting. For example, 5000 ms becomes 10000 and stays there.
                     m_refreshInterval = m_refreshInterval * 2
                 End If
                 Update(worker, e)
