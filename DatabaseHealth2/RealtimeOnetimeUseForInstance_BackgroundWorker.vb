@@ -4,7 +4,7 @@ Public Class RealtimeOnetimeUseForInstance_BackgroundWorker
     Inherits BackgroundWorkerBaseClass
     ''' <summary>
     ''' Returns at once if the first connect fails. Unlike the parameters worker, the interval here
-    ''' never changes between passes.
+    ''' is never doubled.
     ''' </summary>
     Public Sub DoBackground(ByVal worker As BackgroundWorker, ByVal e As DoWorkEventArgs)
         If ConnectToDatabase(worker, e) = False Then
@@ -28,7 +28,7 @@ Public Class RealtimeOnetimeUseForInstance_BackgroundWorker
             e.Cancel = True
             Return
         End If
-        ' Errors in this block are discarded without logging and never reach HandleException.
+        ' Errors in this block are passed to HandleException.
         Try
             ' Style 108 gives hh:mi:ss, and CHAR(5) keeps "hh:mi", e.g. "14:05". The query counts
             ' cached plans used exactly once, leaving out triggers and procedures.
@@ -54,6 +54,7 @@ SELECT CONVERT(CHAR(5), GETDATE(), 108) RecordTime,
                 reader.Close()
             End If
         Catch ex As Exception
+            HandleException(ex, "RealtimeOnetimeUseForInstance_BackgroundWorker:Update")
         End Try
 
     End Sub
