@@ -58,7 +58,7 @@ Public Class RealtimePageReadsForInstance_BackgroundWorker
 
         Catch ex As Exception
 
-
+            HandleException(ex, "RealtimePageReadsForInstance_BackgroundWorker:Update")
         End Try
 
     End Sub
