@@ -43,6 +43,7 @@ Public Class RealtimePageWritesForInstance_BackgroundWorker
 
             Dim query As New Query
             Dim obj As SqlClient.SqlDataReader = query.WrapExecuteReader(com, 90)
+            Try
 
 
             ' And evaluates both operands, so Read runs even after cancellation. Only the first
@@ -54,7 +55,9 @@ Public Class RealtimePageWritesForInstance_BackgroundWorker
                 reportProgress(worker, e, "", CType(obj("RecordTime"), String), CType(obj("Writes"), String), "")
             End If
 
-            obj.Close()
+            Finally
+                obj.Close()
+            End Try
 
         Catch ex As Exception
 
