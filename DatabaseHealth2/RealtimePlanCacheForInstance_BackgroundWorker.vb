@@ -52,14 +52,17 @@ Public Class RealtimePlanCacheForInstance_BackgroundWorker
             Dim query As New Query
             dataReader = query.WrapExecuteReader(Updatecmd, 90)
 
-            ' Only the first row is used. Cancellation is checked again here so that nothing is
-            ' reported after a cancel request.
-            If dataReader.Read = True And worker.CancellationPending = False Then
-                ' RecordTime becomes the x-axis label and PlanCacheHitRatio becomes the plotted
-                ' value. Both are passed as strings.
-                reportProgress(worker, e, "UpdatePlanCache", CStr(dataReader("RecordTime")), CStr(dataReader("PlanCacheHitRatio")), "")
-            End If
-            dataReader.Close()
+            Try
+                ' Only the first row is used. Cancellation is checked again here so that nothing is
+                ' reported after a cancel request.
+                If dataReader.Read = True And worker.CancellationPending = False Then
+                    ' RecordTime becomes the x-axis label and PlanCacheHitRatio becomes the plotted
+                    ' value. Both are passed as strings.
+                    reportProgress(worker, e, "UpdatePlanCache", CStr(dataReader("RecordTime")), CStr(dataReader("PlanCacheHitRatio")), "")
+                End If
+            Finally
+                dataReader.Close()
+            End Try
         Catch ex As Exception
             HandleException(ex, "RealtimePlanCacheForInstance_BackgroundWorker:Update")
         End Try
