@@ -63,6 +63,7 @@ Public Class ReportBaseClass
             reader = query.WrapExecuteReader(command, queryTimeout)
             OpenQuery = True
         Catch ex As Exception
+            CloseQuery()
             HandleException(ex)
         End Try
     End Function
@@ -120,6 +121,9 @@ Public Class ReportBaseClass
                     If CType(ctrl, Label).Name = "noneFoundMessage2" Then
                         mainForm.Controls.Remove(ctrl)
                     End If
+                    If CType(ctrl, Label).Name = "noneFoundMessage3" Then
+                        mainForm.Controls.Remove(ctrl)
+                    End If
                 End If
             Next
             ' The loop runs a second time because removing a control while looping shifts the ones
@@ -130,6 +134,9 @@ Public Class ReportBaseClass
                         mainForm.Controls.Remove(ctrl)
                     End If
                     If CType(ctrl, Label).Name = "noneFoundMessage2" Then
+                        mainForm.Controls.Remove(ctrl)
+                    End If
+                    If CType(ctrl, Label).Name = "noneFoundMessage3" Then
                         mainForm.Controls.Remove(ctrl)
                     End If
                 End If
