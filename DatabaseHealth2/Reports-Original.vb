@@ -207,7 +207,7 @@ Public Class AutomaticPieReport
     Protected Sub addRowsToExisting(ByVal numColumns As String, ByVal chartNumColumn As Integer, ByVal chartToolTipColumn As Integer, _
                                      ByVal chartLabelColumn As Integer, ByRef lvIn As EnhancedListView, Optional ByVal parameter1 As String = "")
         lv = lvIn
-        OpenQuery(tsqlQuery, parameter1, "")
+        If Not OpenQuery(tsqlQuery, parameter1, "") Then Exit Sub
 
         Dim rowCount As Integer = 0
         ' Execute the reader and iterate through the data
@@ -253,13 +253,16 @@ Public Class AutomaticPieReport
             Next
             lv.Items.Add(lvi)
         End While
+        CloseQuery()
     End Sub
 
 
     Protected Sub showPieChartPanelWithParamsForDatabase(ByVal numColumns As String, ByVal chartNumColumn As Integer, ByVal chartToolTipColumn As Integer, _
                                      ByVal chartLabelColumn As Integer, ByVal noneFoundMessage As String, Optional ByVal parameter1 As String = "")
+        Dim queryOpened As Boolean = False
         Try
             If OpenQuery(tsqlQuery, parameter1, "") Then
+                queryOpened = True
 
                 Dim rowCount As Integer = 0
                 ' Execute the reader and iterate through the data
@@ -342,10 +345,15 @@ Public Class AutomaticPieReport
 
                 End If
                 ' The query is closed only when OpenQuery returned True.
+                queryOpened = False
                 CloseQuery()
             End If
         Catch ex As Exception
             HandleException(ex, "")
+            If queryOpened Then
+                queryOpened = False
+                CloseQuery()
+            End If
         End Try
     End Sub
 
@@ -388,12 +396,14 @@ Public Class HeatMapWithGrid
                                   Optional ByVal parameter2 As String = "",
                                   Optional ByVal addToolbar As Boolean = False,
                                   Optional ByVal reader4HasOptionalText As Boolean = False)
+        Dim queryOpened As Boolean = False
         Try
 
             Dim rowCount As Integer = 0
             ' An empty tsqlQuery skips the grid rows, and only the heat-map query runs.
             If tsqlQuery.Length > 0 Then
                 OpenQuery(tsqlQuery, parameter1, parameter2)
+                queryOpened = True
                 ' Execute the reader and iterate through the data
                 While reader.Read
 
@@ -419,6 +429,7 @@ Public Class HeatMapWithGrid
 
             ' Now process the heat map data collection section
             OpenQuery(tsqlHeatMapQuery, parameter1, parameter2)
+            queryOpened = True
             ' The count is reset, so the none-found message depends only on heat-map rows.
             rowCount = 0
             While reader.Read
@@ -451,6 +462,7 @@ Public Class HeatMapWithGrid
                 mainForm.hideAllPanelsShowTitle(title)
 
             End If
+            queryOpened = False
             CloseQuery()
             ' The toolbar is added after the content so that setCurrentPanelSize can take it into
             ' account.
@@ -461,6 +473,10 @@ Public Class HeatMapWithGrid
             End If
         Catch ex As Exception
             HandleException(ex, "")
+            If queryOpened Then
+                queryOpened = False
+                CloseQuery()
+            End If
         End Try
     End Sub
 
