@@ -204,6 +204,7 @@ SELECT TOP 4
     CAST (MAX ([W1].[WaitSeconds]) AS DECIMAL (16,2)) AS [Wait_Seconds]
 FROM [Waits] AS [W1]
 GROUP BY [W1].[RowNum]
+ORDER BY [W1].[RowNum]
 OPTION (RECOMPILE); -- DatabaseHealth
 "))
             Dim sql As String
@@ -388,16 +389,18 @@ WITH Aggregate_IO_Statistics
 
             Dim c As Integer
             c = 0
-            While oReader.Read()
-                If worker.CancellationPending Then
-                    e.Cancel = True
-                    Exit While
-                End If
-                reportProgress(worker, e, "ServerDatabaseIO", oReader(1), c, oReader(0))
-                c = c + 1
-            End While
-
-            oReader.Close()
+            Try
+                While oReader.Read()
+                    If worker.CancellationPending Then
+                        e.Cancel = True
+                        Exit While
+                    End If
+                    reportProgress(worker, e, "ServerDatabaseIO", oReader(1), c, oReader(0))
+                    c = c + 1
+                End While
+            Finally
+                oReader.Close()
+            End Try
 
 EndUpdateDatabaseIO:
             reportProgress(worker, e, "RedrawServerDatabaseIO", 0, 0, 0)
@@ -472,18 +475,20 @@ ORDER BY TotalSizeMB desc; -- DatabaseHealth
 
             Dim c As Integer
             c = 0
-            While oReader.Read()
-                If worker.CancellationPending Then
-                    e.Cancel = True
-                    Exit While
-                End If
-                ' Column 5 is TotalSizeMB, a FLOAT passed as a Long, so fractions of a MB are
-                ' rounded.
-                reportProgress(worker, e, "ServerDatabaseBySize", oReader(5), c, oReader(0))
-                c = c + 1
-            End While
-
-            oReader.Close()
+            Try
+                While oReader.Read()
+                    If worker.CancellationPending Then
+                        e.Cancel = True
+                        Exit While
+                    End If
+                    ' Column 5 is TotalSizeMB, a FLOAT passed as a Long, so fractions of a MB are
+                    ' rounded.
+                    reportProgress(worker, e, "ServerDatabaseBySize", oReader(5), c, oReader(0))
+                    c = c + 1
+                End While
+            Finally
+                oReader.Close()
+            End Try
 
 EndUpdateDatabaseBySize:
             reportProgress(worker, e, "RedrawServerDatabaseBySize", 0, 0, 0)
