@@ -38,10 +38,13 @@ Module SessionCachedDataValue
     ' I actually want for many other calls.
     Private Function CleanWackyCharacters(ByVal input As String) As String
 
-        ' Keeps only ASCII letters and digits, so names work as element names and as XPath steps.
+        ' Keeps only ASCII letters and digits, prefixing an underscore when the result is empty or
+        ' starts with a digit, so names work as element names and as XPath steps.
         ' For example "Min.Rows-1" becomes "MinRows1". Different names can therefore end up as the
         ' same key.
-        Return Regex.Replace(input, "[^a-zA-Z0-9]", "")
+        Dim cleaned As String = Regex.Replace(input, "[^a-zA-Z0-9]", "")
+        If cleaned.Length = 0 OrElse Char.IsDigit(cleaned(0)) Then cleaned = "_" & cleaned
+        Return cleaned
 
     End Function
 
