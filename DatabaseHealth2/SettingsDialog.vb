@@ -152,7 +152,7 @@ Public Class SettingsDialog
     Private Sub FillHistoricDatabaseNamesListbox()
         Me.lbHistoricDBs.Items.Clear()
 
-        ' Any failure here leaves the list empty or partly filled, with no message shown.
+        ' Any failure here leaves the list empty or partly filled, and its message is shown.
         Try
             Dim sharedConnection As SqlConnection = Nothing
             sharedConnection = Me.m_parent.connectSharedHistoryConnectionIfNotConnected
@@ -174,6 +174,7 @@ Public Class SettingsDialog
                 DataReader.Close()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
