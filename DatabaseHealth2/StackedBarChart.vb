@@ -23,6 +23,7 @@ Public Class StackedBarChart
     Private decoration As String = ""
     Private fixedMaxHeight As Double = 0
     Private skipperAlwaysOne As Boolean = False
+    Private popupMenu As ContextMenuStrip = Nothing
 
     Public Sub New()
         InitializeComponent()
@@ -217,6 +218,10 @@ Public Class StackedBarChart
         format.LineAlignment = StringAlignment.Center
 
         graphics.DrawString(drawString & decoration, Font, SolidBrush, rec, format)
+        Font.Dispose()
+        SolidBrush.Dispose()
+        linePen.Dispose()
+        format.Dispose()
     End Sub
 
     Private Sub drawXAxis(ByRef graphics As Graphics)
@@ -253,6 +258,7 @@ Public Class StackedBarChart
                         previousContent = xAxisText(L2)
                     End If
                 Next
+                profileGridPen.Dispose()
             End If
         Catch ex As Exception
             DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
@@ -282,6 +288,9 @@ Public Class StackedBarChart
         format.LineAlignment = StringAlignment.Center
 
         graphics.DrawString(drawString, Font, SolidBrush, rec, format)
+        Font.Dispose()
+        SolidBrush.Dispose()
+        format.Dispose()
     End Sub
 
     Private Sub drawBars(ByRef graphics As Graphics)
@@ -319,6 +328,7 @@ Public Class StackedBarChart
                             solidBrush = New SolidBrush(ReportColors.getForOffset(L2))
                         End If
                         graphics.FillRectangle(solidBrush, x, y, width, height)
+                        solidBrush.Dispose()
                     End If
                 Next
             Next
@@ -346,6 +356,9 @@ Public Class StackedBarChart
             format.Alignment = StringAlignment.Far
             format.LineAlignment = StringAlignment.Near
             graphics.DrawString(title, Font, SolidBrush, rec, format)
+            Font.Dispose()
+            SolidBrush.Dispose()
+            format.Dispose()
         Catch ex As Exception
             DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
@@ -369,7 +382,12 @@ Public Class StackedBarChart
             drawYAxis(chartGraphics)
             drawXAxis(chartGraphics)
             drawTitle(chartGraphics)
+            chartGraphics.Dispose()
+            Dim oldImage As Image = PictureBox1.Image
             PictureBox1.Image = bitmap
+            If oldImage IsNot Nothing Then
+                oldImage.Dispose()
+            End If
         Catch ex As Exception
 
         End Try
@@ -386,7 +404,11 @@ Public Class StackedBarChart
     Private Sub PictureBox1_MouseClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Right Then
             If e.Button = MouseButtons.Right Then
-                getPopupContextMenuStrip.Show(Me, e.Location)
+                If popupMenu IsNot Nothing Then
+                    popupMenu.Dispose()
+                End If
+                popupMenu = getPopupContextMenuStrip()
+                popupMenu.Show(Me, e.Location)
             End If
             MyBase.OnMouseClick(e)
         End If
@@ -407,7 +429,7 @@ Public Class StackedBarChart
     End Function
 
     Private Sub CopyToClipboard(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Clipboard.SetDataObject(PictureBox1.Image)
+        Clipboard.SetDataObject(PictureBox1.Image, True)
     End Sub
 
     Private Function getCurrentTooltip(ByVal posX As Integer, ByVal posY As Integer) As String
