@@ -139,6 +139,7 @@ Public Class StackedBarChartTest
             For Each c As Object In displayTestsDialog.Controls
                 If (TypeOf (c) Is StackedBarChart) Then
                     displayTestsDialog.Controls.Remove(CType(c, Control))
+                    CType(c, Control).Dispose()
                 End If
             Next
 
