@@ -16,7 +16,7 @@ SELECT TOP 100  p.name AS [SP Name],
        qs.total_logical_writes AS [TotalLogicalWrites], 
        cast(qs.total_logical_writes * 1.0 / qs.execution_count as decimal(10,2)) AS [AvgLogicalWrites], 
        qs.execution_count,
-       cast(ISNULL(qs.execution_count * 1.0 / DATEDIFF(Second, qs.cached_time, GETDATE()), 0) as decimal(10,2)) AS [Calls/Second],
+       cast(ISNULL(qs.execution_count * 1.0 / NULLIF(DATEDIFF(Second, qs.cached_time, GETDATE()), 0), 0) as decimal(10,2)) AS [Calls/Second],
        cast(qs.total_elapsed_time * 1.0 / 1000000.0 as DECIMAL( 10, 2)) as [total_elapsed_Seconds], 
        cast(qs.total_elapsed_time * 1.0 / 1000000.0  / qs.execution_count as DECIMAL( 10, 2))AS [avg_elapsed_time]
   FROM sys.procedures AS p
