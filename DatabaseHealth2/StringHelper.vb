@@ -22,7 +22,7 @@ Public Class StringHelper
                 strNums = Replace(strNums, valString.Substring(i, 1), "")
             Next
         End If
-        Return strNums
+        Return If(strNums, "")
     End Function
     ''' <summary>
     ''' Throws when no digits remain, since "" cannot be parsed, or when the number is past Int32
