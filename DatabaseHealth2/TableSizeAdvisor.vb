@@ -28,6 +28,7 @@ Public Class TableSizeAdvisor
             m_skipLoad = False
             bePatientLabel.Visible = True
             m_database = database
+            m_cacheDatabaseName = database.getDatabaseName()
             m_tableName = tableName
             m_timerCount = 0
             m_numColumns = 0
@@ -40,7 +41,7 @@ Public Class TableSizeAdvisor
 
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        If m_connection IsNot Nothing Then m_connection.Close()
+        If m_worker Is Nothing AndAlso m_connection IsNot Nothing Then m_connection.Close()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
@@ -101,7 +102,7 @@ Public Class TableSizeAdvisor
 
         ' Clearing the reference stops the next StartThread from cancelling a worker that has
         ' already finished.
-        m_worker = Nothing
+        If sender Is m_worker Then m_worker = Nothing
         bePatientLabel.Visible = False
 
     End Sub
@@ -165,6 +166,9 @@ Public Class TableSizeAdvisor
             AddHandler .DoWork, AddressOf BackgroundWorker1_DoWork
             AddHandler .ProgressChanged, AddressOf BackgroundWorker1_ProgressChanged
             AddHandler .RunWorkerCompleted, AddressOf BackgroundWorker1_RunWorkerCompleted
+            ' The connection handed to this worker is closed once the worker has finished with it.
+            Dim workerConnection As SqlConnection = m_connection
+            AddHandler .RunWorkerCompleted, Sub(s As Object, ev As RunWorkerCompletedEventArgs) workerConnection.Close()
 
             ' Specify the parameters passed to the 
             ' DoWork event handler. 
