@@ -133,18 +133,21 @@ Public Class TechDebtBackground
             ' All ids are read and the reader is closed before the per-object queries run, because
             ' a second reader cannot open on this connection while one is still open.
             Dim objectReader As Data.SqlClient.SqlDataReader = query.WrapExecuteReader(objectQueryCmd, 90)
-            While objectReader.Read
-                If (worker.CancellationPending) Then
-                    e.Cancel = True
-                    Exit While
-                End If
+            Try
+                While objectReader.Read
+                    If (worker.CancellationPending) Then
+                        e.Cancel = True
+                        Exit While
+                    End If
 
-                If m_analyzeSingleObject = 0 Or m_analyzeSingleObject = objectReader(0) Then
-                    ids.Add(objectReader(0))
-                End If
+                    If m_analyzeSingleObject = 0 Or m_analyzeSingleObject = objectReader(0) Then
+                        ids.Add(objectReader(0))
+                    End If
 
-            End While
-            objectReader.Close()
+                End While
+            Finally
+                objectReader.Close()
+            End Try
 
             For Each objValue As Int32 In ids
                 If (worker.CancellationPending) Then
@@ -171,8 +174,8 @@ Public Class TechDebtBackground
                     End Select
                 Next
 
+                Dim reader As Data.SqlClient.SqlDataReader = Nothing
                 Try
-                    Dim reader As Data.SqlClient.SqlDataReader = Nothing
                     reader = q.WrapExecuteReader(queryCmd, 30)
                     While reader.Read
                         If (worker.CancellationPending) Then
@@ -200,13 +203,14 @@ Public Class TechDebtBackground
                     reader.Close()
 
                 Catch dbEx As Exception
+                    If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
                     Dim message As String = dbEx.Message + vbCrLf + tsql + vbCrLf + "id = " + objValue.ToString
                     DebugMessages.Send(message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
                     Return score
                 End Try
             Next
         Catch ex As Exception
-
+            DebugMessages.Send(ex.Message + vbCrLf + tsql, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
         End Try
 
         Return score
