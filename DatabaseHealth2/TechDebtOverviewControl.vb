@@ -127,11 +127,13 @@ Public Class TechDebtOverviewControl
         dlg.ShowDialog(m_connection)
         Dim objSettings As New MyXmlSettingsFile
         Dim strHelper As New StringHelper
-        ' The setting is read back after the picker closes. Only a nonzero id starts a scan, so a
-        ' picker closed without a choice that leaves it 0 does nothing.
+        ' The setting is read back after the picker closes. Only a nonzero id starts a scan; a
+        ' picker closed without a choice leaves it 0, and the connection is closed again.
         Dim iAnalyzeSingleObject As Int64 = strHelper.NumbersOnlyAsInt64(objSettings.GetSectionValue("TechDebt", "AnalyzeSingleObject", "0"))
         If Not iAnalyzeSingleObject = 0 Then
             AnalyzeButton_Click(sender, e)
+        Else
+            m_connection.Close()
         End If
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
@@ -139,7 +141,7 @@ Public Class TechDebtOverviewControl
         Dim strHelper As New StringHelper
         Dim iAnalyzeSingleObject As Int64 = strHelper.NumbersOnlyAsInt64(objSettings.GetSectionValue("TechDebt", "AnalyzeSingleObject", "0"))
         GenericProgressBar.Value = 100
-        ' On error the label keeps its last text, but the grids and buttons are still reset below.
+        ' On error the label shows the error message, and the grids and buttons are still reset below.
         If e.Error Is Nothing Then
             If e.Cancelled Then
                 CurrentLabel.Text = "Analysis cancelled."
@@ -154,6 +156,10 @@ Public Class TechDebtOverviewControl
                 End If
 
             End If
+        Else
+            CurrentLabel.Visible = True
+            CurrentLabel.Text = "Analysis failed: " & e.Error.Message
+            DebugMessages.Send(e.Error.Message)
         End If
         refreshGrids()
         AnalyzeButton.Visible = True
@@ -537,6 +543,8 @@ Public Class TechDebtOverviewControl
         objSettings.Save()
         If Not iLastAnalyzeSingleObject = 0 Then
             AnalyzeButton_Click(sender, e)
+        Else
+            m_connection.Close()
         End If
     End Sub
 End Class
