@@ -68,6 +68,9 @@ Public Class TestHistoricMonitoringDB
         Timer1.Enabled = True
         ' A Windows Forms timer ticks on the UI thread, so Test1 cannot run before this handler
         ' returns and the field is cleared.
+        If m_sharedHistoryConnection IsNot Nothing Then
+            m_sharedHistoryConnection.Close()
+        End If
         m_sharedHistoryConnection = Nothing
 
     End Sub
@@ -114,10 +117,10 @@ Public Class TestHistoricMonitoringDB
                     Else
                         m_sharedHistoryConnection.Open()
                         TestingOutputTextBox.Text += "  HistoricDB connection is good." & vbCrLf
+                        m_timerMode = "Test3"
+                        Timer1.Interval = 500
+                        Timer1.Enabled = True
                     End If
-                    m_timerMode = "Test3"
-                    Timer1.Interval = 500
-                    Timer1.Enabled = True
                 Catch ex As Exception
                     TestingOutputTextBox.Text += "ERROR: " & ex.Message & vbCrLf
                 End Try
@@ -245,7 +248,7 @@ WHERE theRow > 1;
                         ' An Express history server stops the chain here, because there is no
                         ' agent to run the monitoring job.
                         If isExpress Then
-                            ExpressLinkLabel.Visible = False
+                            ExpressLinkLabel.Visible = True
                             TestingOutputTextBox.Text += "ERROR: Monitoring for SQL express requires additional configuration, since SQL Express has no agent." & vbCrLf
                             TestingOutputTextBox.Text += "ERROR: For details on how to configure monitoring on SQL Express click the link at the bottom of this dialog." & vbCrLf
                         Else
@@ -417,9 +420,12 @@ WHERE theRow > 1;
                 Catch ex As Exception
                     TestingOutputTextBox.Text += "ERROR: " & ex.Message & vbCrLf
                 End Try
-                ' TestComplete is the only step that re-enables TestAgainButton.
+                ' TestComplete re-enables TestAgainButton, as does any step that stops the chain.
                 TestAgainButton.Enabled = True
         End Select
+        If Not Timer1.Enabled Then
+            TestAgainButton.Enabled = True
+        End If
     End Sub
 
     Private Sub TestAgainButton_Click(sender As Object, e As EventArgs) Handles TestAgainButton.Click
