@@ -44,19 +44,24 @@ Public Class UnusedIndexesAdvisor
         ' Pooling is off, so closing this connection ends the server session instead of returning
         ' it to the pool.
         Dim dbconn As New SqlConnection(database.getFullDataSourceString + ";Pooling=false;")
-        dbconn.Open()
+        Try
+            dbconn.Open()
 
-        Dim uptimeCommand As New SqlCommand(My.Resources.tsqlServerUptime, dbconn)
-        Dim uptimeReader As SqlDataReader
-        uptimeReader = uptimeCommand.ExecuteReader()
-        While uptimeReader.Read()
-            ' Column 1 holds the uptime in minutes. If several rows come back, the last one wins.
-            uptimeMinutes = uptimeReader(1)
-        End While
-        uptimeReader.Close()
-
-        'Close the connection, we're done talking to the DBMS.
-        dbconn.Close()
+            Dim uptimeCommand As New SqlCommand(My.Resources.tsqlServerUptime, dbconn)
+            Dim uptimeReader As SqlDataReader
+            uptimeReader = uptimeCommand.ExecuteReader()
+            Try
+                While uptimeReader.Read()
+                    ' Column 1 holds the uptime in minutes. If several rows come back, the last one wins.
+                    uptimeMinutes = uptimeReader(1)
+                End While
+            Finally
+                uptimeReader.Close()
+            End Try
+        Finally
+            'Close the connection, we're done talking to the DBMS.
+            dbconn.Close()
+        End Try
 
         ' 1440 minutes is 24 hours. If the query returned no rows, uptimeMinutes stays 0 and the
         ' restart warning is shown.
