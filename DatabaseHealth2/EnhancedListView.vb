@@ -90,7 +90,7 @@ Partial Public Class EnhancedListView
             final &= s
             ' Copy text to the clipboard.
             Clipboard.Clear()
-            Clipboard.SetText(final, TextDataFormat.Text)
+            If final <> "" Then Clipboard.SetText(final, TextDataFormat.Text)
         Catch ex As Exception
             HandleExceptionReporting(ex)
         End Try
