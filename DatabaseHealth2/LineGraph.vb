@@ -482,10 +482,13 @@ Public Class LineGraph
             graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
             Dim parentWidth = PictureBox1.Width
             drawLinesOnGraph(graphics, parentWidth, PictureBox1.Height, bFull)
+            graphics.Dispose()
 
             ' The finished bitmap is kept as the image, so later paints reuse it until the flag is
             ' set again.
+            Dim oldImage As Image = PictureBox1.Image
             PictureBox1.Image = img
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         End If
     End Sub
 
@@ -571,7 +574,7 @@ Public Class LineGraph
     ''' <remarks></remarks>
     Private Sub CopyToClipboard(ByVal sender As Object, ByVal e As System.EventArgs)
         ' This copies the last rendered bitmap, not a fresh drawing.
-        Clipboard.SetDataObject(PictureBox1.Image)
+        Clipboard.SetDataObject(PictureBox1.Image, True)
     End Sub
 #End Region
 End Class
