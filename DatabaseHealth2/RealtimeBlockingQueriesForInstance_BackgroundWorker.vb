@@ -89,12 +89,14 @@ Public Class RealtimeBlockingQueriesForInstance_BackgroundWorker
             Dim blockedCountReader As SqlDataReader = q.WrapExecuteReader(blockedCountCommand, 90)
 
             ' And evaluates both sides, so Read is always called before the cancel check.
-            If blockedCountReader.Read() And Not (worker.CancellationPending) Then
-                ' Style 108 cut to CHAR(5) gives RecordTime as hh:mm.
-                reportProgress(worker, e, "UpdateBlockingQueries", CType(blockedCountReader("RecordTime"), String), CType(blockedCountReader("numBlocked"), String), "")
-            End If
-
-            blockedCountReader.Close()
+            Try
+                If blockedCountReader.Read() And Not (worker.CancellationPending) Then
+                    ' Style 108 cut to CHAR(5) gives RecordTime as hh:mm.
+                    reportProgress(worker, e, "UpdateBlockingQueries", CType(blockedCountReader("RecordTime"), String), CType(blockedCountReader("numBlocked"), String), "")
+                End If
+            Finally
+                blockedCountReader.Close()
+            End Try
 
         Catch ex As Exception
             HandleException(ex, "RealtimeBlockingQueriesForInstance_BackgroundWorker:Update")

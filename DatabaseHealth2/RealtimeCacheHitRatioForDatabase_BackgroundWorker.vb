@@ -35,11 +35,14 @@ Public Class RealtimeCacheHitRatioForDatabase_BackgroundWorker
                 Dim rdr As SqlDataReader = myQuery.WrapExecuteReader(m_sharedCommand, 90)
 
                 ' Only the first row is used, giving one chart point per pass.
-                If ((rdr.Read() = True) And Not worker.CancellationPending) Then
-                    'report progress
-                    Me.reportProgress(worker, e, "", rdr("RecordTime"), rdr("CounterValueRatio"), "")
-                End If
-                rdr.Close()
+                Try
+                    If ((rdr.Read() = True) And Not worker.CancellationPending) Then
+                        'report progress
+                        Me.reportProgress(worker, e, "", rdr("RecordTime"), rdr("CounterValueRatio"), "")
+                    End If
+                Finally
+                    rdr.Close()
+                End Try
 
             End If
 

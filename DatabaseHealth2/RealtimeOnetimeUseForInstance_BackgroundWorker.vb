@@ -47,11 +47,13 @@ SELECT CONVERT(CHAR(5), GETDATE(), 108) RecordTime,
                 Dim Q As New Query
                 Dim reader As SqlDataReader = Q.WrapExecuteReader(recordCountCommand, 90)
                 ' Only the first row is plotted. Read still runs when cancellation is pending.
-                If reader.Read And Not worker.CancellationPending Then
-                    reportProgress(worker, e, "", reader("RecordTime"), reader("NumOneTimeUseQueries"), "")
-                End If
-
-                reader.Close()
+                Try
+                    If reader.Read And Not worker.CancellationPending Then
+                        reportProgress(worker, e, "", reader("RecordTime"), reader("NumOneTimeUseQueries"), "")
+                    End If
+                Finally
+                    reader.Close()
+                End Try
             End If
         Catch ex As Exception
             HandleException(ex, "RealtimeOnetimeUseForInstance_BackgroundWorker:Update")

@@ -47,14 +47,16 @@ Public Class RealtimePageReadsForInstance_BackgroundWorker
 
             ' And evaluates both operands, so Read runs even after cancellation. Only the first
             ' row is used.
-            If (obj.Read() And Not worker.CancellationPending()) Then
+            Try
+                If (obj.Read() And Not worker.CancellationPending()) Then
 
-                ' RecordTime labels the x-axis, and Reads is the running total the panel turns
-                ' into a rate.
-                reportProgress(worker, e, "", CType(obj("RecordTime"), String), CType(obj("Reads"), String), "")
-            End If
-
-            obj.Close()
+                    ' RecordTime labels the x-axis, and Reads is the running total the panel turns
+                    ' into a rate.
+                    reportProgress(worker, e, "", CType(obj("RecordTime"), String), CType(obj("Reads"), String), "")
+                End If
+            Finally
+                obj.Close()
+            End Try
 
         Catch ex As Exception
 
