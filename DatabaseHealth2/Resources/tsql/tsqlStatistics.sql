@@ -3,7 +3,7 @@
 -- update. State: 0 never updated, 2 no rows changed since, 1 older than 7 days or more than a
 -- fifth of the rows changed since, 99 fine.
 SELECT DB_NAME() AS DatabaseName,
-       '[' + s.name + '].[' + t.name + ']' AS TableName,
+       QUOTENAME(s.name) + '.' + QUOTENAME(t.name) AS TableName,
        i.name AS IndexName,
        STATS_DATE(i.object_id, i.index_id) AS LastUpdated,
        CASE WHEN STATS_DATE(i.object_id, i.index_id) IS NULL THEN 0

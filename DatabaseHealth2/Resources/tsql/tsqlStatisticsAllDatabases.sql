@@ -3,7 +3,7 @@ SET NOCOUNT ON;
 CREATE TABLE #statistics
 (
     DatabaseName NVARCHAR(128),
-    TableName NVARCHAR(300),
+    TableName NVARCHAR(517),
     IndexName NVARCHAR(128),
     LastUpdated DATETIME,
     StatisticState INT,
@@ -15,7 +15,7 @@ DECLARE @tsql NVARCHAR(MAX) = N'';
 SELECT @tsql = @tsql + N'USE ' + QUOTENAME(d.name) + N';
 INSERT INTO #statistics
 SELECT DB_NAME(),
-       ''['' + s.name + ''].['' + t.name + '']'',
+       QUOTENAME(s.name) + ''.'' + QUOTENAME(t.name),
        i.name,
        STATS_DATE(i.object_id, i.index_id),
        CASE WHEN STATS_DATE(i.object_id, i.index_id) IS NULL THEN 0
