@@ -142,7 +142,7 @@ select text, pos,
    )  
 SELECT top 300 cleanedText, num_dupes
   FROM plan_dupe_count
- WHERE cleanedText not like '%-- DatabaseHealth'
+ WHERE cleanedText not like '%-- DatabaseHealth%'
 ORDER BY num_dupes DESC; -- DatabaseHealth
 ]]></code>.Value
 
