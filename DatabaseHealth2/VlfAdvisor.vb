@@ -34,19 +34,19 @@ SELECT d.name AS DatabaseName,
  GROUP BY d.name
  ORDER BY VlfCount DESC; --DatabaseHealth
         ]]></code>
-        Dim conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=master;Pooling=false;")
-        conn.Open()
-        Dim cmd As New SqlCommand(sqlcode.Value, conn)
-        Dim q As New Query
-        Dim reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
-        While reader.Read
-            Dim item As New ListViewItem(CStr(reader("DatabaseName")))
-            item.SubItems.Add(reader("VlfCount").ToString)
-            item.SubItems.Add(reader("LogSizeMB").ToString)
-            VlfListView.Items.Add(item)
-        End While
-        reader.Close()
-        conn.Close()
+        Using conn As New SqlConnection(database.getDataSource + ";App=Database Health Monitor;database=master;Pooling=false;")
+            conn.Open()
+            Dim cmd As New SqlCommand(sqlcode.Value, conn)
+            Dim q As New Query
+            Using reader As SqlDataReader = q.WrapExecuteReader(cmd, 90)
+                While reader.Read
+                    Dim item As New ListViewItem(CStr(reader("DatabaseName")))
+                    item.SubItems.Add(reader("VlfCount").ToString)
+                    item.SubItems.Add(reader("LogSizeMB").ToString)
+                    VlfListView.Items.Add(item)
+                End While
+            End Using
+        End Using
     End Sub
 
 End Class
