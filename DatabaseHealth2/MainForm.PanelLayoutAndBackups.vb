@@ -219,6 +219,9 @@ Partial Public Class MainForm
                 If l.Name = "noneFoundMessage2" Then
                     MyBase.Controls.Remove(c)
                 End If
+                If l.Name = "noneFoundMessage3" Then
+                    MyBase.Controls.Remove(c)
+                End If
             End If
         Next
 
@@ -232,6 +235,9 @@ Partial Public Class MainForm
                     MyBase.Controls.Remove(c)
                 End If
                 If l.Name = "noneFoundMessage2" Then
+                    MyBase.Controls.Remove(c)
+                End If
+                If l.Name = "noneFoundMessage3" Then
                     MyBase.Controls.Remove(c)
                 End If
             End If
