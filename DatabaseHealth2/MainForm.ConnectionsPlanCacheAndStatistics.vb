@@ -273,12 +273,12 @@ OPTION (RECOMPILE);-- DatabaseHealth
             ' Filters by db_id() of the shared connection's current database. The marker filters
             ' hide this tool's own queries, which all end with "-- DatabaseHealth".
             Dim xCode As XElement = <code><![CDATA[
-SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as DatabaseName, SQL, sqlbytes
+SELECT top 500 UseCounts, RefCounts,CacheObjtype, ObjType, DB_NAME(dbid) as DatabaseName, SQL, CAST(pagesused AS BIGINT) * 8192 AS sqlbytes
   FROM sys.syscacheobjects
  WHERE dbid = db_id()
    AND SQL not like '%-- DatabaseHealth%'
    AND SQL not like '%-- DBHealth%'
- ORDER BY dbid, sqlbytes desc; -- DatabaseHealth  
+ ORDER BY dbid, pagesused desc; -- DatabaseHealth  
 ]]></code>
 
             Dim strSQL As String
