@@ -132,6 +132,7 @@ Public Class DateSliderLineGraphTest
             For Each ctl In displayTestsDialog.Controls
                 If TypeOf ctl Is DateSliderLineGraph Then
                     displayTestsDialog.Controls.Remove(ctl)
+                    ctl.Dispose()
                 End If
             Next
             testControl = Nothing

@@ -179,6 +179,7 @@ Public Class LineGraphTest
             For Each ctl In displayTestsDialog.Controls
                 If TypeOf ctl Is LineGraph Then
                     displayTestsDialog.Controls.Remove(ctl)
+                    ctl.Dispose()
                 End If
             Next
             graph = Nothing
