@@ -372,9 +372,9 @@ Public Class LineGraph
                            ByVal scaleMessage As String, ByVal bFull As Boolean)
         If drawPoints IsNot Nothing Then
 
-            Dim numPoints As Integer = drawPoints.GetUpperBound(0)
+            Dim lastIndex As Integer = drawPoints.GetUpperBound(0)
 
-            If numPoints > 0 Then
+            If lastIndex > 0 Then
                 ' The Y scale comes only from the points in view. The bottom edge is 0 and the top
                 ' is the largest value inside the zoom window.
                 Dim maxValue As Integer = -1000000
@@ -385,11 +385,11 @@ Public Class LineGraph
                 'This variable makes sure the line starts drawing on the chart when zoomed in 
                 Dim newStartPoint As Integer = 0
 
-                For i As Integer = 0 To numPoints
+                For i As Integer = 0 To lastIndex
 
                     ' This is the position of point i, from 0 at the left to 1 at the right,
                     ' compared against the zoom percentages divided by 100.
-                    Dim valuePercentage As Double = i * 1.0 / (numPoints * 1.0)
+                    Dim valuePercentage As Double = i * 1.0 / (lastIndex * 1.0)
 
                     'Skip point if it isn't going to be drawn based on the zoom factor
                     'it starts at 0% on the left and ends at 100% on the right
@@ -402,11 +402,11 @@ Public Class LineGraph
                 Next i
 
                 'If you zoom in it makes the line look longer
-                xDifference = (drawWidth * 1.0 / (numPoints * 1.0)) / ((maxZoom - minZoom) / 100)
+                xDifference = (drawWidth * 1.0 / (lastIndex * 1.0)) / ((maxZoom - minZoom) / 100)
                 yChangeRate = drawHeight * 1.0 / (maxValue * 1.0)
 
-                For i As Integer = 0 To numPoints
-                    Dim valuePercentage As Double = i * 1.0 / (numPoints * 1.0)
+                For i As Integer = 0 To lastIndex
+                    Dim valuePercentage As Double = i * 1.0 / (lastIndex * 1.0)
 
                     If (bFull OrElse
                         (valuePercentage >= minZoom / 100 AndAlso
