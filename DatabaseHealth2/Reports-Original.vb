@@ -259,10 +259,8 @@ Public Class AutomaticPieReport
 
     Protected Sub showPieChartPanelWithParamsForDatabase(ByVal numColumns As String, ByVal chartNumColumn As Integer, ByVal chartToolTipColumn As Integer, _
                                      ByVal chartLabelColumn As Integer, ByVal noneFoundMessage As String, Optional ByVal parameter1 As String = "")
-        Dim queryOpened As Boolean = False
         Try
             If OpenQuery(tsqlQuery, parameter1, "") Then
-                queryOpened = True
 
                 Dim rowCount As Integer = 0
                 ' Execute the reader and iterate through the data
@@ -345,15 +343,11 @@ Public Class AutomaticPieReport
 
                 End If
                 ' The query is closed only when OpenQuery returned True.
-                queryOpened = False
                 CloseQuery()
             End If
         Catch ex As Exception
             HandleException(ex, "")
-            If queryOpened Then
-                queryOpened = False
-                CloseQuery()
-            End If
+            CloseQuery()
         End Try
     End Sub
 
@@ -396,14 +390,12 @@ Public Class HeatMapWithGrid
                                   Optional ByVal parameter2 As String = "",
                                   Optional ByVal addToolbar As Boolean = False,
                                   Optional ByVal reader4HasOptionalText As Boolean = False)
-        Dim queryOpened As Boolean = False
         Try
 
             Dim rowCount As Integer = 0
             ' An empty tsqlQuery skips the grid rows, and only the heat-map query runs.
             If tsqlQuery.Length > 0 Then
                 OpenQuery(tsqlQuery, parameter1, parameter2)
-                queryOpened = True
                 ' Execute the reader and iterate through the data
                 While reader.Read
 
@@ -429,7 +421,6 @@ Public Class HeatMapWithGrid
 
             ' Now process the heat map data collection section
             OpenQuery(tsqlHeatMapQuery, parameter1, parameter2)
-            queryOpened = True
             ' The count is reset, so the none-found message depends only on heat-map rows.
             rowCount = 0
             While reader.Read
@@ -462,7 +453,6 @@ Public Class HeatMapWithGrid
                 mainForm.hideAllPanelsShowTitle(title)
 
             End If
-            queryOpened = False
             CloseQuery()
             ' The toolbar is added after the content so that setCurrentPanelSize can take it into
             ' account.
@@ -473,10 +463,7 @@ Public Class HeatMapWithGrid
             End If
         Catch ex As Exception
             HandleException(ex, "")
-            If queryOpened Then
-                queryOpened = False
-                CloseQuery()
-            End If
+            CloseQuery()
         End Try
     End Sub
 
