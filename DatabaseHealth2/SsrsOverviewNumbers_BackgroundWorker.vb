@@ -91,15 +91,12 @@ SELECT (SELECT COUNT(*)
                 reportProgress(worker, e, "", "Run Last 30 Days", CStr(CInt(readerq("Last30Days"))), "")
                 reportProgress(worker, e, "", "Run Last 90 Days", CStr(CInt(readerq("Last90Days"))), "")
                 reportProgress(worker, e, "", "All Reports", CStr(CInt(readerq("AllReports"))), "")
-                Application.DoEvents()
             End If
             readerq.Close()
         Catch ex As Exception
             HandleException(ex, "SsrsOverviewNumbers_BackgroundWorker:Update")
         End Try
-        Application.DoEvents()
         reportProgress(worker, e, "DoneLoading", "", 0, "")
-        Application.DoEvents()
     End Sub
 
 End Class

@@ -85,7 +85,6 @@ SELECT
                     reportProgress(worker, e, "", "10 to 60 sec", CStr(CInt(readerReportSpeed("Seconds10to60"))), "")
                     reportProgress(worker, e, "", "1 to 10 min", CStr(CInt(readerReportSpeed("Minutes1to10"))), "")
                     reportProgress(worker, e, "", "> 10 min", CStr(CInt(readerReportSpeed("MinutesGreaterThan10"))), "")
-                    System.Windows.Forms.Application.DoEvents()
                 End If
 
                 readerReportSpeed.Close()
@@ -95,9 +94,7 @@ SELECT
             HandleException(ex, "SsrsReportSpeed_BackgroundWorker:Update")
         End Try
 
-        System.Windows.Forms.Application.DoEvents()
         ' Sent even after a failed query, so the chart is refreshed in every case.
         reportProgress(worker, e, "DoneLoading", "", CStr(0), "")
-        System.Windows.Forms.Application.DoEvents()
     End Sub
 End Class

@@ -61,16 +61,13 @@ ORDER BY 2 DESC;  -- DatabaseHealth
                 ' One bar per user, busiest first. Zero rows leaves the chart empty apart from
                 ' DoneLoading.
                 reportProgress(worker, e, "", readerq("UserName"), CStr(CInt(readerq("ReportsRun"))), "")
-                Application.DoEvents()
             Loop
             readerq.Close()
         Catch ex As Exception
             HandleException(ex, "SsrsUsers_BackgroundWorker:Update")
         End Try
-        Application.DoEvents()
         ' DoneLoading makes the control resize and redraw the chart, even after an error.
         reportProgress(worker, e, "DoneLoading", "", 0, "")
-        Application.DoEvents()
     End Sub
 
 End Class

@@ -80,15 +80,12 @@ OPTION(MAXRECURSION 0);  -- DatabaseHealth
             Do While readerq.Read
                 ' One point per hour, oldest first, as set by ORDER BY ASC.
                 reportProgress(worker, e, "", readerq("TheTime"), CStr(CInt(readerq("ReportsRun"))), "")
-                Application.DoEvents()
             Loop
             readerq.Close()
         Catch ex As Exception
             HandleException(ex, "SsrsByTime_BackgroundWorker:Update")
         End Try
-        Application.DoEvents()
         reportProgress(worker, e, "DoneLoading", "", 0, "")
-        Application.DoEvents()
     End Sub
 
 End Class
