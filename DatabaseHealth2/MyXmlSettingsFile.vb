@@ -248,7 +248,11 @@ Public Class MyXmlSettingsFile
             If appRoot.Item(settingName) IsNot Nothing Then
                 Dim o As Xml.XmlNodeList = appRoot.SelectNodes(settingName)
                 For Each oo As Xml.XmlNode In o
-                    oo.LastChild.InnerText = SettingValue
+                    If oo.LastChild IsNot Nothing Then
+                        oo.LastChild.InnerText = SettingValue
+                    Else
+                        oo.InnerText = SettingValue
+                    End If
                 Next
             Else
                 Dim newSettingValue As Xml.XmlElement = xmldoc.CreateElement(settingName)

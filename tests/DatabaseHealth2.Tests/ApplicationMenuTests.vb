@@ -247,6 +247,11 @@ Public Class ApplicationMenuTests
     <Fact>
     Public Sub J06_J19_TheSettingsDialogSavesEachTabAndRefusesAWrongCode()
         ForgetSettings()
+        ' A setting saved empty: the file holds it with no text.
+        Dim settings As New MyXmlSettingsFile()
+        settings.Reload()
+        settings.SetValue("MinPagesOnIndexFrag", "")
+        settings.Save()
         StartInNewProcess("ApplicationMenuTests.ChangeTheSettings")
         StartInNewProcess("ApplicationMenuTests.ReadTheSettings")
         ' The trial still connects its one server.

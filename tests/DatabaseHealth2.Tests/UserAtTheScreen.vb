@@ -125,7 +125,12 @@ Public Module UserAtTheScreen
                     If Not seenNow.Contains(f.GetType().Name) Then seenNow.Add(f.GetType().Name)
                     If f IsNot main AndAlso f.Visible Then answer(f)
                 Next
-                If (DateTime.Now - started).TotalSeconds > 60 OrElse (stepIndex = steps.Length AndAlso Application.OpenForms.Count = 1) Then
+                If (DateTime.Now - started).TotalSeconds > 60 AndAlso stepIndex < steps.Length AndAlso Application.OpenForms.Count > 1 Then
+                    ' A window left open (such as an error the program did not catch) would hang the
+                    ' close below: the run fails here.
+                    Console.Error.WriteLine("step " & (stepIndex + 1) & " of " & steps.Length & " was not done in 60 seconds; windows open: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType().Name)))
+                    Environment.Exit(1)
+                ElseIf (DateTime.Now - started).TotalSeconds > 60 OrElse (stepIndex = steps.Length AndAlso Application.OpenForms.Count = 1) Then
                     ' A tick after the last step, with no other window open: that step may have run
                     ' in the modal loop of a dialog that was still closing, where closing the
                     ' program hangs it.
