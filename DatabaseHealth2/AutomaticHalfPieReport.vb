@@ -134,7 +134,7 @@ Public Class AutomaticHalfPieReport
                     ' markers are stripped before CDec, and text that is not a number throws into
                     ' HandleException.
                     If chartNumColumn > 0 Then
-                        Dim chartValue As Decimal = CDec(reader.Item(chartNumColumn).ToString.Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", ""))
+                        Dim chartValue As Decimal = If(reader.IsDBNull(chartNumColumn), 0D, CDec(reader.Item(chartNumColumn).ToString.Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", "")))
                         If chartValue = 0 Then chartValue = 0.00001D
                         ' Convert.ToInt64 rounds half to even, so 2.5 plots as 2 and 3.5 as 4.
                         ' Palette index i - 1 gives the first row colour 0.

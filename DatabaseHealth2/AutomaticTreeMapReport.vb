@@ -136,7 +136,7 @@ Public Class AutomaticTreeMapReport
                     ' 0 turns the chart off. Markers are stripped before CDec, and non-numeric
                     ' text throws into HandleException.
                     If chartNumColumn > 0 Then
-                        Dim chartValue As Decimal = CDec(reader.Item(chartNumColumn).ToString.Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", ""))
+                        Dim chartValue As Decimal = If(reader.IsDBNull(chartNumColumn), 0D, CDec(reader.Item(chartNumColumn).ToString.Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", "")))
                         If chartValue = 0 Then chartValue = 0.00001D
                         ' The argument order differs from the half pie: value, tooltip, then
                         ' label. Convert.ToInt32 rounds half to even, and values above

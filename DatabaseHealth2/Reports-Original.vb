@@ -306,7 +306,7 @@ Public Class AutomaticPieReport
                         ' Colour prefixes are removed before CDec, so a marked numeric column can
                         ' still be charted. A value that is not a number throws, and the outer
                         ' Catch handles it.
-                        Dim pointValue As Decimal = CDec(reader(chartNumColumn).ToString().Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", ""))
+                        Dim pointValue As Decimal = If(reader.IsDBNull(chartNumColumn), 0D, CDec(reader(chartNumColumn).ToString().Replace("[RED]:", "").Replace("[YELLOW]:", "").Replace("[GREEN]:", "")))
                         ' A zero is raised to 0.00001, so every row still adds a point with a
                         ' nonzero value.
                         If pointValue = 0 Then
