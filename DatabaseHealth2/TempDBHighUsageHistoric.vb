@@ -106,6 +106,8 @@ SELECT TOP (1000) --[id]
         Catch ex As Exception
             DebugMessages.Send(ex.Message, DebugMessages.MessageTypes.MSG_ERROR, "", Nothing)
             Exit Sub
+        Finally
+            If m_sharedConnection IsNot Nothing Then m_sharedConnection.Close()
         End Try
 
         ' --------------------------------------------------------

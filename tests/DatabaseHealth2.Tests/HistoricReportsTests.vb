@@ -279,7 +279,23 @@ Public Class HistoricReportsTests
                End Function
     End Function
 
-    Private Shared Sub HeatMaps(ByVal server As String)
+    ''' <summary>
+    ''' A step waiting for the stand-in (its log at logPath) to see closed each connection that
+    ''' asked for the high TempDB usage list.
+    ''' </summary>
+    Private Shared Function HighUsageConnectionsClosed(ByVal logPath As String) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim records() As String
+                   Using r As New IO.StreamReader(New IO.FileStream(logPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+                       records = Text.RegularExpressions.Regex.Split(r.ReadToEnd(), "\n(?=\d{4}-)")
+                   End Using
+                   Dim connection = Function(record As String) record.Split(" "c)(2)
+                   Dim asked = records.Where(Function(record) record.Contains("ORDER BY alloc_GB desc")).Select(connection).Distinct()
+                   Return asked.Any() AndAlso asked.All(Function(c) records.Any(Function(record) connection(record) = c AndAlso record.TrimEnd().EndsWith(" disconnected")))
+               End Function
+    End Function
+
+    Private Shared Sub HeatMaps(ByVal server As String, ByVal logPath As String)
         Dim tooltips As New List(Of String), fromTheMap As New List(Of String), fromTheTree As New List(Of String)
         RunProgram(AddressOf AcceptAsAUser,
                    AddressOf OnTheLicencePage, AddressOf ExpandSales, SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("IOByHourHistoric")),
@@ -287,6 +303,7 @@ Public Class HistoricReportsTests
                    SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBByHourHistoric")),
                    HeatMapClicked("TempDB use by Hour by Day (historic) for " & server, tooltips), HighUsageShown(fromTheMap),
                    SelectNode(Function(main) SalesNode(main).Nodes("Historic").Nodes("TempDBHighUsageHistoric")), HighUsageShown(fromTheTree),
+                   HighUsageConnectionsClosed(logPath),
                    ClickMenu(AddressOf ServerTests.ServerMenu, "CPU Load by Hour"), HeatMapClicked("CPU by Hour by Day (historic) for SQLBOX", tooltips),
                    ClickMenu(AddressOf ServerTests.ServerMenu, "Blocking by Hour"), HeatMapClicked("Blocking by Hour by Day (historic) for SQLBOX", tooltips),
                    Function(main) tooltips.Count = 4)
@@ -304,7 +321,7 @@ Public Class HistoricReportsTests
             ForgetSettings()
             StartInNewProcess("ServerTests.ConnectFromTheMenu", sql.Server)
             ConfigureTheHistoricDatabase(sql.Server)
-            StartInNewProcess("HistoricReportsTests.HeatMaps", sql.Server)
+            StartInNewProcess("HistoricReportsTests.HeatMaps", sql.Server, sql.LogPath)
             ' The TempDB map's clicked hour is listed, one hour long.
             Assert.Contains("@DaysToShowValue=1", sql.Log())
         End Using
