@@ -270,6 +270,9 @@ Public Class LineGraph
     ''' </summary>
     Private Sub condensePointsToMinutes()
 
+        ' Resetting the count, as the hours and days do, lets condensePoints rebuild the minutes.
+        ReDim minutePoints(0)
+        numPointsMinute = 0
         If numPoints > 0 Then
             Dim lastDateTime1 As Date
             Dim lastDateTime2 As Date
@@ -403,7 +406,8 @@ Public Class LineGraph
 
                 'If you zoom in it makes the line look longer
                 xDifference = (drawWidth * 1.0 / (lastIndex * 1.0)) / ((maxZoom - minZoom) / 100)
-                yChangeRate = drawHeight * 1.0 / (maxValue * 1.0)
+                ' With only zeros in view the largest is 0; they are drawn on the bottom edge.
+                yChangeRate = drawHeight * 1.0 / (If(maxValue = 0, 1, maxValue) * 1.0)
 
                 For i As Integer = 0 To lastIndex
                     Dim valuePercentage As Double = i * 1.0 / (lastIndex * 1.0)

@@ -170,6 +170,7 @@ Public Class HistoricReportsTests
 
     Private Shared Sub HistoricViewer()
         Dim title As String = "", connection As Data.ConnectionState = Data.ConnectionState.Closed, points() As String = {}, days As Integer, lineAtTheRightEdge() As Double = {}
+        Dim daysAgain As Integer, zeroDayDrawn As Boolean
         RunProgram(AddressOf AcceptAsAUser,
                    AddressOf OnTheLicencePage, SelectNode(AddressOf ServerTests.ServerNode), AddressOf HistoricWaitsChartShown,
                    Function(main)
@@ -192,12 +193,27 @@ Public Class HistoricReportsTests
                        points = CType(Field(graph, "points"), LineGraphPoint()).Select(Function(p) p.getDateTime().ToString("MM/dd") & "=" & p.getPointValue()).ToArray()
                        days = CInt(Field(graph, "numPointsDay"))
                        Return True
+                   End Function,
+                   Function(main)
+                       Dim slider As DateSliderLineGraph = Field(main.m_currentPanel.Controls.OfType(Of HistoricViewer).Single(), "m_dslg")
+                       ' Condensed a second time, as after more points, the days stay the same.
+                       slider.condensePoints()
+                       daysAgain = CInt(Field(slider.LineGraph1, "numPointsDay"))
+                       ' The user narrows the sliders to the middle day, whose waits are 0.
+                       Dim shown As Drawing.Image = slider.LineGraph1.PictureBox1.Image
+                       GetType(DateSliderLineGraph).GetField("leftSliderPercentage", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(slider, 40.0)
+                       GetType(DateSliderLineGraph).GetField("rightSliderPercentage", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(slider, 60.0)
+                       GetType(DateSliderLineGraph).GetMethod("sliderMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(slider, Nothing)
+                       zeroDayDrawn = slider.LineGraph1.PictureBox1.Image IsNot shown
+                       Return True
                    End Function)
         Assert.Equal("Database Health Monitor - Historic Viewer", title)
         Assert.Equal(Data.ConnectionState.Open, connection)
         ' The instance's waits by day from its first sample to its last, in date order.
         Assert.Equal({"12/04=100000", "12/05=0", "12/14=200000"}, points)
         Assert.Equal(3, days)
+        Assert.Equal(3, daysAgain)
+        Assert.True(zeroDayDrawn)
         ' The line runs to the last day's point, the largest, at the graph's top right corner.
         Assert.NotEmpty(lineAtTheRightEdge)
         Assert.True(lineAtTheRightEdge.Max() < 0.25, "the line meets the right edge at " & String.Join(", ", lineAtTheRightEdge) & " of the height")
