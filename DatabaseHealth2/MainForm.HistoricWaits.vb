@@ -72,10 +72,12 @@ Partial Public Class MainForm
 
     Public Sub ShowHistoricWaitsDatabaseChart_Click(ByRef sender As Object, ByVal offset As Integer, ByVal tooltip As String, ByVal name As String)
         ' An empty tooltip means no item was hit, so nothing changes. Otherwise the filter is set
-        ' and the day view is redrawn with the current range and granularity.
+        ' and the day view is redrawn with the current range and granularity. The reload takes the
+        ' filter from m_databaseName, so the clicked database is selected too.
         If tooltip.Length > 0 Then
             m_toolbarHistoricType = "ViewByDay"
             m_toolbarHistoricDatabase = tooltip
+            m_databaseName = tooltip
             ShowHistoricWaits30Days(m_toolbarHistoricType, m_toolbarHistoricRange, m_toolbarHistoricGranularity)
         End If
     End Sub
@@ -337,7 +339,7 @@ Partial Public Class MainForm
             ' A miss is probed one pixel lower at a time, up to 999 pixels, stopping at the axis
             ' labels. A click above a short bar still finds the bar below it. Errors from HitTest
             ' end the probing, and the last result is kept.
-            Do While hrt.PointIndex < 1 And i < 1000 And hrt.ChartElementType <> ChartElementType.AxisLabels
+            Do While hrt.PointIndex < 0 And i < 1000 And hrt.ChartElementType <> ChartElementType.AxisLabels
                 hrt = m_currentChart.HitTest(e.X, e.Y + i, True)
                 i = i + 1
             Loop

@@ -615,7 +615,7 @@ Partial Public Class MainForm
                 enableToolBarItem("GranularityHour", False)
                 enableToolBarItem("GranularityMinute", False)
                 enableToolBarItem("GranularitySecond", False)
-                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Then
+                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Or m_toolbarHistoricGranularity = "GranularitySecond" Then
                     m_toolbarHistoricGranularity = "GranularityWeek"
                 End If
 
@@ -624,7 +624,7 @@ Partial Public Class MainForm
                 enableToolBarItem("GranularityHour", False)
                 enableToolBarItem("GranularityMinute", False)
                 enableToolBarItem("GranularitySecond", False)
-                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Then
+                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Or m_toolbarHistoricGranularity = "GranularitySecond" Then
                     m_toolbarHistoricGranularity = "GranularityWeek"
                 End If
 
@@ -633,7 +633,7 @@ Partial Public Class MainForm
                 enableToolBarItem("GranularityHour", False)
                 enableToolBarItem("GranularityMinute", False)
                 enableToolBarItem("GranularitySecond", False)
-                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Then
+                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Or m_toolbarHistoricGranularity = "GranularitySecond" Then
                     m_toolbarHistoricGranularity = "GranularityWeek"
                 End If
 
@@ -642,7 +642,7 @@ Partial Public Class MainForm
                 enableToolBarItem("GranularityHour", False)
                 enableToolBarItem("GranularityMinute", False)
                 enableToolBarItem("GranularitySecond", False)
-                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Then
+                If m_toolbarHistoricGranularity = "GranularityHour" Or m_toolbarHistoricGranularity = "GranularityMinute" Or m_toolbarHistoricGranularity = "GranularitySecond" Then
                     m_toolbarHistoricGranularity = "GranularityDay"
                 End If
 

@@ -363,10 +363,10 @@ Public Module HistoricWaitsModule
         Dim scrollValue As Integer = CInt(DateDiff(timeGranularity, DateAdd(timeGranularity, largeChange, dateStartofTimeFrame), DateAdd(DateInterval.Day, 1, historicDateTime.Date)))
         ' scrollMax counts whole units from the start day to the day after endTime, less one, so a
         ' 30-day span gives 29. A scroll bar can only be moved by the user up to Maximum -
-        ' LargeChange + 1, so capping scrollValue at scrollMax - largeChange keeps scrollValue + 1 within that
-        ' reach.
-        If scrollValue > (scrollMax - largeChange) Then
-            scrollValue = scrollMax - largeChange
+        ' LargeChange + 1, and never past Maximum, so capping scrollValue at scrollMax - largeChange,
+        ' or at scrollMax - 1 for the year's largeChange of 0, keeps scrollValue + 1 within that reach.
+        If scrollValue > (scrollMax - Math.Max(largeChange, 1)) Then
+            scrollValue = scrollMax - Math.Max(largeChange, 1)
         End If
         If scrollValue < 0 Then
             scrollValue = 0

@@ -101,9 +101,49 @@ Public Class HistoricReportsTests
         Return String.Join(" ", Enumerable.Range(0, CInt(Field(p, "numColumns"))).Select(Function(i) names(i) & "=" & values(i)))
     End Function
 
+    ''' <summary>
+    ''' A user's click on the first bar of the day view's chart (its Click zooms in, as its double
+    ''' click does), low on the bar.
+    ''' </summary>
+    Private Shared Function ClickTheFirstBar(ByVal main As MainForm) As Boolean
+        Dim chart As Control = CurrentChart(main)
+        Dim y As Integer = chart.ClientSize.Height - 22
+        Dim x As Integer = Enumerable.Range(0, chart.ClientSize.Width).First(Function(i) CObj(chart).HitTest(i, y).PointIndex = 0)
+        main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(chart, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})))
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A step: a user's click on the slice named name of the pie chart now shown.
+    ''' </summary>
+    Private Shared Function ClickTheSlice(ByVal name As String) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   Dim pie = TryCast(CurrentChart(main), PieChart)
+                   If main.Timer1.Enabled OrElse pie Is Nothing Then Return False
+                   Dim index As Integer = Array.IndexOf(CType(Field(pie, "names"), String()), name)
+                   Dim box As PictureBox = pie.PictureBox1
+                   Dim at = (From x In Enumerable.Range(0, box.Width \ 3) From y In Enumerable.Range(0, box.Height \ 3)
+                             Where pie.getClickedObject(x * 3, y * 3) = index Select New Drawing.Point(x * 3, y * 3)).First()
+                   main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0)})))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A step waiting for the waits report to settle on the zoom named; what then holds goes to
+    ''' seen.
+    ''' </summary>
+    Private Shared Function Settled(ByVal range As String, ByVal seen As List(Of String), ByVal describe As Func(Of MainForm, String)) As Func(Of MainForm, Boolean)
+        Return Function(main)
+                   If main.Timer1.Enabled OrElse main.m_toolbarHistoricRange <> range OrElse main.GenericProgressBar.Visible Then Return False
+                   seen.Add(describe(main))
+                   Return True
+               End Function
+    End Function
+
     Private Shared Sub WaitsReport()
         Dim byDay As New List(Of String), afterScroll As New List(Of String), charts As New List(Of String)
-        Dim ignored As New List(Of String), advisor As String = ""
+        Dim ignored As New List(Of String), advisor As String = "", zooms As New List(Of String)
         RunProgram(Sub(f)
                        AcceptAsAUser(f)
                        If TypeOf f Is IgnoreWaits Then
@@ -137,12 +177,21 @@ Public Class HistoricReportsTests
                        main.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main.m_currentListView, {EventArgs.Empty})))
                        Return True
                    End Function,
-                   Function(main) advisor <> "")
+                   Function(main) advisor <> "",
+                   AddressOf ClickTheFirstBar, Settled("Zoom1Hour", zooms, Function(main) main.m_toolbarHistoricGranularity),
+                   ClickToolbar("Zoom1Year"), Settled("Zoom1Year", zooms, Function(main) CType(Field(main, "m_scrollBar"), HScrollBar).Visible.ToString()),
+                   ClickToolbar("Zoom1Minute"), Settled("Zoom1Minute", zooms, Function(main) main.m_toolbarHistoricGranularity),
+                   ClickToolbar("Zoom2Months"), Settled("Zoom2Months", zooms, Function(main) main.m_toolbarHistoricGranularity),
+                   ClickToolbar("ViewByDatabase"), ClickTheSlice("Sales"),
+                   Function(main) main.m_toolbarHistoricType = "ViewByDay" AndAlso Settled("Zoom2Months", zooms, Function(m) m.m_toolbarHistoricDatabase)(main))
         Assert.Equal({"400000|Sales|SELECT * FROM dbo.Orders WHERE Shipped = 0", "100000|Archive|UPDATE dbo.Customers SET Active = 1"}, byDay)
         Assert.Equal(byDay, afterScroll)
         Assert.Equal({"Chart", "Sales=400000 Archive=100000", "webapp=450000 sa=50000", "WEB01=500000", "Chart", "Chart"}, charts)
         Assert.Equal({"SLEEP_TASK"}, ignored)
         Assert.Equal("Database: Sales PAGEIOLATCH_SH=300,000 LCK_M_S=100,000 Total wait time in the last 30 days: 400,000 ms", advisor)
+        ' A click on the first bar zooms from hours to minutes; the year zoom shows its scroll bar;
+        ' two months after the minute zoom go back to days; a click on Sales filters the day view.
+        Assert.Equal({"GranularityMinute", "True", "GranularitySecond", "GranularityDay", "Sales"}, zooms)
         Assert.Empty(Messages)
     End Sub
 
