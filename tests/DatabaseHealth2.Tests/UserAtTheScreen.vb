@@ -136,7 +136,7 @@ Public Module UserAtTheScreen
                     ' program hangs it.
                     timer.Stop()
                     main.Close()
-                ElseIf stepIndex < steps.Length AndAlso main.Visible AndAlso Application.OpenForms.Count = 1 AndAlso steps(stepIndex)(main) Then
+                ElseIf stepIndex < steps.Length AndAlso main.Visible AndAlso Application.OpenForms.Count = 1 AndAlso Not licencePagePending AndAlso steps(stepIndex)(main) Then
                     stepIndex += 1
                     started = DateTime.Now
                 End If
@@ -166,18 +166,27 @@ Public Module UserAtTheScreen
     End Sub
 
     ''' <summary>
+    ''' The licence page that CloseTheRegistrationReminder opens is still to come: steps wait for
+    ''' it, or it would replace the page that a step has just opened.
+    ''' </summary>
+    Private licencePagePending As Boolean
+
+    ''' <summary>
     ''' No registration code can be had here, so a second after the reminder closes the program
-    ''' checks again and shows it again. A user closes it and then opens the licence page in the
-    ''' tree, which drops that queued check (Tree_AfterSelect).
+    ''' checks again and shows it again. A user closes it and, once its ShowDialog has returned
+    ''' and queued that check, opens the licence page in the tree, which drops it (Tree_AfterSelect).
     ''' </summary>
     Public Sub CloseTheRegistrationReminder(ByVal f As Form)
         f.BeginInvoke(New Action(AddressOf f.Close))
         Dim tree As TreeView = Global.DatabaseHealth2.My.MyProject.Forms.MainForm.Tree
-        Dim later As New Windows.Forms.Timer With {.Interval = 300}
+        Dim later As New Windows.Forms.Timer With {.Interval = 100}
+        licencePagePending = True
         AddHandler later.Tick, Sub()
+                                   If f.Modal Then Return
                                    later.Dispose()
                                    tree.SelectedNode = Nothing
                                    tree.SelectedNode = tree.Nodes("SoftwareLicense")
+                                   licencePagePending = False
                                End Sub
         later.Start()
     End Sub
